@@ -1,0 +1,579 @@
+Partial Public Class Form1
+  Inherits DevComponents.DotNetBar.Office2007Form
+
+  Friend WithEvents DV As System.ComponentModel.BackgroundWorker
+  Friend WithEvents prores As System.ComponentModel.BackgroundWorker
+  Friend WithEvents mp3 As System.ComponentModel.BackgroundWorker
+
+  Private objdata As System.Diagnostics.Process
+  ''' <summary>
+  ''' tc is shared and is used only as the drawtext font size in the DV path.
+  ''' </summary>
+  Public Shared tc As String
+
+#Region "encodage en proreshq"
+
+
+  ''' <summary>
+  ''' This encodes each listed file in turn to ProRes 422 HQ inside a hidden temp folder under the
+  ''' output folder. It then moves the result next to the other outputs and deletes the folder.
+  ''' </summary>
+  Private Sub proreshq_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+    Dim data As String
+
+    For Each f As String In ListBox1.Items
+      ' This is set before touching controls, because the loop reads ListBox1 and the check boxes
+      ' and writes dest and boxencode from the worker thread.
+      Control.CheckForIllegalCrossThreadCalls = False
+      Dim pp As String
+      If CheckBox3.Checked = True Then
+        pp = dest.Text
+      Else
+        pp = System.IO.Path.GetDirectoryName(f)
+        ' When no fixed destination is chosen, dest shows the folder of the file being processed,
+        ' so after the batch it holds the last one.
+        dest.Text = pp
+      End If
+
+      ' Chemin d'accès au dossier
+      Dim dossier As String
+
+      '' Nom de la vidéo source
+      Dim fichier As String
+      fichier = System.IO.Path.GetFileName(f)
+
+      '' Création du dossier temporaire
+      Dim temp As System.IO.DirectoryInfo
+      temp = New System.IO.DirectoryInfo(pp)
+      ' CreateSubdirectory also succeeds when temp already exists. Any existing temp folder in the
+      ' output folder is used and then deleted with all its contents.
+      temp.CreateSubdirectory("temp")
+
+      Dim cacher As System.IO.DirectoryInfo
+      Dim dossiertemp As String
+      dossiertemp = pp & "\temp\"
+
+      ' Dossier temporaire caché
+      cacher = New System.IO.DirectoryInfo(dossiertemp)
+      ' This assigns Hidden as the whole attribute set, so it replaces the attributes rather than
+      ' adding to them.
+      cacher.Attributes = vbHidden
+
+      ' Chemin d'accès au fichier temp
+      Dim temps As String
+      temps = dossiertemp & fichier & ".mov"
+
+      Dim fichiersansext As String
+      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
+
+      ' Chemin d'accès au fichier final
+      Dim nomfin As String
+      nomfin = pp & "\" & fichiersansext & "_ProRes_422_HQ.mov"
+
+      dossier = pp & "\temp\" & fichier
+
+      Dim encapointdsquot As String
+
+      ' VB treats a String compared with Nothing as an empty string, so an empty field counts as
+      ' unset. Start and length together give " -ss H:M:S.F -t H:M:S.F", a start alone gives only
+      ' -ss, and otherwise nothing is added. For example, 00,01,30,5 gives " -ss 00:01:30.5".
+      If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+
+      ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+      Else
+        encapointdsquot = Nothing
+      End If
+
+      ' Vérification de l'existance des fichiers
+      If System.IO.File.Exists(nomfin) Then
+        Dim getoverwrite As DialogResult
+        getoverwrite = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichiersansext & "_ProRes_422_HQ.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+        If getoverwrite = Windows.Forms.DialogResult.No Then
+          ' The temp folder is removed before the batch is stopped, so no partial folder is left
+          ' behind.
+          My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+          cancel.PerformClick()
+          ' Exit Sub ends the whole batch, so the files after this one are not encoded.
+          Exit Sub
+        ElseIf getoverwrite = Windows.Forms.DialogResult.Yes Then
+          ' Choosing Yes clears cancelled so the encode goes ahead for this file.
+          cancelled = False
+        End If
+      End If
+
+
+      ' The output path is pp\temp\<source name> plus ".mov", which matches temps. This match is
+      ' what lets MoveFile find it. For example, D:\rush\clip.avi is written to
+      ' D:\rush\temp\clip.avi.mov and then moved to D:\rush\clip_ProRes_422_HQ.mov.
+      data = " -threads 8 -i " & Chr(34) & f & Chr(34) & encapointdsquot & " -vcodec prores -profile:v 3 -acodec pcm_s24le -y " & Chr(34) & dossier & Chr(34) & ".mov"
+      Try
+
+        point()
+        boxencode.Text = "Fichier en cours : " & fichier
+        objProcess.StartInfo.Arguments = data
+        start()
+
+
+        ' When cancelled is True after start(), the temp folder and its partial output are
+        ' discarded, and the remaining files are skipped.
+        If cancelled = True Then
+          My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+          Exit Sub
+        End If
+
+
+        ' This opens the source file's folder, not pp, and it does so before the move. f is
+        ' reassigned only for the rest of this pass.
+        If CheckBox2.Checked = True Then
+          Dim inputdir As System.IO.FileInfo
+          inputdir = My.Computer.FileSystem.GetFileInfo(f)
+          f = inputdir.DirectoryName
+          System.Diagnostics.Process.Start(f)
+        End If
+
+
+        ' Overwrite is True, which is the path the user approved with Yes. It also covers a file
+        ' that appears during the encode.
+        My.Computer.FileSystem.MoveFile(temps, nomfin, True)
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+      Catch
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+        MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+      End Try
+
+    Next
+  End Sub
+
+  Private Sub proreshq_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+    termine()
+
+    ' The completion text is shown only if the batch was not cancelled and the cancel text is not
+    ' already displayed.
+    If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+      boxencode.Text = "Encodage en Apple ProRes terminé !"
+    End If
+  End Sub
+
+#End Region
+
+#Region "encodage en prores"
+
+  Private Sub prores_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+    Dim data As String
+
+    For Each f As String In ListBox1.Items
+      Control.CheckForIllegalCrossThreadCalls = False
+      Dim pp As String
+      If CheckBox3.Checked = True Then
+        pp = dest.Text
+      Else
+        pp = System.IO.Path.GetDirectoryName(f)
+        dest.Text = pp
+      End If
+
+
+      ' Chemin d'accès au dossier
+      Dim dossier As String
+
+      '' Nom de la vidéo source
+      Dim fichier As String
+      fichier = System.IO.Path.GetFileName(f)
+
+      '' Création du dossier temporaire
+      Dim temp As System.IO.DirectoryInfo
+      temp = New System.IO.DirectoryInfo(pp)
+      temp.CreateSubdirectory("temp")
+
+      Dim cacher As System.IO.DirectoryInfo
+      Dim dossiertemp As String
+      dossiertemp = pp & "\temp\"
+
+      ' Dossier temporaire caché
+      cacher = New System.IO.DirectoryInfo(dossiertemp)
+      cacher.Attributes = vbHidden
+
+      ' Chemin d'accès au fichier temp
+      Dim temps As String
+      temps = dossiertemp & fichier & ".mov"
+
+      Dim fichiersansext As String
+      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
+
+      ' Chemin d'accès au fichier final
+      Dim nomfin As String
+      nomfin = pp & "\" & fichiersansext & "_ProRes_422.mov"
+
+      dossier = pp & "\temp\" & fichier
+
+      Dim encapointdsquot As String
+
+      If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+
+      ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+      Else
+        encapointdsquot = Nothing
+      End If
+
+
+      ' Vérification de l'existance des fichiers
+      If System.IO.File.Exists(nomfin) Then
+        Dim getoverwrite As DialogResult
+        getoverwrite = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichiersansext & "_ProRes_422.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+        If getoverwrite = Windows.Forms.DialogResult.No Then
+          My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+          cancel.PerformClick()
+          Exit Sub
+        ElseIf getoverwrite = Windows.Forms.DialogResult.Yes Then
+          cancelled = False
+        End If
+      End If
+
+      ' Profile 2 here pairs with the _ProRes_422 suffix, and profile 3 in proreshq_DoWork pairs
+      ' with _ProRes_422_HQ.
+      data = " -threads 8 -i " & Chr(34) & f & Chr(34) & encapointdsquot & " -vcodec prores -profile:v 2 -acodec pcm_s24le -y " & Chr(34) & dossier & Chr(34) & ".mov"
+      Try
+        point()
+        boxencode.Text = "Fichier en cours : " & fichier
+        objProcess.StartInfo.Arguments = data
+        start()
+        If cancelled = True Then
+          My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+          Exit Sub
+        End If
+        If CheckBox2.Checked = True Then
+          Dim inputdir As System.IO.FileInfo
+          inputdir = My.Computer.FileSystem.GetFileInfo(f)
+          f = inputdir.DirectoryName
+          System.Diagnostics.Process.Start(f)
+        End If
+        My.Computer.FileSystem.MoveFile(temps, nomfin, True)
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+      Catch
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+        MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+      End Try
+
+    Next
+  End Sub
+
+  Private Sub prores_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+    termine()
+
+    If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+        boxencode.Text = "Encodage en Apple ProRes terminé !"
+    End If
+  End Sub
+
+#End Region
+
+#Region "encodage en dv"
+
+  Private Sub DV_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Dim data As String
+    Dim dvdata As String
+    Dim encapointdsquot As String
+
+    For Each f As String In ListBox1.Items
+      Control.CheckForIllegalCrossThreadCalls = False
+
+      ' A probe of the input with only "-i" runs only when all four Form2 timecode fields are set.
+      If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+        dvdata = "-i " & Chr(34) & f & Chr(34)
+        objdata.StartInfo.Arguments = dvdata
+        Me.data()
+      End If
+
+      Dim pp As String
+      If CheckBox3.Checked = True Then
+        pp = dest.Text
+      Else
+        pp = System.IO.Path.GetDirectoryName(f)
+        dest.Text = pp
+      End If
+
+
+      ' Chemin d'accès au dossier
+      Dim dossier As String
+
+      '' Nom de la vidéo source
+      Dim fichier As String
+      fichier = System.IO.Path.GetFileName(f)
+
+      '' Création du dossier temporaire
+      Dim temp As System.IO.DirectoryInfo
+      temp = New System.IO.DirectoryInfo(pp)
+      temp.CreateSubdirectory("temp")
+      Dim cacher As System.IO.DirectoryInfo
+      Dim dossiertemp As String
+      dossiertemp = pp & "\temp\"
+
+      ' Dossier temporaire caché
+      cacher = New System.IO.DirectoryInfo(dossiertemp)
+      cacher.Attributes = vbHidden
+      ' Chemin d'accès au fichier temp
+      Dim temps As String
+      temps = dossiertemp & fichier & ".mov"
+      Dim fichiersansext As String
+      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
+      dossier = pp & "\temp\" & fichier
+
+      Dim timecode1 As String = Form2.timecode1
+      Dim timecode2 As String = Form2.timecode2
+      Dim timecode3 As String = Form2.timecode3
+      Dim timecode4 As String = Form2.timecode4
+
+      If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+        ' The burned-in timecode is shifted back by the trim start only when both start and length
+        ' are set. A start alone leaves it as entered in Form2.
+        timecode1 = timecode1 - Form3.start1
+        timecode2 = timecode2 - Form3.start2
+        timecode3 = timecode3 - Form3.start3
+        ' Only Form3.start4 is divided by 40, because / binds tighter than -. The strings convert
+        ' to numbers here and the result goes back to a String. For example, timecode4 "10" with
+        ' start4 "80" gives "8".
+        timecode4 = timecode4 - Form3.start4 / 40
+      End If
+
+      If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+
+      ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+
+      Else
+        encapointdsquot = Nothing
+      End If
+
+      Dim nomfin As String
+      ' The _DV_TC suffix and the drawtext filter are used only when all four Form2 timecode
+      ' fields are set.
+      If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+        nomfin = pp & "\" & fichiersansext & "_DV_TC.mov"
+        ' verification de l'existance du/des fichier(s)
+        If System.IO.File.Exists(nomfin) Then
+          Dim getoverwrite As DialogResult
+          getoverwrite = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichiersansext & "_DV_TC.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+          If getoverwrite = Windows.Forms.DialogResult.No Then
+            My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            cancel.PerformClick()
+            Exit Sub
+          ElseIf getoverwrite = Windows.Forms.DialogResult.Yes Then
+            cancelled = False
+          End If
+        End If
+
+        ' Colons inside the timecode are escaped as "\:" because the filter options are themselves
+        ' separated by ':'. For example, 10,00,00,00 becomes '10\:00\:00\:00'. The r=25 matches -r
+        ' 25, and tc is placed as the font size.
+        data = " -threads 8 -i " & Chr(34) & f & Chr(34) & encapointdsquot & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -vf " & Chr(34) & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & Chr(34) & " -y " & Chr(34) & dossier & Chr(34) & ".mov"
+      Else
+        nomfin = pp & "\" & fichiersansext & "_DV.mov"
+        ' verification de l'existance du/des fichier(s)
+        If System.IO.File.Exists(nomfin) Then
+          Dim getoverwrite As DialogResult
+          getoverwrite = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichiersansext & "_DV.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+          If getoverwrite = Windows.Forms.DialogResult.No Then
+            My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            cancel.PerformClick()
+            Exit Sub
+          ElseIf getoverwrite = Windows.Forms.DialogResult.Yes Then
+            cancelled = False
+          End If
+        End If
+
+        data = " -threads 8 -i " & Chr(34) & f & Chr(34) & encapointdsquot & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -y " & Chr(34) & dossier & Chr(34) & ".mov"
+      End If
+
+      Try
+
+        point()
+        boxencode.Text = "Fichier en cours : " & fichier
+        objProcess.StartInfo.Arguments = data
+        start()
+
+        If cancelled = True Then
+          My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+          Exit Sub
+        End If
+
+
+        If CheckBox2.Checked = True Then
+          Dim inputdir As System.IO.FileInfo
+          inputdir = My.Computer.FileSystem.GetFileInfo(f)
+          f = inputdir.DirectoryName
+          System.Diagnostics.Process.Start(f)
+        End If
+
+
+        My.Computer.FileSystem.MoveFile(temps, nomfin, True)
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+      Catch
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+        MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+      End Try
+    Next
+
+  End Sub
+
+  Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+    termine()
+
+    If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+      boxencode.Text = "Encodage en DV PAL terminé !"
+    End If
+  End Sub
+
+#End Region
+
+#Region "encodage en h.264"
+
+  Private Sub h264_TBD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+    Dim data As String
+    Dim framedata As String
+
+    For Each f As String In ListBox1.Items
+      Control.CheckForIllegalCrossThreadCalls = False
+
+      ' The wait below runs only while entrelace is empty. Nothing here clears it, so after the
+      ' first file a value from an earlier file is reused without waiting.
+      framedata = "-i " & Chr(34) & f & Chr(34) & " -show_frames"
+      Me.objframe.StartInfo.Arguments = framedata
+      Me.framedata.RunWorkerAsync()
+
+      If entrelace = Nothing Then
+        ' This polls every 100 ms until the framedata worker sets entrelace. The interlace choice
+        ' below depends on it.
+        Do
+          System.Threading.Thread.Sleep(100)
+        Loop Until entrelace <> Nothing
+      End If
+
+      Dim pp As String
+      If CheckBox3.Checked = True Then
+        pp = dest.Text
+      Else
+        pp = System.IO.Path.GetDirectoryName(f)
+        dest.Text = pp
+      End If
+
+      ' Chemin d'accès au dossier
+      Dim dossier As String
+
+      '' Nom de la vidéo source
+      Dim fichier As String
+      fichier = System.IO.Path.GetFileName(f)
+
+      '' Création du dossier temporaire
+      Dim temp As System.IO.DirectoryInfo
+      temp = New System.IO.DirectoryInfo(pp)
+      temp.CreateSubdirectory("temp")
+
+      Dim cacher As System.IO.DirectoryInfo
+      Dim dossiertemp As String
+      dossiertemp = pp & "\temp\"
+
+      ' Dossier temporaire caché
+      cacher = New System.IO.DirectoryInfo(dossiertemp)
+      cacher.Attributes = vbHidden
+
+      ' Chemin d'accès au fichier temp 
+      Dim temps As String
+      ' The .mp4 extension here must match the one appended to dossier in the arguments.
+      temps = dossiertemp & fichier & ".mp4"
+
+      Dim fichiersansext As String
+      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
+
+      ' Chemin d'accès au fichier final 
+      Dim nomfin As String
+      nomfin = pp & "\" & fichiersansext & "_H.264.mp4"
+
+      dossier = pp & "\temp\" & fichier
+
+      Dim pixformat As String
+      pixformat = "-pix_fmt yuv420p"
+
+      Dim interlace As String
+      ' entrelace is compared with 1 after String-to-number conversion. tff is inserted as the
+      ' middle yadif option.
+      If entrelace = 1 Then
+        interlace = " -filter:v yadif=0:" & tff & ":0"
+      Else
+        interlace = Nothing
+      End If
+
+      ' Vérification de l'existance des fichiers
+      If System.IO.File.Exists(nomfin) Then
+        Dim getoverwrite As DialogResult
+        getoverwrite = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichiersansext & "_H.264.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+        If getoverwrite = Windows.Forms.DialogResult.No Then
+          My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+          cancel.PerformClick()
+          Exit Sub
+        ElseIf getoverwrite = Windows.Forms.DialogResult.Yes Then
+          cancelled = False
+        End If
+      End If
+
+      ' Form3 trim values are not used in the H.264 path, and point() is not called here.
+      data = " -threads 8 -i " & Chr(34) & f & Chr(34) & interlace & " -acodec mp3 -b:a 192k -vcodec libx264 -b:v 1400k " & pixformat & " -y " & Chr(34) & dossier & Chr(34) & ".mp4"
+      Try
+
+        boxencode.Text = "Fichier en cours : " & fichier
+        objProcess.StartInfo.Arguments = data
+        start()
+
+        If cancelled = True Then
+          My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+          Exit Sub
+        End If
+
+
+        If CheckBox2.Checked = True Then
+          Dim inputdir As System.IO.FileInfo
+          inputdir = My.Computer.FileSystem.GetFileInfo(f)
+          f = inputdir.DirectoryName
+          System.Diagnostics.Process.Start(f)
+        End If
+
+
+        My.Computer.FileSystem.MoveFile(temps, nomfin, True)
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+      Catch
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+        MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+      End Try
+
+    Next
+
+  End Sub
+
+  Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+    termine()
+
+    If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+      boxencode.Text = "Encodage en H.264 terminé !"
+    End If
+  End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,444 @@
+Imports System.IO
+Imports DevComponents.DotNetBar
+Imports DevComponents.DotNetBar.Rendering
+Imports Microsoft.VisualBasic.CallType
+
+Partial Public Class Form1
+    Inherits DevComponents.DotNetBar.Office2007Form
+
+    Friend WithEvents ComboBox1 As System.Windows.Forms.ComboBox
+    Friend WithEvents demarrer As System.Windows.Forms.Button
+    Friend WithEvents vider As System.Windows.Forms.Button
+    Friend WithEvents parcourir As System.Windows.Forms.Button
+    Friend WithEvents slash As System.Windows.Forms.Label
+    Friend WithEvents dvd As System.ComponentModel.BackgroundWorker
+
+    '==================== VIGNETTE ==========================
+
+    Private Sub jpeg_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        ' The completion message is skipped when the batch was cancelled or the box already says
+        ' it was.
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en QT JPEG terminé !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Runs one encoder call per listed file, producing a single JPEG frame at the Form2.taille
+    ''' size.
+    ''' </summary>
+    Private Sub Vignettes_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        Dim fichier As String
+
+        'Instruction de l'encodage
+        Dim arguments As String
+        Dim result As DialogResult
+        Dim timing As String
+        For Each fichier In ListBox1.Items
+            'Test de définition du dossier de destination
+            Control.CheckForIllegalCrossThreadCalls = False
+            Dim taille As String = Form2.taille
+            Dim appdir As String
+            ' With CheckBox3, every file goes to dest.Text. Otherwise each file goes next to its
+            ' source, and dest.Text is updated to show that folder.
+            If CheckBox3.Checked = True Then
+                appdir = dest.Text
+            Else
+                appdir = Path.GetDirectoryName(fichier)
+                dest.Text = appdir
+            End If
+            Dim nomfichier As String = Path.GetFileName(fichier)
+
+            'création de dossier temporaire
+            Dim tempdir As New DirectoryInfo(appdir)
+            ' CreateSubdirectory does not fail when temp already exists. The folder is deleted
+            ' after every file, so each file starts with an empty one.
+            tempdir.CreateSubdirectory("temp")
+            Dim temppath As String = appdir & "\temp\"
+            Dim tempdir2 As New DirectoryInfo(temppath)
+            ' This assignment replaces all attributes with Hidden alone.
+            tempdir2.Attributes = FileAttributes.Hidden
+            Dim nomtemp As String = temppath & nomfichier & ".jpg"
+            ' Drops the last four characters, so "clip.avi" gives "clip". This assumes a
+            ' three-letter extension.
+            Dim nom As String = nomfichier.Substring(0, nomfichier.Length - 4)
+            Dim destination As String = appdir & "\" & nom & ".jpg"
+            Dim temp As String = appdir & "\temp\" & nomfichier
+
+            'Paramètres de temps
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                timing = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+            Else
+                timing = Nothing
+            End If
+            'test demandant si le fichier existe
+            If System.IO.File.Exists(destination) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom & ".jpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                If result = System.Windows.Forms.DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancel.PerformClick()
+                    ' Exit Sub leaves the whole batch, not just this file, so answering No stops
+                    ' every remaining file.
+                    Exit Sub
+                ElseIf result = System.Windows.Forms.DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+
+            ' The closing quote falls before ".jpg", so the encoder receives
+            ' appdir\temp\clip.avi.jpg, which is the same path as nomtemp. Both must change
+            ' together.
+            arguments = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -vcodec mjpeg -vframes 1 -an -f rawvideo -s " & taille & " -y " & Chr(34) & temp & Chr(34) & ".jpg"
+            Try
+                point()
+                boxencode.Text = "Fichier en cours : " & nomfichier
+                objProcess.StartInfo.Arguments = arguments
+                start()
+                ' cancelled is read after start() returns. If it is set, the temp folder is
+                ' removed and the remaining files are skipped.
+                If cancelled Then
+                    My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                End If
+                ' Opens the source file's folder. This happens before the move.
+                If CheckBox2.Checked = True Then
+                    Dim deleteted As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    Dim directory As String = deleteted.DirectoryName
+                    System.Diagnostics.Process.Start(directory)
+                End If
+                ' Overwrite is True, so an earlier Yes replaces the existing file. The file only
+                ' reaches the destination after the encoder call returned without an exception.
+                My.Computer.FileSystem.MoveFile(nomtemp, destination, True)
+                My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+            End Try
+        Next
+    End Sub
+    Private Sub Vignettes_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        ' The completion message is skipped when the batch was cancelled or the box already says
+        ' it was.
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Création d'image vidéo terminé !"
+        End If
+    End Sub
+
+    '====================================== DVD =====================================
+
+
+    Private Sub dvd_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        Dim fichier As String
+
+        'Instruction de l'encodage
+        Dim arguments As String
+        Dim arguments2 As String
+        Dim result As DialogResult
+        Dim timing As String
+        For Each fichier In ListBox1.Items
+            'Test de définition du dossier de destination
+            Control.CheckForIllegalCrossThreadCalls = False
+            Dim appdir As String
+            If CheckBox3.Checked = True Then
+                appdir = dest.Text
+            Else
+                appdir = Path.GetDirectoryName(fichier)
+                dest.Text = appdir
+            End If
+            Dim nomfichier As String = Path.GetFileName(fichier)
+            Dim tempdir As New DirectoryInfo(appdir)
+            tempdir.CreateSubdirectory("temp")
+            Dim temppath As String = appdir & "\temp\"
+            Dim tempdir2 As New DirectoryInfo(temppath)
+            tempdir2.Attributes = FileAttributes.Hidden
+            Dim nomtemp As String = temppath & nomfichier & ".mpg"
+            Dim nom As String = nomfichier.Substring(0, nomfichier.Length - 4)
+            Dim destination As String = appdir & "\" & nom & "_DVD.mpg"
+            Dim temp As String = appdir & "\temp\" & nomfichier
+
+            'Paramètres de temps
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+                timing = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+
+            ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                timing = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+            Else
+                timing = Nothing
+            End If
+            'test demandant si le fichier existe
+            If System.IO.File.Exists(destination) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom & "_DVD.mpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                If result = System.Windows.Forms.DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancel.PerformClick()
+                    ' As for thumbnails, answering No ends the whole batch, not just this file.
+                    Exit Sub
+                ElseIf result = System.Windows.Forms.DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+
+            ' Pass 1 and pass 2 differ only in -pass. Both write the same temp file with -y, so
+            ' pass 2 overwrites the pass 1 output. Timing must stay identical in both passes.
+            arguments = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y " & Chr(34) & temp & Chr(34) & ".mpg"
+            arguments2 = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y " & Chr(34) & temp & Chr(34) & ".mpg"
+
+            Try
+                point()
+                boxencode.Text = "Fichier en cours : " & nomfichier
+                ' Mettre à jour les arguments
+                objProcess.StartInfo.Arguments = arguments
+                start()
+                fencode.Text -= 1
+                If cancelled Then
+                    My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                End If
+                ' Mettre à jour les arguments 2
+                objProcess.StartInfo.Arguments = arguments2
+                start()
+                If cancelled Then
+                    My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                End If
+
+                If CheckBox2.Checked = True Then
+                    Dim deleteted As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    Dim directory As String = deleteted.DirectoryName
+                    System.Diagnostics.Process.Start(directory)
+                End If
+                My.Computer.FileSystem.MoveFile(nomtemp, destination, True)
+                My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+            End Try
+
+        Next
+    End Sub
+
+    Private Sub dvd_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        ' The completion message is skipped when the batch was cancelled or the box already says
+        ' it was.
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage du DVD terminé !"
+        End If
+    End Sub
+
+    '===================================== BOUTON SETTINGS ==================================
+
+    Private Sub settings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If Form2.rate <> Nothing Then
+            Form2.fps.Checked = True
+        End If
+        If Form2.inout <> Nothing Then
+            Form2.inandout.Checked = True
+        End If
+        ' The button caption holds the panel state. The preset block below only runs when this
+        ' click has just opened the panel.
+        If settings.Text = "<< Paramètres" Then
+            Me.Size = Me.MinimumSize
+            Form2.Close()
+            settings.Text = "Paramètres >>"
+
+        Else
+            Me.Size = Me.MaximumSize
+            Form2.MdiParent = Me
+            Form2.Show()
+            settings.Text = "<< Paramètres"
+
+        End If
+
+
+
+
+        ' Each value is written and then applied with its button, in the order size, video
+        ' bitrate, audio bitrate.
+        If ComboBox1.Text = "H.264 (très bas débit)" And settings.Text = "<< Paramètres" Then
+            Form2.h264.Enabled = True
+            Form2.Button4.Enabled = True
+            Form2.Button3.Enabled = True
+            Form2.Button5.Enabled = True
+            Form2.vpixels.Text = "Source"
+            Form2.Button4.PerformClick()
+            Form2.vdebit.Text = "1400"
+            Form2.Button3.PerformClick()
+            Form2.vaudio.Text = "192"
+            Form2.Button5.PerformClick()
+        ElseIf ComboBox1.Text = "H.264 (bas débit)" And settings.Text = "<< Paramètres" Then
+            Form2.h264.Enabled = True
+            Form2.Button4.Enabled = True
+            Form2.Button3.Enabled = True
+            Form2.Button5.Enabled = True
+            Form2.vpixels.Text = "Source"
+            Form2.Button4.PerformClick()
+            Form2.vdebit.Text = "8000"
+            Form2.Button3.PerformClick()
+            Form2.vaudio.Text = "256"
+            Form2.Button5.PerformClick()
+        ElseIf ComboBox1.Text = "H.264 (débit standard)" And settings.Text = "<< Paramètres" Then
+            Form2.h264.Enabled = True
+            Form2.Button4.Enabled = True
+            Form2.Button3.Enabled = True
+            Form2.Button5.Enabled = True
+            Form2.vpixels.Text = "Source"
+            Form2.Button4.PerformClick()
+            Form2.vdebit.Text = "20000"
+            Form2.Button3.PerformClick()
+            Form2.vaudio.Text = "320"
+            Form2.Button5.PerformClick()
+        ElseIf ComboBox1.Text = "H.264 (très haut débit)" And settings.Text = "<< Paramètres" Then
+            Form2.h264.Enabled = True
+            Form2.Button4.Enabled = True
+            Form2.Button3.Enabled = True
+            Form2.Button5.Enabled = True
+            Form2.vpixels.Text = "Source"
+            Form2.Button4.PerformClick()
+            Form2.vdebit.Text = "50000"
+            Form2.Button3.PerformClick()
+            Form2.vaudio.Text = "320"
+            Form2.Button5.PerformClick()
+        End If
+
+
+        ' After a preset is applied the combo switches to the adjustable entry, so opening the
+        ' panel again does not reapply the preset.
+        If settings.Text = "<< Paramètres" AndAlso (ComboBox1.Text = "H.264 (très bas débit)" Or ComboBox1.Text = "H.264 (bas débit)" Or ComboBox1.Text = "H.264 (débit standard)" Or ComboBox1.Text = "H.264 (très haut débit)") Then
+            ComboBox1.Text = "H.264 (paramétrable)"
+        End If
+
+        ' Saved values are restored after the presets, so they replace the preset text. A restored
+        ' field and its button are disabled.
+        If Form2.auto = Nothing Then
+            Form2.autotime.Checked = False
+        End If
+        If Form2.color <> Nothing Then
+            Form2.couleurs.Checked = True
+        End If
+        If Form2.croped <> Nothing Then
+            Form2.crop.Checked = True
+        End If
+        If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+            Form2.tc.Checked = True
+            Form2.Button8.Enabled = False
+            Form2.tc1.Text = Form2.timecode1
+            Form2.tc2.Text = Form2.timecode2
+            Form2.tc3.Text = Form2.timecode3
+            Form2.tc4.Text = Form2.timecode4
+            Form2.tc1.Enabled = False
+            Form2.tc2.Enabled = False
+            Form2.tc3.Enabled = False
+            Form2.tc4.Enabled = False
+        End If
+        If Form2.pass <> Nothing Then
+            Form2.passages.Checked = True
+        End If
+        If Form2.compression = Nothing Then
+            Form2.compress.Checked = False
+        End If
+        If Form2.framerate <> Nothing Then
+            Form2.frame.Text = Form2.framerate
+            Form2.Button6.Enabled = False
+        End If
+        If Form2.taille <> Nothing Then
+            Form2.vsize.Text = Form2.taille
+            Form2.Button2.Enabled = False
+            Form2.vsize.Enabled = False
+        End If
+        If Form2.pixels <> Nothing Then
+            Form2.vpixels.Text = Form2.pixels
+            Form2.Button4.Enabled = False
+            Form2.vpixels.Enabled = False
+        End If
+        If Form2.debit <> Nothing Then
+            Form2.vdebit.Text = Form2.debit
+            Form2.Button3.Enabled = False
+            Form2.vdebit.Enabled = False
+        End If
+        If Form2.audio <> Nothing Then
+            Form2.vaudio.Text = Form2.audio
+            Form2.Button5.Enabled = False
+            Form2.vaudio.Enabled = False
+        End If
+        If Form2.jpgpixels <> Nothing Then
+            Form2.jpixels.Text = Form2.jpgpixels
+            Form2.bjpeg.Enabled = False
+            Form2.jpixels.Enabled = False
+        End If
+    End Sub
+    Private Sub ListBox1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+        If (e.Data.GetDataPresent(DataFormats.FileDrop)) Then
+            e.Effect = DragDropEffects.All
+        Else
+            e.Effect = DragDropEffects.None
+        End If
+    End Sub
+
+    Private Sub ListBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+        Dim data As String() = e.Data.GetData("FileDrop", False)
+        Dim i As Integer
+        For i = 0 To data.Length - 1
+            Dim ext As String = Path.GetExtension(data(i))
+            ' Anything without an extension is taken for a folder. Only its top-level files are
+            ' added, with no type filter and no duplicate check.
+            If ext <> Nothing Then
+                ListBox1.Items.Add(data(i))
+            Else
+                Dim objDir As DirectoryInfo = New DirectoryInfo(data(i))
+                Dim arrFIleInfo() As FileInfo = objDir.GetFiles()
+                Dim objFile As FileInfo
+                For Each objFile In arrFIleInfo
+                    ListBox1.Items.Add(objFile.FullName)
+                Next
+            End If
+        Next
+    End Sub
+
+    Private Sub dest_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+        If (e.Data.GetDataPresent(DataFormats.FileDrop)) Then
+            e.Effect = DragDropEffects.All
+        End If
+    End Sub
+
+    Private Sub dest_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+
+        Dim data As String() = e.Data.GetData("FileDrop", True)
+        Dim item As String
+        ' Only the last dropped item stays as the destination. Dropping one turns on CheckBox3 and
+        ' turns off CheckBox2.
+        For Each item In data
+            dest.Text = item
+            CheckBox3.Checked = True
+            CheckBox2.Checked = False
+        Next
+    End Sub
+    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Closing goes through the cancel button, so it takes the same path as a user cancel.
+        cancel.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Locks the controls during a batch and resets the counter to 0. The return value is always 0.
+    ''' </summary>
+    Function comboxbox()
+        slash.Visible = True
+        fencode.Visible = True
+        fencode.Text = 0
+        parcourir.Enabled = False
+        demarrer.Enabled = False
+        vider.Enabled = False
+        CheckBox2.Enabled = False
+        CheckBox3.Enabled = False
+        cancel.Enabled = True
+        ComboBox1.Enabled = False
+        dest.Enabled = False
+        Return 0
+    End Function
+
+
+End Class

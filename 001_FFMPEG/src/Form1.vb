@@ -1,0 +1,534 @@
+Partial Public Class Form1
+    Inherits DevComponents.DotNetBar.Office2007Form
+    ''' <summary>
+    ''' Read after each encode; True ends the batch and discards the temp output.
+    ''' </summary>
+    Dim cancelled As Boolean
+    Private objProcess As System.Diagnostics.Process
+    Private objframe As System.Diagnostics.Process
+    ''' <summary>
+    ''' Nothing until the interlacing state of the current file is known; the value 1 selects
+    ''' interlaced handling.
+    ''' </summary>
+    Private entrelace As String
+    ''' <summary>
+    ''' Inserted unchanged as the field-order argument of yadif or -top.
+    ''' </summary>
+    Private tff As String
+    Private b As Double
+
+    Friend WithEvents CheckBox2 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox3 As System.Windows.Forms.CheckBox
+    Friend WithEvents dest As System.Windows.Forms.TextBox
+    Friend WithEvents cancel As System.Windows.Forms.Button
+    Friend WithEvents ListBox1 As System.Windows.Forms.ListBox
+    Friend WithEvents boxencode As System.Windows.Forms.TextBox
+    Friend WithEvents framedata As System.ComponentModel.BackgroundWorker
+
+    Private Sub mp3_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        ' The status is updated only when the run was not cancelled and the text is not already
+        ' the cancellation message, so a cancel notice is never overwritten.
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Conversion en MP3 terminée !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Converts each listed file to MP4 with AAC audio. Unlike the DNxHD workers it does no frame
+    ''' probe, trimming, rate forcing or interlace handling.
+    ''' </summary>
+    Sub AC3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        For Each line As String In ListBox1.Items
+            Dim dst As String
+            Dim destination As String
+            Dim relatif As String
+            Dim convert As String
+            Dim output As String
+            Dim fichier As String
+            Dim finaldst As String
+            Dim temp As System.IO.DirectoryInfo
+            Dim chemin As String
+            Dim avi As String
+            Dim tempD As System.IO.DirectoryInfo
+            Dim pasExt As String
+            Dim result As DialogResult
+            Dim f As System.IO.FileInfo
+            System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+            If CheckBox3.Checked = True Then
+                dst = dest.Text
+            Else
+                dst = System.IO.Path.GetDirectoryName(line)
+                dest.Text = dst
+            End If
+            destination = System.IO.Path.GetFileName(line)
+            temp = New System.IO.DirectoryInfo(dst)
+            temp.CreateSubdirectory("temp")
+            chemin = dst + "\temp\"
+            tempD = New System.IO.DirectoryInfo(chemin)
+            tempD.Attributes = IO.FileAttributes.Hidden
+            ' Temp output is the full source name plus ".mp4" ("clip.avi" becomes
+            ' "temp\clip.avi.mp4"), which matches what the -y argument writes.
+            avi = chemin + destination + ".mp4"
+            pasExt = destination.Substring(0, destination.Length - 4)
+            ' Removing four characters assumes a three-letter extension; "clip.avi" gives
+            ' "clip.mp4" in dst.
+            finaldst = dst + "\" + pasExt + ".mp4"
+            fichier = dst & "\temp\" & destination
+
+            If System.IO.File.Exists(finaldst) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & pasExt & ".mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                If result = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancel.PerformClick()
+                    Exit Sub
+                ElseIf result = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+            ' Audio is re-encoded to AAC while the video is copied without re-encoding. -strict -2
+            ' lets FFmpeg's native AAC encoder run where it is flagged experimental.
+            output = " -threads 8 -i """ & line & """ -acodec aac -strict -2 -vcodec copy -y """ & fichier & """.mp4"
+            convert = output
+
+            Try
+
+                boxencode.Text = "En cours d'encodage : " + destination
+                objProcess.StartInfo.Arguments = convert
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                End If
+                If CheckBox2.Checked = True Then
+                    f = My.Computer.FileSystem.GetFileInfo(line)
+                    line = f.DirectoryName
+                    Process.Start(line)
+                End If
+
+                My.Computer.FileSystem.MoveFile(avi, finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+            End Try
+
+
+        Next
+    End Sub
+    Private Sub AC3_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Conversion en PCM terminée !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Probes the file with -show_frames before building the command, because whether and how to
+    ''' handle interlacing depends on entrelace and tff, which this method only reads.
+    ''' </summary>
+    Private Sub DNxHD36_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        For Each line As String In ListBox1.Items
+            Dim dst As String
+            Dim destination As String
+            Dim relatif As String
+            Dim convert As String
+            Dim output As String
+            Dim fichier As String
+            Dim finaldst As String
+            Dim temp As System.IO.DirectoryInfo
+            Dim chemin As String
+            Dim avi As String
+            Dim tempD As System.IO.DirectoryInfo
+            Dim pasExt As String
+            Dim result As DialogResult
+            Dim f As System.IO.FileInfo
+            Dim trimstart As String
+            Dim trimlength As String
+            Dim Arate As String
+            Dim Yadif As String
+
+            System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+            relatif = "-i """ & line & """ -show_frames"
+            objframe.StartInfo.Arguments = relatif
+            framedata.RunWorkerAsync()
+            ' Blocks this worker in 100 ms steps until entrelace holds a value; Nothing means the
+            ' interlacing state is not known yet.
+            If entrelace = Nothing Then
+                Do
+                    Threading.Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+            ' When CheckBox3 is unchecked, output goes next to each source file, and dest.Text is
+            ' overwritten to show that folder.
+            If CheckBox3.Checked = True Then
+                dst = dest.Text
+            Else
+                dst = System.IO.Path.GetDirectoryName(line)
+                dest.Text = dst
+            End If
+            destination = System.IO.Path.GetFileName(line)
+            temp = New System.IO.DirectoryInfo(dst)
+            ' The temp subfolder is created inside the output folder, so the final move stays on
+            ' the same volume.
+            temp.CreateSubdirectory("temp")
+            chemin = dst + "\temp\"
+            tempD = New System.IO.DirectoryInfo(chemin)
+            ' Assigning Attributes replaces every existing attribute with Hidden alone; it does
+            ' not add Hidden to them.
+            tempD.Attributes = IO.FileAttributes.Hidden
+            avi = chemin + destination + ".mov"
+            ' Drops the last four characters, so it assumes a dot plus a three-letter extension:
+            ' "clip.avi" gives "clip" and the final name "clip_DNxHD_36.mov".
+            pasExt = destination.Substring(0, destination.Length - 4)
+            finaldst = dst + "\" + pasExt + "_DNxHD_36.mov"
+            fichier = dst & "\temp\" & destination
+            ' si écart défini
+            If Form3.start1 <> Nothing _
+            And Form3.start2 <> Nothing _
+            And Form3.start3 <> Nothing _
+            And Form3.start4 <> Nothing _
+            And Form3.length1 <> Nothing _
+            And Form3.length2 <> Nothing _
+            And Form3.length3 <> Nothing _
+            And Form3.length4 <> Nothing Then
+                ' Start and length are used together only when all eight fields are set. With
+                ' start 00, 01, 30, 5 and length 00, 00, 10, 0 this gives " -ss 00:01:30.5 -t
+                ' 00:00:10.0 ". Because -ss follows -i, FFmpeg decodes and discards the input up
+                ' to that point.
+                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
+
+            ElseIf Form3.start1 <> Nothing _
+            And Form3.start2 <> Nothing _
+            And Form3.start3 <> Nothing _
+            And Form3.start4 <> Nothing Then
+                ' Any start field left empty disables trimming entirely, even if a length was
+                ' entered; a length with no start is ignored.
+                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
+            Else
+                trimstart = " "
+            End If
+            ' Any non-Nothing value of Form2.rate forces 25 fps output; the value itself is not
+            ' used.
+            If Form2.rate <> Nothing Then
+                Arate = "-r 25 "
+            Else
+                Arate = Nothing
+            End If
+            ' Deinterlaces with yadif mode 0 (one output frame per input frame), tff as the field
+            ' parity and 0 to process every frame.
+            If entrelace = 1 Then
+                Yadif = " -filter:v yadif=0:" & tff & ":0 "
+            Else
+                Yadif = Nothing
+            End If
+
+            If System.IO.File.Exists(finaldst) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & pasExt & "_DNxHD_36.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                ' Refusing to overwrite stops the whole batch, not just this file. The temp folder
+                ' is removed, cancel is clicked and the worker exits, so later files in the list
+                ' are skipped.
+                If result = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancel.PerformClick()
+                    Exit Sub
+                ElseIf result = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+            ' The temp output is fichier & ".mov", which is the same path as avi
+            ' ("D:\v\temp\clip.avi.mov"), so changing either name alone makes the MoveFile below
+            ' fail.
+            output = " -threads 8 -i """ & line & """" & trimstart & Yadif & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 36M -y """ & fichier & """.mov"
+            convert = output
+
+            Try
+                point()
+                boxencode.Text = "Fichier en cours : " & destination
+                objProcess.StartInfo.Arguments = convert
+                start()
+
+                ' A cancel during the encode leaves a partial file in temp; deleting the folder
+                ' discards it, and Exit Sub ends the batch.
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                End If
+                ' Opens the source file's folder, which is the output folder only when CheckBox3
+                ' is unchecked. It runs before the move, so the new file may not be there yet.
+                If CheckBox2.Checked = True Then
+                    f = My.Computer.FileSystem.GetFileInfo(line)
+                    line = f.DirectoryName
+                    Process.Start(line)
+                End If
+                ' The encode writes into a hidden temp folder and only a finished file is moved to
+                ' its final name, so an interrupted run never leaves a partial file under that
+                ' name.
+                My.Computer.FileSystem.MoveFile(avi, finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+            End Try
+        Next
+    End Sub
+    Private Sub DNxHD36_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en DNxHD 36 terminé !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Same steps as DNxHD36_DoWork at 120 Mbit/s, except interlaced sources are kept interlaced
+    ''' instead of being deinterlaced.
+    ''' </summary>
+    Private Sub DNxHD120_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        For Each line As String In ListBox1.Items
+            Dim dst As String
+            Dim destination As String
+            Dim relatif As String
+            Dim convert As String
+            Dim output As String
+            Dim fichier As String
+            Dim finaldst As String
+            Dim temp As System.IO.DirectoryInfo
+            Dim chemin As String
+            Dim avi As String
+            Dim tempD As System.IO.DirectoryInfo
+            Dim pasExt As String
+            Dim result As DialogResult
+            Dim f As System.IO.FileInfo
+            Dim trimstart As String
+            Dim trimlength As String
+            Dim Arate As String
+            Dim Yadif As String
+            System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+            relatif = "-i """ & line & """ -show_frames"
+            objframe.StartInfo.Arguments = relatif
+            framedata.RunWorkerAsync()
+            If entrelace = Nothing Then
+                Do
+                    Threading.Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+            If CheckBox3.Checked = True Then
+                dst = dest.Text
+            Else
+                dst = System.IO.Path.GetDirectoryName(line)
+                dest.Text = dst
+            End If
+            destination = System.IO.Path.GetFileName(line)
+            temp = New System.IO.DirectoryInfo(dst)
+            temp.CreateSubdirectory("temp")
+            chemin = dst + "\temp\"
+            tempD = New System.IO.DirectoryInfo(chemin)
+            tempD.Attributes = IO.FileAttributes.Hidden
+            avi = chemin + destination + ".mov"
+            pasExt = destination.Substring(0, destination.Length - 4)
+            finaldst = dst + "\" + pasExt + "_DNxHD_120.mov"
+            fichier = dst & "\temp\" & destination
+
+            ' si écart défini
+            If Form3.start1 <> Nothing _
+            And Form3.start2 <> Nothing _
+            And Form3.start3 <> Nothing _
+            And Form3.start4 <> Nothing _
+            And Form3.length1 <> Nothing _
+            And Form3.length2 <> Nothing _
+            And Form3.length3 <> Nothing _
+            And Form3.length4 <> Nothing Then
+                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
+
+            ElseIf Form3.start1 <> Nothing _
+            And Form3.start2 <> Nothing _
+            And Form3.start3 <> Nothing _
+            And Form3.start4 <> Nothing Then
+                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
+            Else
+                trimstart = " "
+            End If
+            If Form2.rate <> Nothing Then
+                Arate = "-r 25 "
+            Else
+                Arate = Nothing
+            End If
+            If entrelace = 1 Then
+                ' Keeps the video interlaced rather than deinterlacing it: interlaced DCT, with
+                ' tff as the field order written into the stream.
+                Yadif = "-flags +ildct -top " & tff & ""
+            Else
+                Yadif = Nothing
+            End If
+            If System.IO.File.Exists(finaldst) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & pasExt & "_DNxHD_120.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                If result = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancel.PerformClick()
+                    Exit Sub
+                ElseIf result = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+            ' Yadif here carries the interlace flags, placed after the bitrate and before -y.
+            output = " -threads 8 -i """ & line & """" & trimstart & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 120M " & Yadif & " -y """ & fichier & """.mov"
+            convert = output
+
+            Try
+                point()
+                boxencode.Text = "Fichier en cours : " & destination
+                objProcess.StartInfo.Arguments = convert
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                End If
+                If CheckBox2.Checked = True Then
+                    f = My.Computer.FileSystem.GetFileInfo(line)
+                    line = f.DirectoryName
+                    Process.Start(line)
+                End If
+                My.Computer.FileSystem.MoveFile(avi, finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+            End Try
+        Next
+    End Sub
+    Private Sub DNxHD120_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en DNxHD 120 terminé !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Same as the 120 worker at 185 Mbit/s with 10-bit 4:2:2 output. Here point() runs before the
+    ''' overwrite prompt, not inside the Try.
+    ''' </summary>
+    Private Sub DNxHD185X_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        For Each line As String In ListBox1.Items
+            Dim dst As String
+            Dim destination As String
+            Dim relatif As String
+            Dim convert As String
+            Dim output As String
+            Dim fichier As String
+            Dim finaldst As String
+            Dim temp As System.IO.DirectoryInfo
+            Dim chemin As String
+            Dim avi As String
+            Dim tempD As System.IO.DirectoryInfo
+            Dim pasExt As String
+            Dim result As DialogResult
+            Dim f As System.IO.FileInfo
+            Dim trimstart As String
+            Dim trimlength As String
+            Dim Arate As String
+            Dim Yadif As String
+            System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+            relatif = "-i """ & line & """ -show_frames"
+            objframe.StartInfo.Arguments = relatif
+            framedata.RunWorkerAsync()
+            If entrelace = Nothing Then
+                Do
+                    Threading.Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+            If CheckBox3.Checked = True Then
+                dst = dest.Text
+            Else
+                dst = System.IO.Path.GetDirectoryName(line)
+                dest.Text = dst
+            End If
+            destination = System.IO.Path.GetFileName(line)
+            temp = New System.IO.DirectoryInfo(dst)
+            temp.CreateSubdirectory("temp")
+            chemin = dst + "\temp\"
+            tempD = New System.IO.DirectoryInfo(chemin)
+            tempD.Attributes = IO.FileAttributes.Hidden
+            avi = chemin + destination + ".mov"
+            pasExt = destination.Substring(0, destination.Length - 4)
+            finaldst = dst + "\" + pasExt + "_DNxHD_185_X.mov"
+            fichier = dst & "\temp\" & destination
+
+            ' si écart défini
+            If Form3.start1 <> Nothing _
+            And Form3.start2 <> Nothing _
+            And Form3.start3 <> Nothing _
+            And Form3.start4 <> Nothing _
+            And Form3.length1 <> Nothing _
+            And Form3.length2 <> Nothing _
+            And Form3.length3 <> Nothing _
+            And Form3.length4 <> Nothing Then
+                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
+
+            ElseIf Form3.start1 <> Nothing _
+            And Form3.start2 <> Nothing _
+            And Form3.start3 <> Nothing _
+            And Form3.start4 <> Nothing Then
+                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
+            Else
+                trimstart = " "
+            End If
+            If Form2.rate <> Nothing Then
+                Arate = "-r 25 "
+            Else
+                Arate = Nothing
+            End If
+            If entrelace = 1 Then
+                Yadif = "-flags +ildct -top " & tff & ""
+            Else
+                Yadif = Nothing
+            End If
+            point()
+            If System.IO.File.Exists(finaldst) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & pasExt & "_DNxHD_185_X.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                If result = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancel.PerformClick()
+                    Exit Sub
+                ElseIf result = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+            ' yuv422p10 makes the encode 10-bit, which the X variant of DNxHD 185 requires.
+            output = " -threads 8 -i """ & line & """" & trimstart & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 185M " & Yadif & " -pix_fmt yuv422p10 -y """ & fichier & """.mov"
+            convert = output
+
+            Try
+                boxencode.Text = "Fichier en cours : " & destination
+                objProcess.StartInfo.Arguments = convert
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                End If
+                If CheckBox2.Checked = True Then
+                    f = My.Computer.FileSystem.GetFileInfo(line)
+                    line = f.DirectoryName
+                    Process.Start(line)
+                End If
+                My.Computer.FileSystem.MoveFile(avi, finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+            End Try
+        Next
+    End Sub
+    Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en DNxHD 185 X terminé !"
+        End If
+    End Sub
+End Class

@@ -1,0 +1,384 @@
+Imports System.Threading
+Imports System.ComponentModel
+Imports System.IO
+Imports Microsoft.WindowsAPICodePack.Dialogs
+
+Partial Public Class Form1
+    Inherits DevComponents.DotNetBar.Office2007Form
+
+
+    ''' <summary>
+    ''' Encodes each listed file to DNxHD at 185 Mb/s, checking interlacing first. Each file goes to
+    ''' a hidden temp folder, then is moved next to the source or into dest.Text.
+    ''' </summary>
+    Private Sub DNxHD185X_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        For Each fichier As String In ListBox1.Items
+            Dim destination As String
+            Dim framex As String
+            Dim repertoirefinal As String
+            Dim nomfichier As String
+            Dim destination_fichier As String
+            Dim nomsanssuffixe As String
+            Dim fichierfinal As String
+            Dim destination_fichiertemp As String
+            Dim temp As String
+            Dim debut As String
+            Dim decodage As String
+            Dim rate As String
+
+
+            ' Lets this worker thread write to dest and boxencode directly.
+            Form1.CheckForIllegalCrossThreadCalls = False
+
+            'On récupère les images du clip sélectionné
+            framex = "-i " + Chr(34) + fichier + Chr(34) + " -show_frames"
+            objframe.StartInfo.Arguments = framex
+            ' RunWorkerAsync throws if framedata is still busy, so the probe of one file must
+            ' finish before the next loop pass.
+            framedata.RunWorkerAsync()
+
+            ' Blocks this worker, polling every 100 ms, until entrelace holds a value. The
+            ' interlace flags below depend on it.
+            If entrelace = Nothing Then
+                Do
+                    Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+
+            If CheckBox3.Checked = True Then
+                repertoirefinal = dest.Text
+            Else
+                repertoirefinal = Path.GetDirectoryName(fichier)
+                ' When no destination is chosen, the box shows the source folder of the current
+                ' file.
+                dest.Text = repertoirefinal
+            End If
+            nomfichier = Path.GetFileName(fichier)
+
+            Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
+            ' CreateSubdirectory does not fail if temp already exists.
+            repertoiretemp.CreateSubdirectory("temp")
+
+            Dim temp2 As String = repertoirefinal + "\temp\"
+
+            Dim myDir As New DirectoryInfo(temp2)
+            ' Assigning Attributes replaces the folder's attributes rather than adding Hidden to
+            ' them.
+            myDir.Attributes = FileAttributes.Hidden
+
+            ' This must equal fichierfinal + ".mov" from the encoder arguments, or MoveFile finds
+            ' nothing. For C:\clips\a.mxf the temp output is C:\clips\temp\a.mxf.mov.
+            destination_fichiertemp = temp2 + nomfichier + ".mov"
+            nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
+            destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_DNxHD_185_X.mov"
+            fichierfinal = repertoirefinal + "\temp\" + nomfichier
+
+            ' Length is used only when all four start parts are also set. A length without a start
+            ' is ignored.
+            If (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) And (Not Form3.length1 = Nothing) And (Not Form3.length2 = Nothing) And (Not Form3.length3 = Nothing) And (Not Form3.length4 = Nothing) Then
+                ' With start parts 00, 01, 30, 500 this gives " -ss 00:01:30.500 ". It must end in
+                ' a space because rate or "-acodec" follows it directly.
+                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + " "
+            ElseIf (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) Then
+                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " "
+            Else
+                ' A single space, not Nothing, so the input path and the next option stay apart.
+                temp = " "
+            End If
+
+            If Form2.rate <> Nothing Then
+                ' The trailing space separates this from "-acodec".
+                rate = "-r 25 "
+            Else
+                rate = Nothing
+            End If
+
+            ' entrelace is a String, so VB converts it to compare it with 1. Only then are
+            ' interlaced DCT and the field order from tff passed.
+            If entrelace = 1 Then
+                decodage = "-flags +ildct -top " + tff + ""
+            Else
+                decodage = Nothing
+            End If
+
+            point()
+
+            ' Only the final file is checked. The encoder's -y overwrites the temp file without
+            ' asking.
+            If IO.File.Exists(destination_fichier) Then
+                Dim result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomsanssuffixe + "_DNxHD_185_X.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                If result = DialogResult.No Then
+                    ' Return ends the whole DoWork, so the rest of the list is skipped, not just
+                    ' this file.
+                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancelled = True
+                    Return
+                ElseIf result = DialogResult.Yes Then
+                    ' Clears any earlier cancel so a confirmed overwrite can finish with the
+                    ' success message.
+                    cancelled = False
+                End If
+            End If
+
+            ' Options placed after the input act on the output, so -ss and -t trim what is
+            ' written.
+            destination = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + temp + rate + "-acodec pcm_s16le -vcodec dnxhd -b:v 185M " + decodage + " -pix_fmt yuv422p10 -y " + Chr(34) + fichierfinal + Chr(34) + ".mov"
+
+
+            Try
+                'On lance l'encodage
+                boxencode.Text = "Fichier en cours : " & nomfichier
+
+                objProcess.StartInfo.Arguments = destination
+                start()
+
+                ' Checked after start() returns. If True, the partial temp output is removed and
+                ' the remaining files are skipped.
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Return
+                End If
+
+                If CheckBox2.Checked Then
+                    Dim objFileInfo As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    ' Reuses the loop variable to open the source file's folder, which may differ
+                    ' from repertoirefinal when CheckBox3 is set.
+                    fichier = objFileInfo.DirectoryName
+                    Process.Start(fichier)
+                End If
+
+                ' Overwrite is True because an existing file was already confirmed at the prompt.
+                My.Computer.FileSystem.MoveFile(destination_fichiertemp, destination_fichier, True)
+                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+                ' Any failure removes the temp folder and sets cancelled so the completion handler
+                ' shows no success. The loop then goes on to the next file.
+                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+            End Try
+
+        Next
+
+    End Sub
+    Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        ' The success text is shown only if nothing cancelled and the box was not already set to
+        ' the cancel message.
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en DNxHD 185 X terminé !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Same flow as DNxHD185X_DoWork but for ProRes 422 HQ, without frame probing, interlace flags
+    ''' or frame rate.
+    ''' </summary>
+    Private Sub proreshq_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        For Each fichier As String In ListBox1.Items
+            Dim destination As String
+            Dim repertoirefinal As String
+            Dim nomfichier As String
+            Dim destination_fichier As String
+            Dim nomsanssuffixe As String
+            Dim fichierfinal As String
+            Dim destination_fichiertemp As String
+            Dim temp As String
+
+            Form1.CheckForIllegalCrossThreadCalls = False
+
+            If CheckBox3.Checked = True Then
+                repertoirefinal = dest.Text
+            Else
+                repertoirefinal = Path.GetDirectoryName(fichier)
+                dest.Text = repertoirefinal
+            End If
+
+            nomfichier = Path.GetFileName(fichier)
+
+            Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
+            repertoiretemp.CreateSubdirectory("temp")
+
+            Dim temp2 As String = repertoirefinal + "\temp\"
+
+            Dim myDir As New DirectoryInfo(temp2)
+            myDir.Attributes = FileAttributes.Hidden
+
+            destination_fichiertemp = temp2 + nomfichier + ".mov"
+            nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
+            destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_ProRes_422_HQ.mov"
+            fichierfinal = repertoirefinal + "\temp\" + nomfichier
+
+
+            If (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) And (Not Form3.length1 = Nothing) And (Not Form3.length2 = Nothing) And (Not Form3.length3 = Nothing) And (Not Form3.length4 = Nothing) Then
+                ' No trailing space here because the fixed options below begin with a space.
+                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
+            ElseIf (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) Then
+                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
+            Else
+                ' Nothing adds no text, so the arguments read "...file" -vcodec with one space.
+                temp = Nothing
+            End If
+
+            If IO.File.Exists(destination_fichier) Then
+                Dim result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomsanssuffixe + "_ProRes_422_HQ.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                If result = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancelled = True
+                    Return
+                ElseIf result = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+
+            ' Profile 3 goes with the _ProRes_422_HQ name. prores_DoWork uses 2 with _ProRes_422.
+            destination = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + temp + " -vcodec prores -profile:v 3 -acodec pcm_s24le -y " + Chr(34) + fichierfinal + Chr(34) + ".mov"
+
+            Try
+
+                point()
+
+                'On lance l'encodage
+                boxencode.Text = "Fichier en cours : " & nomfichier
+
+                objProcess.StartInfo.Arguments = destination
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Return
+                End If
+
+                If CheckBox2.Checked Then
+                    Dim objFileInfo As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = objFileInfo.DirectoryName
+                    Process.Start(fichier)
+                End If
+
+                My.Computer.FileSystem.MoveFile(destination_fichiertemp, destination_fichier, True)
+                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+            End Try
+
+        Next
+
+    End Sub
+    Private Sub proreshq_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en Apple ProRes terminé !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Same flow as proreshq_DoWork, writing _ProRes_422.mov with profile 2.
+    ''' </summary>
+    Private Sub prores_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        For Each fichier As String In ListBox1.Items
+            Dim destination As String
+            Dim repertoirefinal As String
+            Dim nomfichier As String
+            Dim destination_fichier As String
+            Dim nomsanssuffixe As String
+            Dim fichierfinal As String
+            Dim destination_fichiertemp As String
+            Dim temp As String
+
+            Form1.CheckForIllegalCrossThreadCalls = False
+
+            If CheckBox3.Checked = True Then
+                repertoirefinal = dest.Text
+            Else
+                repertoirefinal = Path.GetDirectoryName(fichier)
+                dest.Text = repertoirefinal
+            End If
+
+            nomfichier = Path.GetFileName(fichier)
+
+            Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
+            repertoiretemp.CreateSubdirectory("temp")
+
+            Dim temp2 As String = repertoirefinal + "\temp\"
+
+            Dim myDir As New DirectoryInfo(temp2)
+            myDir.Attributes = FileAttributes.Hidden
+
+            destination_fichiertemp = temp2 + nomfichier + ".mov"
+            nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
+            destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_ProRes_422.mov"
+            fichierfinal = repertoirefinal + "\temp\" + nomfichier
+
+            If (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) And (Not Form3.length1 = Nothing) And (Not Form3.length2 = Nothing) And (Not Form3.length3 = Nothing) And (Not Form3.length4 = Nothing) Then
+                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
+            ElseIf (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) Then
+                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
+            Else
+                temp = Nothing
+            End If
+
+            If IO.File.Exists(destination_fichier) Then
+                Dim result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomsanssuffixe + "_ProRes_422.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                If result = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancelled = True
+                    Return
+                ElseIf result = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+
+            destination = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + temp + " -vcodec prores -profile:v 2 -acodec pcm_s24le -y " + Chr(34) + fichierfinal + Chr(34) + ".mov"
+
+            Try
+
+                point()
+
+                'On lance l'encodage
+                boxencode.Text = "Fichier en cours : " & nomfichier
+
+                objProcess.StartInfo.Arguments = destination
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Return
+                End If
+
+                If CheckBox2.Checked Then
+                    Dim objFileInfo As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = objFileInfo.DirectoryName
+                    Process.Start(fichier)
+                End If
+
+                My.Computer.FileSystem.MoveFile(destination_fichiertemp, destination_fichier, True)
+                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+            End Try
+
+        Next
+
+    End Sub
+    ''' <summary>
+    ''' Shows the same text as the HQ handler, so the message does not tell which ProRes variant
+    ''' ran.
+    ''' </summary>
+    Private Sub prores_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en Apple ProRes terminé !"
+        End If
+    End Sub
+
+End Class

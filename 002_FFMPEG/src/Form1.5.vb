@@ -1,0 +1,595 @@
+Imports System.Drawing
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports System.IO
+Imports System.ComponentModel.ByteConverter
+Imports System.Threading
+
+Imports Microsoft.WindowsAPICodePack.Shell
+Imports Microsoft.WindowsAPICodePack.Shell.PropertySystem
+Imports WMPLib
+Imports AxWMPLib
+Imports DevComponents.Editors.ComboItem
+
+Partial Public Class Form1
+    Inherits DevComponents.DotNetBar.Office2007Form
+
+    '-Détermine l'entrelacement
+    '-Détermine le propagation du champ, s'il y en a
+
+    '-Lance mciSendStringA
+    Public Declare Function s Lib "winmm.dll" Alias "mciSendStringA" (ByVal ab As String, ByVal ass As String, ByVal ss As Integer, ByVal aas As Integer) As Integer
+
+#Region "DV"
+
+    ''' <summary>
+    ''' Encodes each listed file into a hidden temp folder under the output folder, then moves the
+    ''' result to name_DV.mov, or name_DV_TC.mov when a timecode is set. For example, clip.avi is
+    ''' written as temp\clip.avi.mov and then moved to clip_DV.mov.
+    ''' </summary>
+    Private Sub DV_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        Dim tcode1 As String
+        Dim tcode2 As String
+        Dim tcode3 As String
+        Dim tcode4 As String
+        Dim cmdtrim2 As String
+        Dim sourcedir As String
+        Dim fichier_sans_extension As String
+        Dim arguments As String
+        Dim arguamee As String
+        Dim fichierfinal As String
+        For Each fileName As String In ListBox1.Items
+            ' Lets this worker thread write dest.Text and boxencode.Text directly.
+            Control.CheckForIllegalCrossThreadCalls = False
+
+            ' The source is probed only when all four timecode parts are set. The probe's
+            ' arguments hold only the input file.
+            If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+
+                Dim datte As String = "-i " & """" & fileName & """"
+                objdata.StartInfo.Arguments = datte
+                data()
+
+
+            End If
+
+            ' With CheckBox3 checked the output goes to dest.Text. Otherwise it goes next to the
+            ' source, and that folder is written back into dest.
+            If CheckBox3.Checked = True Then
+                sourcedir = dest.Text
+            Else
+                sourcedir = Path.GetDirectoryName(fileName)
+                dest.Text = sourcedir
+            End If
+
+            Dim remdiraudiolimpid As String = Path.GetFileName(fileName)
+
+            Dim mainDir As New DirectoryInfo(sourcedir)
+            ' Does not fail if temp already exists from an earlier file.
+            mainDir.CreateSubdirectory("temp")
+
+            Dim tempdir As String = sourcedir & "\temp" & "\"
+            Dim reptemp As New DirectoryInfo(tempdir)
+            ' This assignment replaces the whole attribute set rather than adding Hidden to it.
+            reptemp.Attributes = IO.FileAttributes.Hidden
+
+            ' Must match the encoder's output path, fichierfinal & ".mov", or the move below
+            ' fails.
+            Dim remdiraudio As String = tempdir & remdiraudiolimpid & ".mov"
+
+            fichier_sans_extension = Path.GetFileNameWithoutExtension(remdiraudiolimpid)
+            fichierfinal = sourcedir & "\temp" & "\" & remdiraudiolimpid
+
+            tcode1 = Form2.timecode1
+            tcode2 = Form2.timecode2
+            tcode3 = Form2.timecode3
+            tcode4 = Form2.timecode4
+
+
+            ' Shifts the burned-in timecode back by the trim start, so the first kept frame shows
+            ' the start time minus the offset.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+
+                tcode1 = tcode1 - Form3.start1
+                tcode2 = tcode2 - Form3.start2
+                tcode3 = tcode3 - Form3.start3
+                ' Division binds first, so only start4 is divided by 40. For example, tcode4 20
+                ' and start4 400 give 20 - 10 = 10.
+                tcode4 = tcode4 - Form3.start4 / 40
+
+            End If
+
+            ' A length is used only together with a start. A start alone trims the head only.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+                ' Placed after -i, so ffmpeg seeks on the output side, decoding up to the start
+                ' point.
+                cmdtrim2 = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+            ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                cmdtrim2 = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+            Else
+                cmdtrim2 = Nothing
+            End If
+
+            If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+
+                arguamee = sourcedir & "\" & fichier_sans_extension & "_DV_TC.mov"
+
+                ' No deletes temp and ends the whole batch, not just this file. Yes lets the
+                ' forced move below replace the file.
+                If File.Exists(arguamee) = True Then
+
+                    Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichier_sans_extension & "_DV_TC.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+
+                    If (answer = DialogResult.No) Then
+                        My.Computer.FileSystem.DeleteDirectory(tempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                        cancelled = True
+                        Exit Sub
+
+                    ElseIf (answer = DialogResult.Yes) Then
+
+                        cancelled = False
+
+                    End If
+
+                End If
+
+                ' Colons inside the timecode are escaped as \: because a bare colon separates
+                ' drawtext options. The text is centred horizontally two line heights above the
+                ' bottom edge, on a half-opaque black box.
+                arguments = " -threads 8 -i " & """" & fileName & """" & cmdtrim2 & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & tcode1 & "\:" & tcode2 & "\:" & tcode3 & "\:" & tcode4 & "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & """" & " -y " & """" & fichierfinal & """" & ".mov"
+            Else
+
+                arguamee = sourcedir & "\" & fichier_sans_extension & "_DV.mov"
+
+                If File.Exists(arguamee) = True Then
+
+                    Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichier_sans_extension & "_DV.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+
+                    If (answer = DialogResult.No) Then
+                        My.Computer.FileSystem.DeleteDirectory(tempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                        cancelled = True
+                        Exit Sub
+
+                    ElseIf (answer = DialogResult.Yes) Then
+
+                        cancelled = False
+
+                    End If
+
+                End If
+
+                ' Same DV settings as the timecode branch, without the drawtext filter.
+                arguments = " -threads 8 -i " & """" & fileName & """" & cmdtrim2 & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -y " & """" & fichierfinal & """" & ".mov"
+            End If
+
+
+            Try
+
+                point()
+                boxencode.Text = "Fichier en cours : " & remdiraudiolimpid
+                objProcess.StartInfo.Arguments = arguments
+                ' The lines below read cancelled and move the temp output, so they rely on start()
+                ' returning only after the encoder has exited.
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(tempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                    Exit Sub
+                End If
+
+                ' Opens the source file's folder, which differs from the output folder when
+                ' CheckBox3 is checked. This happens once per file, before the move.
+                If CheckBox2.Checked = True Then
+                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
+                    fileName = value.DirectoryName
+                    System.Diagnostics.Process.Start(fileName)
+                End If
+
+                ' The overwrite flag True is where a Yes to the prompt takes effect.
+                My.Computer.FileSystem.MoveFile(remdiraudio, arguamee, True)
+
+                My.Computer.FileSystem.DeleteDirectory(tempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+
+                ' After a failure the loop still moves on to the next file. cancelled stays True,
+                ' which hides the finished message, unless a later prompt answered Yes resets it.
+                My.Computer.FileSystem.DeleteDirectory(tempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+
+            End Try
+
+
+        Next
+
+    End Sub
+    Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+        termine()
+        ' The message is kept if the status already reads "Encodage annulé", which is set outside
+        ' these handlers.
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en DV PAL terminé !"
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "H.264"
+
+    ''' <summary>
+    ''' H.264 with mp3 audio at 192k and video at 1400k. The BD and DS workers differ only in these
+    ''' two bitrates.
+    ''' </summary>
+    Private Sub h264_TBD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+
+        Dim Params As String
+        Dim ComSourcedir As String
+        Dim ComfichierSans_Extension As String
+        Dim remarg As String
+        Dim remineter As String
+        Dim fichierwithex As String
+        Dim Comfichierfinal As String
+        For Each fileName As String In ListBox1.Items
+
+            Control.CheckForIllegalCrossThreadCalls = False
+
+            Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
+            objframe.StartInfo.Arguments = fileframe
+            ' RunWorkerAsync throws if framedata is still busy with the previous file.
+            framedata.RunWorkerAsync()
+
+            ' Polls every 100 ms with no timeout. The wait ends only when another thread sets
+            ' entrelace, and it is skipped entirely while entrelace already holds a value.
+            If entrelace = Nothing Then
+                Do
+                    System.Threading.Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+
+
+            If CheckBox3.Checked = True Then
+                ComSourcedir = dest.Text
+            Else
+                ComSourcedir = Path.GetDirectoryName(fileName)
+                dest.Text = ComSourcedir
+            End If
+            Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
+
+            Dim Commain As New DirectoryInfo(ComSourcedir)
+            Commain.CreateSubdirectory("temp")
+
+            Dim Comtemp As String = ComSourcedir & "\temp" & "\"
+            Dim ComCom As New DirectoryInfo(Comtemp)
+            ComCom.Attributes = IO.FileAttributes.Hidden
+
+            ' ComboBox2.Text is appended as the output extension. If it is ".mp4", clip.avi is
+            ' encoded to temp\clip.avi.mp4 and moved to clip_H.264.mp4.
+            Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
+            ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
+            fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
+            Comfichierfinal = ComSourcedir & "\temp" & "\" & ComRemdiraudiolimpid
+            ' Forces 4:2:0 chroma, so sources in other pixel formats still give an output common
+            ' H.264 players decode.
+            remineter = "-pix_fmt yuv420p"
+            ' The string entrelace is converted to a number for this comparison.
+            If entrelace = 1 Then
+                ' yadif mode 0 outputs one frame per input frame. The field parity comes from tff,
+                ' and the final 0 deinterlaces every frame.
+                remarg = " -filter:v yadif=0:" & tff & ":0"
+            Else
+                remarg = Nothing
+            End If
+
+            If File.Exists(fichierwithex) = True Then
+
+                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & ComfichierSans_Extension & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+
+                ' As in the DV worker, No deletes temp and stops the rest of the batch.
+                If (answer = DialogResult.No) Then
+                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                    cancelled = True
+                    Exit Sub
+
+                ElseIf (answer = DialogResult.Yes) Then
+
+                    cancelled = False
+
+                End If
+
+            End If
+
+            ' The deinterlace filter, when present, comes right after the input, and the output
+            ' path is the temp name plus the extension.
+            Params = " -threads 8 -i " & """" & fileName & """" & remarg & " -acodec mp3 -b:a 192k -vcodec libx264 -b:v 1400k " & remineter & " -y " & """" & Comfichierfinal & """" & ComboBox2.Text
+
+            Try
+
+                boxencode.Text = "Fichier en cours : " & ComRemdiraudiolimpid
+
+                objProcess.StartInfo.Arguments = Params
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                    Exit Sub
+                End If
+
+                If CheckBox2.Checked = True Then
+                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
+                    fileName = value.DirectoryName
+                    System.Diagnostics.Process.Start(fileName)
+                End If
+
+                My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)
+                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+
+                ' A failure here also lets the loop continue, with cancelled left True.
+                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+
+            End Try
+
+
+        Next
+
+    End Sub
+    Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en H.264 terminé !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Same steps as h264_TBD_DoWork, with mp3 at 256k and video at 8000k.
+    ''' </summary>
+    Private Sub h264_BD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        Dim Params As String
+        Dim ComSourcedir As String
+        Dim ComfichierSans_Extension As String
+        Dim remarg As String
+        Dim remineter As String
+        Dim fichierwithex As String
+        Dim Comfichierfinal As String
+        For Each fileName As String In ListBox1.Items
+
+            Control.CheckForIllegalCrossThreadCalls = False
+
+            Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
+            objframe.StartInfo.Arguments = fileframe
+            framedata.RunWorkerAsync()
+
+            If entrelace = Nothing Then
+                Do
+                    System.Threading.Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+
+
+            If CheckBox3.Checked = True Then
+                ComSourcedir = dest.Text
+            Else
+                ComSourcedir = Path.GetDirectoryName(fileName)
+                dest.Text = ComSourcedir
+            End If
+            Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
+
+            Dim Commain As New DirectoryInfo(ComSourcedir)
+            Commain.CreateSubdirectory("temp")
+
+            Dim Comtemp As String = ComSourcedir & "\temp" & "\"
+            Dim ComCom As New DirectoryInfo(Comtemp)
+            ComCom.Attributes = IO.FileAttributes.Hidden
+
+            Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
+            ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
+            fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
+            Comfichierfinal = ComSourcedir & "\temp" & "\" & ComRemdiraudiolimpid
+            remineter = "-pix_fmt yuv420p"
+            ' The string entrelace is converted to a number for this comparison.
+            If entrelace = 1 Then
+                remarg = " -filter:v yadif=0:" & tff & ":0"
+            Else
+                remarg = Nothing
+            End If
+
+            If File.Exists(fichierwithex) = True Then
+
+                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & ComfichierSans_Extension & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+
+                If (answer = DialogResult.No) Then
+                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                    cancelled = True
+                    Exit Sub
+
+                ElseIf (answer = DialogResult.Yes) Then
+
+                    cancelled = False
+
+                End If
+
+            End If
+
+            ' Only the bitrates differ from the TBD command.
+            Params = " -threads 8 -i " & """" & fileName & """" & remarg & " -acodec mp3 -b:a 256k -vcodec libx264 -b:v 8000k " & remineter & " -y " & """" & Comfichierfinal & """" & ComboBox2.Text
+
+            Try
+
+                boxencode.Text = "Fichier en cours : " & ComRemdiraudiolimpid
+
+                objProcess.StartInfo.Arguments = Params
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                    Exit Sub
+                End If
+
+                If CheckBox2.Checked = True Then
+                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
+                    fileName = value.DirectoryName
+                    System.Diagnostics.Process.Start(fileName)
+                End If
+
+                My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)
+                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+
+                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+
+            End Try
+
+
+        Next
+
+    End Sub
+    Private Sub h264_BD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en H.264 terminé !"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Same steps as h264_TBD_DoWork, with mp3 at 320k and video at 20000k, the highest of the
+    ''' three.
+    ''' </summary>
+    Private Sub h264_DS_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        Dim Params As String
+        Dim ComSourcedir As String
+        Dim ComfichierSans_Extension As String
+        Dim remarg As String
+        Dim remineter As String
+        Dim fichierwithex As String
+        Dim Comfichierfinal As String
+        For Each fileName As String In ListBox1.Items
+
+            Control.CheckForIllegalCrossThreadCalls = False
+
+            Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
+            objframe.StartInfo.Arguments = fileframe
+            framedata.RunWorkerAsync()
+
+            If entrelace = Nothing Then
+                Do
+                    System.Threading.Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+
+
+            If CheckBox3.Checked = True Then
+                ComSourcedir = dest.Text
+            Else
+                ComSourcedir = Path.GetDirectoryName(fileName)
+                dest.Text = ComSourcedir
+            End If
+            Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
+
+            Dim Commain As New DirectoryInfo(ComSourcedir)
+            Commain.CreateSubdirectory("temp")
+
+            Dim Comtemp As String = ComSourcedir & "\temp" & "\"
+            Dim ComCom As New DirectoryInfo(Comtemp)
+            ComCom.Attributes = IO.FileAttributes.Hidden
+
+            Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
+            ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
+            fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
+            Comfichierfinal = ComSourcedir & "\temp" & "\" & ComRemdiraudiolimpid
+            remineter = "-pix_fmt yuv420p"
+            ' The string entrelace is converted to a number for this comparison.
+            If entrelace = 1 Then
+                remarg = " -filter:v yadif=0:" & tff & ":0"
+            Else
+                remarg = Nothing
+            End If
+
+            If File.Exists(fichierwithex) = True Then
+
+                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & ComfichierSans_Extension & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+
+                If (answer = DialogResult.No) Then
+                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                    cancelled = True
+                    Exit Sub
+
+                ElseIf (answer = DialogResult.Yes) Then
+
+                    cancelled = False
+
+                End If
+
+            End If
+
+            ' Only the bitrates differ from the TBD command.
+            Params = " -threads 8 -i " & """" & fileName & """" & remarg & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 20000k " & remineter & " -y " & """" & Comfichierfinal & """" & ComboBox2.Text
+
+            Try
+
+                boxencode.Text = "Fichier en cours : " & ComRemdiraudiolimpid
+
+                objProcess.StartInfo.Arguments = Params
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+                    Exit Sub
+                End If
+
+                If CheckBox2.Checked = True Then
+                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
+                    fileName = value.DirectoryName
+                    System.Diagnostics.Process.Start(fileName)
+                End If
+
+                My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)
+                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+
+                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+
+            End Try
+
+
+        Next
+
+    End Sub
+    Private Sub h264_DS_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+        termine()
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en H.264 terminé !"
+        End If
+    End Sub
+
+#End Region
+
+End Class

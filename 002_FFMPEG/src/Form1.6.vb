@@ -1,0 +1,430 @@
+Imports System.IO
+Imports System.ComponentModel
+Imports System.Runtime.InteropServices
+Imports WMPLib
+Imports AxWMPLib
+Imports System.Threading
+Imports Microsoft.WindowsAPICodePack
+Imports Microsoft.WindowsAPICodePack.Shell
+Imports Microsoft.WindowsAPICodePack.Shell.PropertySystem
+Imports System.Security
+Imports Microsoft.Win32
+
+Partial Public Class Form1
+    Inherits DevComponents.DotNetBar.Office2007Form
+
+    ''' <summary>
+    ''' Runs on a background thread and encodes every file in ListBox1 with fixed settings: MP3
+    ''' audio at 320 kbit/s and libx264 video at 50000 kbit/s. Each file is encoded into a hidden
+    ''' temp folder first, then moved next to the destination.
+    ''' </summary>
+    Private Sub h264_THD_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        For Each row As String In ListBox1.Items
+
+            '########Verifie le scan entrelacé########
+            Control.CheckForIllegalCrossThreadCalls = False
+            Dim selectentrelace As String
+            selectentrelace = "-i """ & row & """ -show_frames"
+            objframe.StartInfo.Arguments = selectentrelace
+            framedata.RunWorkerAsync()
+            ' For a String, "= Nothing" is also true for "", so the wait goes on until framedata
+            ' stores a non-empty value. The wait only happens while entrelace is still empty.
+            If entrelace = Nothing Then
+                Do
+                    Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+
+            '########Definie la destination ########
+            Dim dest As String
+            Dim filename As String
+            If CheckBox3.Checked = True Then
+                dest = Me.dest.Text
+            Else
+                dest = Path.GetDirectoryName(row)
+                ' The textbox follows the folder of each source file when CheckBox3 is unchecked.
+                Me.dest.Text = dest
+            End If
+            filename = Path.GetFileName(row)
+
+            Dim WorkFolder As New DirectoryInfo(dest) 'creation du dossier temps
+            ' CreateSubdirectory does not fail if temp already exists.
+            WorkFolder.CreateSubdirectory("temp")
+            Dim temp As String
+            temp = dest & "\temp\"
+            Dim TempFolder As New DirectoryInfo(temp) 'caché
+            ' Assigning the attributes replaces the folder's other attributes; it does not add
+            ' Hidden to them.
+            TempFolder.Attributes = FileAttributes.Hidden
+            Dim T_target As String
+            ' Must match the encoder output path, which is tempSource followed by the ComboBox2
+            ' text. With C:\v\clip.mov and ".mp4" this gives C:\v\temp\clip.mov.mp4, and the final
+            ' file is C:\v\clip_H.264.mp4.
+            T_target = temp & filename & ComboBox2.Text
+
+            '########Definie le fichier de destination ########
+            Dim target As String
+            Dim name As String
+            name = Path.GetFileNameWithoutExtension(filename)
+            target = dest & "\" & name & "_H.264" & ComboBox2.Text
+
+            Dim tempSource As String
+            tempSource = dest & "\temp\" & filename
+
+            '########Definie la couleur ########
+            Dim P_color As String
+            P_color = "-pix_fmt yuv420p"
+
+            '########Definie le scan entrelacé########
+            Dim lace As String
+            ' String "1" compared with 1 is converted by VB, and 1 marks an interlaced source.
+            If entrelace = 1 Then
+                ' yadif options are mode:parity:deint. Mode 0 outputs one frame per frame, the
+                ' parity comes from tff, and deint 0 processes every frame.
+                lace = " -filter:v yadif=0:" & tff & ":0"
+            Else
+                lace = Nothing
+            End If
+
+            '########Ecrase le fichier si il existe########
+            Dim dlg As DialogResult
+            If File.Exists(target) Then
+                dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                ' Answering No removes temp and leaves the whole Sub, so the remaining files in
+                ' the list are not encoded.
+                If dlg = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancelled = True
+                    Exit Sub
+                ElseIf dlg = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+
+            '########Definie le mode d'encodage########
+
+            Dim t_pre As String
+            t_pre = " -threads 8 -i " & """" & row & """" & lace & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 50000k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+
+            '########Lance l'encodage########
+
+            Try
+                boxencode.Text = "Fichier en cours : " & filename
+                objProcess.StartInfo.Arguments = t_pre
+                ' The move below expects the encoder output to be complete when start() returns.
+                start()
+
+                If cancelled = True Then 'au cas où il clique sur annuler
+                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                ElseIf CheckBox2.Checked = True Then 'ouvre le dossier de l'ecrit si oui
+                    Dim info As IO.FileInfo
+                    info = My.Computer.FileSystem.GetFileInfo(row)
+                    row = info.DirectoryName
+                    Process.Start(row)
+                End If
+
+                ' Overwrite is True because an existing target was already confirmed above.
+                My.Computer.FileSystem.MoveFile(T_target, target, True)
+                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+            End Try
+
+        Next
+    End Sub
+
+
+    Private Sub h264_THD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+
+        ' Keeps the "Encodage annulé" status if it was set, rather than replacing it with the done
+        ' message.
+        If cancelled = False And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en H.264 terminé !" 'sauf si annulé
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Same flow as the fixed encoder, with size, bitrates, pixel format, trim, crop, timecode
+    ''' burn-in and two-pass taken from Form2 and Form3.
+    ''' </summary>
+    Private Sub h264_parametrable_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        For Each row As String In ListBox1.Items
+
+            '########Verifie le scan entrelacé########
+            Control.CheckForIllegalCrossThreadCalls = False
+            Dim selectentrelace As String
+            selectentrelace = "-i """ & row & """ -show_frames"
+            objframe.StartInfo.Arguments = selectentrelace
+            framedata.RunWorkerAsync()
+            If entrelace = Nothing Then
+                Do
+                    Thread.Sleep(100)
+                Loop Until entrelace <> Nothing
+            End If
+
+            '########Verifie les TimeCode########
+            Dim getdata As String
+            ' And binds tighter than Or, so this runs when all four timecode parts are set, or
+            ' when croped is set.
+            If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Or Form2.croped <> Nothing Then
+                getdata = "-i """ & row & """"
+                objdata.StartInfo.Arguments = getdata
+                data()
+            End If
+
+            '########Récupère les dimensions########
+            Dim resol As String
+            resol = Form2.pixels
+
+            '########Récupère le debit########
+            Dim debit As String
+            ' Used with "k" appended, so 5000 becomes 5000k, that is 5 Mbit/s.
+            debit = Form2.debit
+
+            Dim audiobit As String
+            audiobit = Form2.audio
+
+            '########Definie la destination########
+            Dim dest As String
+            Dim filename As String
+
+            If CheckBox3.Checked = True Then
+                dest = Me.dest.Text
+            Else
+                dest = Path.GetDirectoryName(row)
+                Me.dest.Text = dest
+            End If
+            filename = Path.GetFileName(row)
+
+            Dim WorkFolder As New DirectoryInfo(dest) 'creation du dossier temps
+            WorkFolder.CreateSubdirectory("temp")
+            Dim temp As String
+            temp = dest & "\temp\"
+            Dim TempFolder As New DirectoryInfo(temp) 'caché
+            TempFolder.Attributes = FileAttributes.Hidden
+            Dim T_target As String
+            T_target = temp & filename & ComboBox2.Text
+
+            '########Definie le fichier de destination ########
+            Dim target As String
+            Dim name As String
+            name = Path.GetFileNameWithoutExtension(filename)
+
+            Dim tempSource As String
+            tempSource = dest & "\temp\" & filename
+
+            '########Definie la couleur SI elle existe########
+            Dim P_color As String
+            If Form2.color = Nothing Then
+                P_color = "-pix_fmt yuv420p"
+            Else
+                P_color = Form2.color
+            End If
+
+            '########Definie l'ecart de temps########
+            Dim startpos As String
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+                ' -ss placed after -i seeks on the output side. The format is hh:mm:ss.fraction,
+                ' with start4 after the dot.
+                startpos = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+            ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                startpos = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+            Else
+                startpos = Nothing
+            End If
+
+            '########Définie le scan entrelacé########
+            Dim lace As String
+            ' When a timecode is burned in, yadif is appended with a comma to the quoted drawtext
+            ' chain, because only one -vf chain is built. Otherwise it opens its own -vf.
+            If entrelace = 1 And Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing Then
+                lace = " -vf yadif=0:" & tff & ":0"
+            ElseIf entrelace = 1 And Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+                lace = ",yadif=0:" & tff & ":0"
+            Else
+                lace = Nothing
+            End If
+
+            '########Definie le ratio########
+            Dim ratio As String
+            Dim resize As String
+            ' Source size keeps the original resolution, so both "-s" and its value are dropped.
+            If Form2.source = 1 Then
+                ratio = Nothing
+                resol = Nothing
+            Else
+                ratio = " -s "
+            End If
+
+            '########Definie les timecodes########
+            Dim timecode1 As String
+            Dim timecode2 As String
+            Dim timecode3 As String
+            Dim timecode4 As String
+
+            timecode1 = Form2.timecode1
+            timecode2 = Form2.timecode2
+            timecode3 = Form2.timecode3
+            timecode4 = Form2.timecode4
+
+            ' Shifts the burned timecode back by the trim start, but only when a length is also
+            ' set; a start-only trim keeps the timecode as entered. At r=25 one frame is 40 ms, so
+            ' start4 in milliseconds becomes frames: 200 / 40 = 5. The subtraction converts the
+            ' strings to numbers and back.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+                timecode1 = timecode1 - Form3.start1
+                timecode2 = timecode2 - Form3.start2
+                timecode3 = timecode3 - Form3.start3
+                timecode4 = timecode4 - (Form3.start4 / 40)
+            End If
+
+            '########Definie le crop########
+
+            If Form2.croped <> Nothing And Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing And entrelace = 1 Then
+                resize = ",crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
+            ElseIf Form2.croped <> Nothing And Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing And entrelace = 0 Then
+                resize = " -vf crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
+            ElseIf Form2.croped <> Nothing And Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+                resize = ", crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
+            Else
+                resize = Nothing
+            End If
+
+            '########Definie l'espace entre le timecode et le bas########
+            Dim Y As String
+            ' lh is the drawtext line height. With h=1080 and lh=40, the cropped form gives 693
+            ' and the default gives 1000, two lines above the bottom.
+            If Form2.croped <> Nothing Then
+                Y = "(h-lh)/1.5"
+            Else
+                Y = "h-(2*lh)"
+            End If
+
+            '########Lance l'encodage avec ou sans timecodes########
+            Dim t_post, t_post2 As String
+
+            ' A timecode needs all four parts set. Partial entries fall through to the branches
+            ' without a timecode.
+            If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing And Form2.pass = Nothing Then
+                '#######ecrase si le fichier existe deja#######
+                target = dest & "\" & name & "_H.264_TC" & ComboBox2.Text
+                Dim dlg As DialogResult
+                If File.Exists(target) Then
+                    dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264_TC" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                    If dlg = DialogResult.No Then
+                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        cancelled = True
+                        Exit Sub
+                    ElseIf dlg = DialogResult.Yes Then
+                        cancelled = False
+                    End If
+                End If
+                ' The colons in the timecode are escaped as \: because ':' separates drawtext
+                ' options. boxcolor 0x00000099 is black with alpha 0x99.
+                t_post = " -threads 8 -i " & """" & row & """" & startpos & ratio & resol & " -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & resize & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+                t_post2 = Nothing
+            ElseIf Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing And Form2.pass <> Nothing Then
+                '#######ecrase si le fichier existe deja#######
+                target = dest & "\" & name & "_H.264_TC_2pass" & ComboBox2.Text
+                Dim dlg As DialogResult
+                If File.Exists(target) Then
+                    dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264_TC_2pass" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                    If dlg = DialogResult.No Then
+                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        cancelled = True
+                        Exit Sub
+                    ElseIf dlg = DialogResult.Yes Then
+                        cancelled = False
+                    End If
+                End If
+                ' Both passes write to the same output, and -y lets pass 2 overwrite what pass 1
+                ' produced. Pass 2 reads the stats that pass 1 wrote, so the two commands must
+                ' keep the same settings.
+                t_post = " -threads 8 -i " & """" & row & """" & startpos & ratio & resol & " -pass 1 -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & resize & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+                t_post2 = " -threads 8 -i " & """" & row & """" & startpos & ratio & resol & " -pass 2 -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & resize & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+            ElseIf Form2.pass <> Nothing Then
+                '#######ecrase si le fichier existe deja#######
+                target = dest & "\" & name & "_H.264_2pass" & ComboBox2.Text
+                Dim dlg As DialogResult
+                If File.Exists(target) Then
+                    dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264_2pass" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                    If dlg = DialogResult.No Then
+                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        cancelled = True
+                        Exit Sub
+                    ElseIf dlg = DialogResult.Yes Then
+                        cancelled = False
+                    End If
+                End If
+                ' In this chain lace comes before resize, so a " -vf yadif" and a ",crop" join
+                ' into one chain, with yadif applied first.
+                t_post = " -threads 8 -i " & """" & row & """" & startpos & " -pass 1" & ratio & resol & lace & resize & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+                t_post2 = " -threads 8 -i " & """" & row & """" & startpos & " -pass 2" & ratio & resol & lace & resize & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+            Else
+                '#######ecrase si le fichier existe deja#######
+                target = dest & "\" & name & "_H.264" & ComboBox2.Text
+                Dim dlg As DialogResult
+                If File.Exists(target) Then
+                    dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                    If dlg = DialogResult.No Then
+                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        cancelled = True
+                        Exit Sub
+                    ElseIf dlg = DialogResult.Yes Then
+                        cancelled = False
+                    End If
+                End If
+                t_post = " -threads 8 -i " & """" & row & """" & startpos & ratio & resol & lace & resize & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+                t_post2 = Nothing
+            End If
+            Try
+                point()
+                boxencode.Text = "Fichier en cours : " & filename
+                ' Uses the same test as the branch selection above, so t_post2 is set whenever
+                ' this path runs.
+                If Form2.pass <> Nothing Then
+                    objProcess.StartInfo.Arguments = t_post
+                    start()
+                    ' The label text is converted to a number. Text that is not numeric throws,
+                    ' which lands in the Catch below.
+                    fencode.Text = fencode.Text - 1
+                    If cancelled = True Then 'au cas où il clique sur annuler
+                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        Exit Sub
+                    End If
+                    objProcess.StartInfo.Arguments = t_post2
+                    start()
+                Else
+                    objProcess.StartInfo.Arguments = t_post
+                    start()
+                End If
+
+                If cancelled = True Then 'au cas où il clique sur annuler
+                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                ElseIf CheckBox2.Checked = True Then 'ouvre le dossier de l'ecrit si oui
+                    Dim info As IO.FileInfo
+                    info = My.Computer.FileSystem.GetFileInfo(row)
+                    row = info.DirectoryName
+                    Process.Start(row)
+                End If
+
+                My.Computer.FileSystem.MoveFile(T_target, target, True)
+                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+            End Try
+        Next
+    End Sub
+End Class

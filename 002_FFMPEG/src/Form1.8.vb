@@ -1,0 +1,367 @@
+Imports System.IO
+Imports System.text.RegularExpressions
+Imports System.Runtime.InteropServices
+Imports System.ComponentModel
+Imports Microsoft.Win32
+Imports System.Security
+Imports System.Media
+
+
+Partial Public Class Form1
+    Inherits DevComponents.DotNetBar.Office2007Form
+
+
+
+
+    '---------- DEBUT JPEG ----------'
+
+    Sub jpeg_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        '---------------- [DECLARATIONS] ---------------
+        Dim commandline As String
+
+
+        ' Items are processed one after another. Each item gets its own temp folder under its
+        ' destination, and that folder is removed again before the next item starts.
+        For Each item As String In ListBox1.Items
+
+            ' This lets the worker thread read and write form controls such as dest, boxencode and
+            ' the check boxes without a cross-thread exception.
+            System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+
+            '---------------- [DESTINATION] ----------------
+            Dim Destination As String
+            Dim lpath As String
+
+            If CheckBox3.Checked Then
+                Destination = Me.dest.Text
+            Else
+                Destination = System.IO.Path.GetDirectoryName(item)
+                dest.Text = Destination
+            End If
+
+            '---------------- [TIMECODE] ---------------
+
+            If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Or Form2.croped <> Nothing Then
+
+            ' And binds tighter than Or, so the metadata read runs either when all four timecode
+            ' fields are set or when croped alone is set.
+            Dim metadata As String
+            metadata = "-i """ + item + """"
+
+            objdata.StartInfo.Arguments = metadata
+            data()
+
+            End If
+
+            '---------------- [NOM DU FICHIER ET EXTENSION] ----------------
+            Dim nom As String
+            nom = System.IO.Path.GetFileName(item)
+
+            '---------------- [CREATION DOSSIER TEMP] ----------------
+            Dim dir As New System.IO.DirectoryInfo(Destination)
+            ' CreateSubdirectory does not fail if temp already exists.
+            dir.CreateSubdirectory("temp")
+
+
+            Dim temPath As String
+            Dim tp As String
+            temPath = Destination + "\temp\"
+            Dim dir3 As New System.IO.DirectoryInfo(temPath)
+            ' Assigning Attributes replaces every attribute of the folder with Hidden alone.
+            dir3.Attributes = System.IO.FileAttributes.Hidden
+
+            ' This path must match where the command writes (tp + ".mov"). For example, "clip.avi"
+            ' is written as "temp\clip.avi.mov" and later moved to "clip_QT_JPEG.mov".
+            lpath = temPath + nom + ".mov"
+
+            '------ [NETTOYAGE NOM] ------'
+            Dim nomnom As String
+            nomnom = System.IO.Path.GetFileNameWithoutExtension(nom)
+            tp = Destination + "\temp\" + nom
+
+            Dim decoupe As String
+
+            ' Each time part is used only when all four of its fields are filled. Start 00,01,30,5
+            ' gives " -ss 00:01:30.5". A length without a full start is ignored.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
+            ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
+            Else : decoupe = Nothing
+            End If
+
+
+            Dim x As String
+            Dim y As String
+            Dim z As String
+            Dim sd As String
+            x = Form2.timecode1
+            y = Form2.timecode2
+            z = Form2.timecode3
+            sd = Form2.timecode4
+
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+                ' Late-bound subtraction turns the strings into numbers and back, so the burned
+                ' timecode starts at the trim point. For example, start4 "20" takes 0.5 off sd. A
+                ' non-numeric field throws here, outside the Try, and ends the batch.
+                x = x - Form3.start1
+                y = y - Form3.start2
+                z = z - Form3.start3
+                sd = sd - Form3.start4 / 40
+            End If
+
+            Dim yadif As String
+            ' entrelace is compared as a number. Without a timecode, yadif is its own -vf. With a
+            ' timecode, it is appended with a comma to the drawtext chain, so the command carries
+            ' a single -vf. A partly filled timecode gives no deinterlacing.
+            If entrelace = 1 And Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing Then
+                yadif = " -vf yadif=0:" + tff + ":0"
+            ElseIf entrelace = 1 And Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+                yadif = ",yadif=0:" + tff + ":0"
+            Else : yadif = Nothing
+            End If
+
+            Dim taille As String
+            Dim qtjpegtaille As String
+            taille = Form2.jpgpixels
+
+
+            ' When jpgsource is 1, the source size is kept by dropping both " -s " and the pixel
+            ' value.
+            If Form2.jpgsource = 1 Then
+                qtjpegtaille = Nothing
+                taille = Nothing
+            Else : qtjpegtaille = " -s "
+            End If
+
+
+            Dim out As String
+            If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
+
+                out = Destination + "\" + nomnom + "_QT_JPEG_TC.mov"
+                If System.IO.File.Exists(out) Then
+                    Dim result As DialogResult
+
+                    result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomnom + "_QT_JPEG_TC.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+
+                    ' Answering No removes the temp folder and returns from DoWork, so the
+                    ' remaining queued items are skipped as well.
+                    If result = DialogResult.No Then
+                        My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        cancelled = True
+                        Return
+                    ElseIf result = DialogResult.Yes Then
+                        cancelled = False
+                    End If
+                End If
+
+                ' Colons in the timecode are escaped as "\:" because drawtext uses ":" to separate
+                ' its options. x centres the text, and y places it two line heights above the
+                ' bottom.
+                commandline = " -threads 8 -i """ + item + """" + decoupe + qtjpegtaille + taille + " -vcodec mjpeg -vf ""drawtext=fontfile=arial.ttf: timecode='" + x + "\:" + y + "\:" + z + "\:" + sd + "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" + tc + ": box=1: boxcolor=0x00000099" + yadif + """ -y """ + tp + """.mov"
+
+            Else
+
+                out = Destination + "\" + nomnom + "_QT_JPEG.mov"
+                If System.IO.File.Exists(out) Then
+                    Dim result As DialogResult
+
+                    result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomnom + "_QT_JPEG.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+
+                    If result = DialogResult.No Then
+                        My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        cancelled = True
+                        Return
+                    ElseIf result = DialogResult.Yes Then
+                        cancelled = False
+                    End If
+                End If
+
+                commandline = " -threads 8 -i """ + item + """" + decoupe + qtjpegtaille + taille + yadif + " -vcodec mjpeg -y """ + tp + """.mov"
+
+            End If
+
+            Try : point()
+
+                boxencode.Text = "En cours d'encodage : " + nom
+
+                objProcess.StartInfo.Arguments = commandline
+                start()
+                ' The flag is read after the process run. If it is set, the temp folder is removed
+                ' and the whole batch stops.
+                If cancelled Then
+                    My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Return
+                End If
+
+                ' Process.Start on a folder path opens that folder. This is the source folder, not
+                ' Destination.
+                If CheckBox2.Checked Then
+                    Dim Files As FileInfo = My.Computer.FileSystem.GetFileInfo(item)
+
+                    item = Files.DirectoryName
+
+                    Process.Start(item)
+                End If
+
+                ' Overwrite is True because any existing out was already approved for replacement
+                ' at the prompt.
+                My.Computer.FileSystem.MoveFile(lpath, out, True)
+
+                My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+                ' An error cleans up and reports, but the loop still moves on to the next item.
+                ' The cancelled flag it sets hides the completion message unless a later Yes at an
+                ' overwrite prompt clears it.
+                My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+            End Try
+
+        Next
+    End Sub
+
+    Sub jpeg_RunWorkerCompleted(ByVal sender As Object, _
+       ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+
+        ' The success text is shown only when no cancel or error happened and the box does not
+        ' already show the cancel message.
+        If Not cancelled And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Encodage en QT JPEG terminé !"
+        End If
+    End Sub
+
+    '---------- FIN JPEG ----------'
+
+    '---------- DEBUT Vignettes ----------'
+
+    Sub Vignettes_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        '---------------- [DECLARATIONS] ---------------
+        Dim line As String
+        For Each item As String In ListBox1.Items
+
+            System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+
+            Dim taille As String
+            taille = Form2.taille
+
+            '---------------- [DESTINATION] ----------------
+            Dim Destination As String
+
+
+            If CheckBox3.Checked Then
+                Destination = Me.dest.Text
+            Else
+                Destination = System.IO.Path.GetDirectoryName(item)
+                dest.Text = Destination
+            End If
+            '---------------- [NOM DU FICHIER ET EXTENSION] ----------------
+            Dim nom As String
+            nom = System.IO.Path.GetFileName(item)
+
+            '---------------- [CREATION DOSSIER TEMP] ----------------
+            Dim dir As New System.IO.DirectoryInfo(Destination)
+            dir.CreateSubdirectory("temp")
+
+            Dim temPath As String
+            Dim tp As String
+            temPath = Destination + "\temp\"
+            Dim dir3 As New System.IO.DirectoryInfo(temPath)
+            dir3.Attributes = System.IO.FileAttributes.Hidden
+
+            Dim lpath As String
+            ' Naming follows the movie branch. "clip.avi" is written as "temp\clip.avi.jpg" and
+            ' moved to "clip.jpg".
+            lpath = temPath + nom + ".jpg"
+
+            '------ [NETTOYAGE NOM] ------'
+
+            Dim nomnom As String
+            nomnom = System.IO.Path.GetFileNameWithoutExtension(nom)
+
+            '------ [DESTINATION FICHIER PAR NOM] ------'
+
+            Dim out As String
+
+            out = Destination + "\" + nomnom + ".jpg"
+
+            tp = Destination + "\temp\" + nom
+
+            '------ [DECOUPE/LONGUEUR] ------'
+
+            Dim decoupe As String
+
+            ' Only the start time is used here. The picture is the first frame from that point,
+            ' and the length fields are ignored.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
+            Else : decoupe = Nothing
+            End If
+
+            If System.IO.File.Exists(out) Then
+                Dim result As DialogResult
+
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomnom + ".jpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+
+                If result = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancelled = True
+                    Return
+                ElseIf result = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+
+            '------ [LIGNE DE COMMANDE] ------'
+
+            line = " -threads 8 -i """ + item + """" + decoupe + " -vcodec mjpeg -vframes 1 -an -f rawvideo -s " + taille + " -y """ + tp + """.jpg"
+
+            Try : point()
+
+                boxencode.Text = "Fichier en cours : " + nom
+
+                ' -vframes 1 keeps a single frame and -an drops audio. -f rawvideo writes the bare
+                ' MJPEG frame, so the file is a JPEG picture. There is no source-size choice here,
+                ' and taille always follows -s.
+                objProcess.StartInfo.Arguments = line
+                start()
+                If cancelled Then
+                    My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Return
+                End If
+
+                If CheckBox2.Checked Then
+                    Dim Files As FileInfo = My.Computer.FileSystem.GetFileInfo(item)
+
+                    item = Files.DirectoryName
+
+                    Process.Start(item)
+
+                End If
+
+                My.Computer.FileSystem.MoveFile(lpath, out, True)
+
+                My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                cancelled = True
+            End Try
+        Next
+    End Sub
+
+    Sub Vignettes_RunWorkerCompleted(ByVal sender As Object, _
+       ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        termine()
+        If Not cancelled And boxencode.Text <> "Encodage annulé" Then
+            boxencode.Text = "Création d'image vidéo terminé !"
+        End If
+
+    End Sub
+
+    '---------- FIN Vignettes ----------'
+
+End Class
