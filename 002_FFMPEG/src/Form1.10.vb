@@ -8,7 +8,7 @@ Imports System.Security.AccessControl
 Partial Public Class Form1
     Inherits DevComponents.DotNetBar.Office2007Form
 
-    Private Sub rip_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub rip_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles rip.DoWork
         ' Lets this worker thread write to form controls directly instead of marshalling each
         ' update to the UI thread.
         Control.CheckForIllegalCrossThreadCalls = False
@@ -86,11 +86,11 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub rip_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub rip_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles rip.RunWorkerCompleted
         termine()
         If (cancelled = False) And boxencode.Text <> "Encodage annulé" Then boxencode.Text = "Récupération du DVD terminé !"
     End Sub
-    Private Sub ripcd_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub ripcd_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles ripcd.DoWork
         Control.CheckForIllegalCrossThreadCalls = False
         boxencode.Text = "Vérification du disque"
         device()
@@ -130,11 +130,11 @@ Partial Public Class Form1
             Exit Sub
         End Try
     End Sub
-    Private Sub ripcd_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub ripcd_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles ripcd.RunWorkerCompleted
         termine()
         If (cancelled = False) And boxencode.Text <> "Encodage annulé" Then boxencode.Text = "Récupération du CD terminé !"
     End Sub
-    Private Sub youtube_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub youtube_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles youtube.DoWork
         Control.CheckForIllegalCrossThreadCalls = False
         Form6.ShowDialog()
         If Form6.buttonweb = 1 Then
@@ -225,11 +225,11 @@ Partial Public Class Form1
             Exit Sub
         End If
     End Sub
-    Private Sub youtube_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub youtube_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles youtube.RunWorkerCompleted
         termine()
         If (cancelled = False) And boxencode.Text <> "Encodage annulé" Then boxencode.Text = "Téléchargement terminé !"
     End Sub
-    Private Sub settings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub settings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles settings.Click
         ' Re-ticks the options whose values were kept from an earlier session of the panel.
         If Form2.rate <> Nothing Then Form2.fps.Checked = True
         If Form2.inout <> Nothing Then Form2.inandout.Checked = True
@@ -301,13 +301,13 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub ListBox1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub ListBox1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles ListBox1.DragEnter
         If (e.Data.GetDataPresent(DataFormats.FileDrop) = True) Then
             e.Effect = DragDropEffects.All
         Else : e.Effect = DragDropEffects.None
         End If
     End Sub
-    Private Sub ListBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub ListBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles ListBox1.DragDrop
         Dim MyFiles() As String
         Dim typefile As String
         Dim i As Int32
@@ -333,12 +333,12 @@ Partial Public Class Form1
         ' filter for the next drop.
         comboxbox2()
     End Sub
-    Private Sub dest_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub dest_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dest.DragEnter
         If (e.Data.GetDataPresent(DataFormats.FileDrop) = True) Then
             e.Effect = DragDropEffects.All
         End If
     End Sub
-    Private Sub dest_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub dest_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dest.DragDrop
         Dim s As String() = DirectCast(e.Data.GetData("FileDrop", True), String())
         ' Only the last dropped path stays in dest.
         For Each ss As String In s

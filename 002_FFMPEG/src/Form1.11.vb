@@ -121,7 +121,7 @@ Partial Public Class Form1
     End Function
 
     'DETECTION P OU I (ENTRELACEMENT)
-    Private Sub framedata_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub framedata_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles framedata.DoWork
         ' This is a shared setting, so after the first run cross-thread checks stay off for
         ' every control in the process.
         System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
@@ -226,7 +226,7 @@ Partial Public Class Form1
     End Function
 
     'PROGRESS BAR ENCODAGE
-    Private Sub progress_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
+    Private Sub progress_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles progress.ProgressChanged
         ' Static keeps the total from the "Duration:" line across events and hides the shared
         ' duree. Until that line arrives it is 0, so the "time=" division gives Infinity,
         ' Convert.ToInt32 throws and the Catch drops the line.

@@ -78,7 +78,7 @@ Partial Public Class Form1
     ''' Toggles between the raw ffmpeg output and the progress bar, so only one of them is visible
     ''' at a time.
     ''' </summary>
-    Private Sub ffmpegshow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ffmpegshow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ffmpegshow.Click
         If ffmpegshow.Checked = False Then
             ffmpeg.Visible = True
             ffmpegshow.Checked = True
@@ -90,7 +90,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
 
         ' The taskbar bar is only updated when the OS name contains "7". A value of 0 is never
         ' sent, so the taskbar keeps its last value when the bar is reset. Progress is reported

@@ -17,6 +17,17 @@ Partial Public Class Form1
         End If
     End Sub
 
+    Private Sub mediainfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mediainfo.Click
+        videoinfo()
+    End Sub
+
+    'Ouverture : nom du logiciel et liste des filtres, "aucun" choisi
+    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Me.Text = nom
+        comboxbox2()
+        ComboBox2.Text = "aucun"
+    End Sub
+
 
     'Définition bouton "Parcourir" et ajout à la liste
     Private Sub parcourir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles parcourir.Click

@@ -6,7 +6,7 @@ Partial Public Class Form1
     Private b As Integer
 
 
-    Private Sub mp3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub mp3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mp3.DoWork
 
         For Each foo As String In ListBox1.items
 
@@ -129,7 +129,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub mp3_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub mp3_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles mp3.RunWorkerCompleted
 
         termine()
 
@@ -143,7 +143,7 @@ Partial Public Class Form1
 
     'encodage threadé AC3
 
-    Sub AC3_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Sub AC3_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles AC3.DoWork
 
         For Each foo As String In ListBox1.items
 
@@ -226,7 +226,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub AC3_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub AC3_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles AC3.RunWorkerCompleted
 
         termine()
 
@@ -238,7 +238,7 @@ Partial Public Class Form1
 
     'encodage DNxHD36
 
-    Private Sub DNxHD36_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub DNxHD36_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD36.DoWork
 
         For Each foo As String In ListBox1.items
 
@@ -381,7 +381,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub DNxHD36_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub DNxHD36_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD36.RunWorkerCompleted
 
         termine()
 
@@ -391,7 +391,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub DNxHD120_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub DNxHD120_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD120.DoWork
 
         For Each foo As String In ListBox1.items
 
@@ -523,7 +523,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub DNxHD120_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub DNxHD120_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD120.RunWorkerCompleted
 
         termine()
 

@@ -11,7 +11,7 @@ Partial Public Class Form1
     ''' Encodes each listed file to DNxHD at 185 Mb/s, checking interlacing first. Each file goes to
     ''' a hidden temp folder, then is moved next to the source or into dest.Text.
     ''' </summary>
-    Private Sub DNxHD185X_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub DNxHD185X_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD185X.DoWork
 
         For Each fichier As String In ListBox1.Items
             Dim destination As String
@@ -163,7 +163,7 @@ Partial Public Class Form1
         Next
 
     End Sub
-    Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD185X.RunWorkerCompleted
         termine()
         ' The success text is shown only if nothing cancelled and the box was not already set to
         ' the cancel message.
@@ -176,7 +176,7 @@ Partial Public Class Form1
     ''' Same flow as DNxHD185X_DoWork but for ProRes 422 HQ, without frame probing, interlace flags
     ''' or frame rate.
     ''' </summary>
-    Private Sub proreshq_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub proreshq_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles proreshq.DoWork
 
         For Each fichier As String In ListBox1.Items
             Dim destination As String
@@ -270,7 +270,7 @@ Partial Public Class Form1
         Next
 
     End Sub
-    Private Sub proreshq_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub proreshq_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles proreshq.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en Apple ProRes terminé !"
@@ -280,7 +280,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Same flow as proreshq_DoWork, writing _ProRes_422.mov with profile 2.
     ''' </summary>
-    Private Sub prores_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub prores_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles prores.DoWork
 
         For Each fichier As String In ListBox1.Items
             Dim destination As String
@@ -374,7 +374,7 @@ Partial Public Class Form1
     ''' Shows the same text as the HQ handler, so the message does not tell which ProRes variant
     ''' ran.
     ''' </summary>
-    Private Sub prores_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub prores_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles prores.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en Apple ProRes terminé !"

@@ -17,8 +17,6 @@ Partial Public Class Form1
     '-Détermine l'entrelacement
     '-Détermine le propagation du champ, s'il y en a
 
-    '-Lance mciSendStringA
-    Public Declare Function s Lib "winmm.dll" Alias "mciSendStringA" (ByVal ab As String, ByVal ass As String, ByVal ss As Integer, ByVal aas As Integer) As Integer
 
 #Region "DV"
 
@@ -27,7 +25,7 @@ Partial Public Class Form1
     ''' result to name_DV.mov, or name_DV_TC.mov when a timecode is set. For example, clip.avi is
     ''' written as temp\clip.avi.mov and then moved to clip_DV.mov.
     ''' </summary>
-    Private Sub DV_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub DV_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DV.DoWork
 
         Dim tcode1 As String
         Dim tcode2 As String
@@ -209,7 +207,7 @@ Partial Public Class Form1
         Next
 
     End Sub
-    Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DV.RunWorkerCompleted
 
         termine()
         ' The message is kept if the status already reads "Encodage annulé", which is set outside
@@ -228,7 +226,7 @@ Partial Public Class Form1
     ''' H.264 with mp3 audio at 192k and video at 1400k. The BD and DS workers differ only in these
     ''' two bitrates.
     ''' </summary>
-    Private Sub h264_TBD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_TBD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_TBD.DoWork
 
 
         Dim Params As String
@@ -347,7 +345,7 @@ Partial Public Class Form1
         Next
 
     End Sub
-    Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_TBD.RunWorkerCompleted
 
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
@@ -358,7 +356,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Same steps as h264_TBD_DoWork, with mp3 at 256k and video at 8000k.
     ''' </summary>
-    Private Sub h264_BD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_BD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_BD.DoWork
 
         Dim Params As String
         Dim ComSourcedir As String
@@ -464,7 +462,7 @@ Partial Public Class Form1
         Next
 
     End Sub
-    Private Sub h264_BD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_BD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_BD.RunWorkerCompleted
 
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
@@ -476,7 +474,7 @@ Partial Public Class Form1
     ''' Same steps as h264_TBD_DoWork, with mp3 at 320k and video at 20000k, the highest of the
     ''' three.
     ''' </summary>
-    Private Sub h264_DS_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_DS_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_DS.DoWork
 
         Dim Params As String
         Dim ComSourcedir As String
@@ -582,7 +580,7 @@ Partial Public Class Form1
         Next
 
     End Sub
-    Private Sub h264_DS_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_DS_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_DS.RunWorkerCompleted
 
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then

@@ -18,7 +18,7 @@ Partial Public Class Form1
     ''' audio at 320 kbit/s and libx264 video at 50000 kbit/s. Each file is encoded into a hidden
     ''' temp folder first, then moved next to the destination.
     ''' </summary>
-    Private Sub h264_THD_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_THD_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_THD.DoWork
 
         For Each row As String In ListBox1.Items
 
@@ -139,7 +139,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub h264_THD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_THD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_THD.RunWorkerCompleted
         termine()
 
         ' Keeps the "Encodage annulé" status if it was set, rather than replacing it with the done
@@ -154,7 +154,7 @@ Partial Public Class Form1
     ''' Same flow as the fixed encoder, with size, bitrates, pixel format, trim, crop, timecode
     ''' burn-in and two-pass taken from Form2 and Form3.
     ''' </summary>
-    Private Sub h264_parametrable_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_parametrable_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_parametrable.DoWork
 
         For Each row As String In ListBox1.Items
 

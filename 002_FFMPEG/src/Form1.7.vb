@@ -7,13 +7,13 @@ Imports System.ComponentModel
 Partial Public Class Form1
     Inherits DevComponents.DotNetBar.Office2007Form
 
-    Private Sub h264_parametrable_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_parametrable_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_parametrable.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"
         End If
     End Sub
-    Private Sub Timelapse_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub Timelapse_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Timelapse.DoWork
         ' This lets the worker thread set control text directly without the cross-thread
         ' exception.
         Control.CheckForIllegalCrossThreadCalls = False
@@ -221,7 +221,7 @@ Partial Public Class Form1
         ' 000001 again.
         b = 0
     End Sub
-    Private Sub Timelapse_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub Timelapse_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Timelapse.RunWorkerCompleted
         termine()
         ' The listed paths no longer exist after the move, so the list cannot be reused.
         ListBox1.Items.Clear()
@@ -232,7 +232,7 @@ Partial Public Class Form1
             Exit Sub
         End If
     End Sub
-    Private Sub Loudness_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub Loudness_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Loudness.DoWork
         Dim commande As String
         For Each Str1 As String In ListBox1.Items
             Control.CheckForIllegalCrossThreadCalls = False
@@ -330,7 +330,7 @@ Partial Public Class Form1
         Next
 
     End Sub
-    Private Sub Loudness_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub Loudness_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Loudness.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Analyse terminée !"

@@ -15,7 +15,7 @@ Partial Public Class Form1
 
     '---------- DEBUT JPEG ----------'
 
-    Sub jpeg_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Sub jpeg_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles jpeg.DoWork
         '---------------- [DECLARATIONS] ---------------
         Dim commandline As String
 
@@ -223,7 +223,7 @@ Partial Public Class Form1
     End Sub
 
     Sub jpeg_RunWorkerCompleted(ByVal sender As Object, _
-       ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+       ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles jpeg.RunWorkerCompleted
         termine()
 
         ' The success text is shown only when no cancel or error happened and the box does not
@@ -237,7 +237,7 @@ Partial Public Class Form1
 
     '---------- DEBUT Vignettes ----------'
 
-    Sub Vignettes_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Sub Vignettes_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Vignettes.DoWork
         '---------------- [DECLARATIONS] ---------------
         Dim line As String
         For Each item As String In ListBox1.Items
@@ -354,7 +354,7 @@ Partial Public Class Form1
     End Sub
 
     Sub Vignettes_RunWorkerCompleted(ByVal sender As Object, _
-       ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+       ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Vignettes.RunWorkerCompleted
         termine()
         If Not cancelled And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Création d'image vidéo terminé !"

@@ -1,0 +1,50 @@
+''' <summary>
+''' The in and out points, opened from Form2. Start and length are kept as text in the form that
+''' the ffmpeg commands take: hours, minutes and seconds on two digits, milliseconds on three.
+''' </summary>
+Public Class Form3
+
+    Public Shared start1 As String
+    Public Shared start2 As String
+    Public Shared start3 As String
+    Public Shared start4 As String
+    Public Shared length1 As String
+    Public Shared length2 As String
+    Public Shared length3 As String
+    Public Shared length4 As String
+    ''' <summary>Set when no length is given: the duration then comes from the file.</summary>
+    Public Shared manuelinout As String
+
+    Private Sub ok_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ok.Click
+        start1 = h1.Value.ToString("00")
+        start2 = m1.Value.ToString("00")
+        start3 = s1.Value.ToString("00")
+        start4 = ms1.Value.ToString("000")
+        If h2.Value + m2.Value + s2.Value + ms2.Value = 0 Then
+            length1 = Nothing
+            length2 = Nothing
+            length3 = Nothing
+            length4 = Nothing
+            manuelinout = "1"
+        Else
+            length1 = h2.Value.ToString("00")
+            length2 = m2.Value.ToString("00")
+            length3 = s2.Value.ToString("00")
+            length4 = ms2.Value.ToString("000")
+            manuelinout = Nothing
+        End If
+        DialogResult = DialogResult.OK
+    End Sub
+
+    Public Shared Sub clear()
+        start1 = Nothing
+        start2 = Nothing
+        start3 = Nothing
+        start4 = Nothing
+        length1 = Nothing
+        length2 = Nothing
+        length3 = Nothing
+        length4 = Nothing
+        manuelinout = Nothing
+    End Sub
+End Class

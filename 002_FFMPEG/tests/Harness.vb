@@ -1,0 +1,182 @@
+Imports System.Reflection
+Imports System.Runtime.ExceptionServices
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' What the tests of both parts share: the working folder that stubs/workdir.sh makes, a UI
+''' thread for each test with the program's own Form1 on it, media made by ffmpeg, and a watcher
+''' that answers the message boxes and dialogs the program shows, keeping their texts.
+''' </summary>
+Public Module Harness
+
+    Public ReadOnly Root As String
+    Public ReadOnly Work As String
+    ''' <summary>"caption|text" of each message box shown, in order.</summary>
+    Public ReadOnly Messages As New List(Of String)
+    ''' <summary>The answer to give to a message box whose text or caption holds the key; the
+    ''' others get their first button.</summary>
+    Public ReadOnly Answers As New Dictionary(Of String, DialogResult)
+    ''' <summary>What to do with another modal window, by its type name (Form6,
+    ''' FolderBrowserDialog...). It runs on the window's own thread.</summary>
+    Public ReadOnly Dialogs As New Dictionary(Of String, Action(Of Form))
+    ''' <summary>The tests, run one after the other on the one UI thread, as the program has one.</summary>
+    Private ReadOnly Jobs As New System.Collections.Concurrent.BlockingCollection(Of Action)
+
+    Sub New()
+        Dim here As String = Path.GetDirectoryName(New Uri(GetType(Harness).Assembly.CodeBase).LocalPath)
+        Dim dir As New DirectoryInfo(here)
+        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs"))
+            dir = dir.Parent
+        Loop
+        Root = dir.FullName
+        Dim part As String = here.Substring(Root.Length + 1, 3)
+        Work = Path.Combine(Path.GetTempPath(), "ffmpeg-tests-" & part)
+        If Directory.Exists(Work) Then Directory.Delete(Work, True)
+        Run("bash", """" & Root & "/stubs/workdir.sh"" " & part & " """ & Work & """")
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Work & "/registry")
+        Environment.CurrentDirectory = Work
+        Dim ui As New Thread(Sub()
+                                 SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+                                 For Each job As Action In Jobs.GetConsumingEnumerable()
+                                     job()
+                                 Next
+                             End Sub)
+        ui.IsBackground = True
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.Start()
+        Dim watcher As New Thread(AddressOf Watch)
+        watcher.IsBackground = True
+        watcher.Start()
+    End Sub
+
+    ''' <summary>Runs a program to its end and returns its standard output; fails on an error.</summary>
+    Public Function Run(ByVal program As String, ByVal arguments As String) As String
+        Dim info As New ProcessStartInfo(program, arguments)
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        Using p As Process = Process.Start(info)
+            Dim errors = p.StandardError.ReadToEndAsync()
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New Exception(program & " " & arguments & ": " & errors.Result)
+            Return output
+        End Using
+    End Function
+
+    ''' <summary>A new empty folder for one test's files.</summary>
+    Public Function NewFolder(ByVal name As String) As String
+        Dim dir As String = Path.Combine(Work, "data", name)
+        If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>A clip made by ffmpeg from its test sources: seconds long, 320x240 at 25 fps with
+    ''' a tone, in the format that the name's extension gives (extra: more output options).</summary>
+    Public Function MakeClip(ByVal folder As String, ByVal name As String, Optional ByVal seconds As Integer = 2, Optional ByVal extra As String = "") As String
+        Dim file As String = Path.Combine(folder, name)
+        Run("ffmpeg", "-loglevel error -y -f lavfi -i testsrc=duration=" & seconds & ":size=320x240:rate=25 -f lavfi -i sine=duration=" & seconds & " " & extra & " -shortest """ & file & """")
+        Return file
+    End Function
+
+    ''' <summary>Runs a test on the UI thread, on the Form1 that My.Forms makes there,
+    ''' with the settings of Form2 and Form3 back at their start values.</summary>
+    Public Sub OnForm(ByVal test As Action(Of Form1))
+        Dim failure As Exception = Nothing
+        SyncLock Messages
+            Messages.Clear()
+        End SyncLock
+        Answers.Clear()
+        Dialogs.Clear()
+        ResetShared(GetType(Form2))
+        ResetShared(GetType(Form3))
+        Dim done As New ManualResetEvent(False)
+        Jobs.Add(Sub()
+                     Dim f As Form1 = My.Forms.Form1
+                     Try
+                         f.Show()
+                         Application.DoEvents()
+                         test(f)
+                     Catch ex As Exception
+                         failure = ex
+                     Finally
+                         f.Dispose()
+                         My.Forms.Form1 = Nothing
+                         My.Forms.Form2 = Nothing
+                         My.Forms.Form3 = Nothing
+                         My.Forms.Form5 = Nothing
+                         done.Set()
+                     End Try
+                 End Sub)
+        done.WaitOne()
+        If failure IsNot Nothing Then ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    Private Sub ResetShared(ByVal form As Type)
+        For Each field As FieldInfo In form.GetFields(BindingFlags.Public Or BindingFlags.Static)
+            If Not field.IsInitOnly Then field.SetValue(Nothing, If(field.FieldType.IsValueType, Activator.CreateInstance(field.FieldType), Nothing))
+        Next
+    End Sub
+
+    ''' <summary>Lets the form's thread work until the condition holds; fails after the time out
+    ''' with what the window shows.</summary>
+    Public Sub WaitFor(ByVal f As Form1, ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 120)
+        Dim until As Date = Date.Now.AddSeconds(seconds)
+        Do Until condition()
+            If Date.Now > until Then Throw New TimeoutException("état : " & f.boxencode.Text & " | ffmpeg : " & f.ffmpeg.Text & " | messages : " & String.Join(" / ", Shown()))
+            Application.DoEvents()
+            Thread.Sleep(20)
+        Loop
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Clicks demarrer as a user does and waits until the job has ended.</summary>
+    Public Sub StartAndWait(ByVal f As Form1, Optional ByVal seconds As Integer = 120)
+        f.demarrer.PerformClick()
+        Application.DoEvents()
+        WaitFor(f, Function() f.demarrer.Enabled, seconds)
+    End Sub
+
+    Public Function Shown() As String()
+        SyncLock Messages
+            Return Messages.ToArray()
+        End SyncLock
+    End Function
+
+    Private Sub Watch()
+        Do
+            Thread.Sleep(100)
+            Try
+                Dim open(Application.OpenForms.Count - 1) As Form
+                CType(Application.OpenForms, ICollection).CopyTo(open, 0)
+                For Each window As Form In open
+                    If window Is Nothing OrElse Not window.Visible OrElse Not window.Modal Then Continue For
+                    Dim kind As String = window.GetType().Name
+                    If kind = "MessageBoxForm" Then
+                        Dim text As String = CStr(window.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(window))
+                        Dim buttons As MessageBoxButtons = CType(window.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(window), MessageBoxButtons)
+                        Dim answer As DialogResult = If(buttons = MessageBoxButtons.YesNo OrElse buttons = MessageBoxButtons.YesNoCancel, DialogResult.Yes, DialogResult.OK)
+                        For Each pair In Answers.ToArray()
+                            If text.Contains(pair.Key) OrElse window.Text.Contains(pair.Key) Then answer = pair.Value
+                        Next
+                        SyncLock Messages
+                            Messages.Add(window.Text & "|" & text)
+                        End SyncLock
+                        window.Invoke(Sub() window.DialogResult = answer)
+                    Else
+                        For Each pair In Dialogs.ToArray()
+                            If kind.Contains(pair.Key) Then
+                                Dialogs.Remove(pair.Key)
+                                window.Invoke(Sub() pair.Value.Invoke(window))
+                            End If
+                        Next
+                    End If
+                Next
+            Catch ex As Exception
+            End Try
+        Loop
+    End Sub
+End Module
