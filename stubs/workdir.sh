@@ -29,7 +29,7 @@ for t in dvdauthor/dvdauthor.exe cdburner/cdbxpcmd.exe HandBrake/HandBrake32.exe
 done
 ln -sfn /usr/share/fonts/truetype/dejavu/DejaVuSans.ttf arial.ttf
 mkdir -p dvdauthor
-cp "$root/${part}_FFMPEG/src/dvdauthor/dvd.xml" dvdauthor/dvd.xml
+cp "$root/${part}_FFMPEG/src/bin/Debug/net48/dvdauthor/dvd.xml" dvdauthor/ 2>/dev/null || true
 key=registry/LocalMachine/hardware/description/system/centralprocessor/0
 mkdir -p "$key"
 echo '<values><value name="Identifier" type="string">Intel64 Family 6 Model 85 Stepping 7</value></values>' > "$key/values.xml"

@@ -58,11 +58,13 @@ Partial Public Class Form1
             'DETECTION W * H
             If debutdata.Contains("Video:") Then
                 Dim dataCmd = debutdata
-                ' Fields are counted from "Video:", and the size must be in the third comma
-                ' field, e.g. " 1920x1080 [SAR 1:1 DAR 16:9]". splittedAR(0) is then the
-                ' height "1080 ".
+                ' Fields are counted from "Video:". The size field, e.g. " 1920x1080 [SAR 1:1
+                ' DAR 16:9]", is put in the third place, since a pixel format such as
+                ' "yuvj420p(pc, bt470bg/unknown/unknown)" holds commas too. splittedAR(0) is
+                ' then the height "1080 ".
                 dataCmd = dataCmd.Substring(dataCmd.IndexOf("Video:"))
                 Dim splitted() As String = dataCmd.Split(",")
+                splitted(2) = Array.Find(splitted, Function(field) System.Text.RegularExpressions.Regex.IsMatch(field, "^ \d+x\d+"))
 
                 Dim splittedAR() As String = splitted(2).Substring(splitted(2).IndexOf("x") + 1).Split("[")
 
@@ -545,6 +547,8 @@ Partial Public Class Form1
             Dim sortie As StreamReader = objdvd.StandardError
             Dim dvdinfo As String = sortie.ReadLine()
             ffmpeg.Text = dvdinfo
+            ' ReadLine gives Nothing at the end of the stream, before HasExited turns True.
+            If dvdinfo = Nothing Then Continue Do
             If dvdinfo.Contains("%") Then
                 Dim dvdinfo1() As String = dvdinfo.Split(",")
                 ' The second comma field, stripped of ")" and "%", must be a whole number for

@@ -89,8 +89,6 @@ Public Module Harness
         SyncLock Messages
             Messages.Clear()
         End SyncLock
-        Answers.Clear()
-        Dialogs.Clear()
         ResetShared(GetType(Form2))
         ResetShared(GetType(Form3))
         Dim done As New ManualResetEvent(False)
@@ -108,6 +106,8 @@ Public Module Harness
                          My.Forms.Form2 = Nothing
                          My.Forms.Form3 = Nothing
                          My.Forms.Form5 = Nothing
+                         Answers.Clear()
+                         Dialogs.Clear()
                          done.Set()
                      End Try
                  End Sub)
@@ -139,6 +139,29 @@ Public Module Harness
         Application.DoEvents()
         WaitFor(f, Function() f.demarrer.Enabled, seconds)
     End Sub
+
+    ''' <summary>The next file or folder dialog gets this path and OK.</summary>
+    Public Sub ChooseInDialog(ByVal chosen As String)
+        Dialogs("DialogForm") = Sub(window)
+                                    Dim owner As Object = window.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(window)
+                                    Dim controls As List(Of Control) = AllControls(window)
+                                    If TypeOf owner Is FileDialog Then
+                                        controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = chosen
+                                    Else
+                                        CType(owner, FolderBrowserDialog).SelectedPath = chosen
+                                    End If
+                                    controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open" OrElse b.Text = "OK").PerformClick()
+                                End Sub
+    End Sub
+
+    Private Function AllControls(ByVal parent As Control) As List(Of Control)
+        Dim found As New List(Of Control)
+        For Each child As Control In parent.Controls
+            found.Add(child)
+            found.AddRange(AllControls(child))
+        Next
+        Return found
+    End Function
 
     Public Function Shown() As String()
         SyncLock Messages

@@ -1,0 +1,124 @@
+''' <summary>Part 002's encoding modes, each started from the window on made media.</summary>
+Public Class Part002ModeTests
+
+    ''' <summary>Puts the files in the list, chooses the mode as a user does (which rebuilds the
+    ''' extension list), starts and waits.</summary>
+    Private Shared Sub Encode(ByVal f As Form1, ByVal mode As String, ByVal ParamArray files() As String)
+        f.ListBox1.Items.AddRange(files)
+        f.ComboBox1.Text = mode
+        StartAndWait(f)
+    End Sub
+
+    <Theory>
+    <InlineData("MP3", "clip.mp4", "", "clip.mp3", "Conversion en MP3 terminée !")>
+    <InlineData("AC3 vers PCM", "clip.mkv", "-c:a ac3", "clip.mp4", "Conversion en PCM terminée !")>
+    <InlineData("Apple ProRes 422", "clip.mp4", "", "clip_ProRes_422.mov", "Encodage en Apple ProRes terminé !")>
+    <InlineData("Apple ProRes 422 HQ", "clip.mp4", "", "clip_ProRes_422_HQ.mov", "Encodage en Apple ProRes terminé !")>
+    <InlineData("DV PAL", "clip.mp4", "", "clip_DV.mov", "Encodage en DV PAL terminé !")>
+    <InlineData("H.264 (très bas débit)", "clip.mov", "", "clip_H.264.mp4", "Encodage en H.264 terminé !")>
+    <InlineData("H.264 (bas débit)", "clip.mov", "", "clip_H.264.mp4", "Encodage en H.264 terminé !")>
+    <InlineData("H.264 (débit standard)", "clip.mov", "", "clip_H.264.mp4", "Encodage en H.264 terminé !")>
+    <InlineData("H.264 (très haut débit)", "clip.mov", "", "clip_H.264.mp4", "Encodage en H.264 terminé !")>
+    <InlineData("DNxHD 36", "clip.mov", "-s 1920x1080", "clip_DNxHD_36.mov", "Encodage en DNxHD 36 terminé !")>
+    <InlineData("DNxHD 120", "clip.mov", "-s 1920x1080", "clip_DNxHD_120.mov", "Encodage en DNxHD 120 terminé !")>
+    <InlineData("DNxHD 185 X", "clip.mov", "-s 1920x1080", "clip_DNxHD_185_X.mov", "Encodage en DNxHD 185 X terminé !")>
+    Public Sub Mode_writes_its_output_beside_the_source(ByVal mode As String, ByVal source As String, ByVal sourceOptions As String, ByVal output As String, ByVal status As String)
+        Dim dir As String = NewFolder(mode.Replace(" ", "").Replace("(", "").Replace(")", ""))
+        Dim clip As String = MakeClip(dir, source, 1, sourceOptions)
+        OnForm(Sub(f)
+                   Encode(f, mode, clip)
+                   Assert.Equal(status, f.boxencode.Text)
+                   Assert.Equal("1", f.fencode.Text)
+               End Sub)
+        Assert.True(File.Exists(Path.Combine(dir, output)), output & " manque")
+        Assert.False(Directory.Exists(Path.Combine(dir, "temp")))
+    End Sub
+
+    ''' <summary>Opens the settings panel as a user does and gives a value to a field
+    ''' through its button.</summary>
+    Friend Shared Sub SetValue(ByVal f As Form1, ByVal field As Control, ByVal value As String, ByVal button As Button)
+        If f.settings.Text = "Paramètres >>" Then f.settings.PerformClick()
+        field.Text = value
+        button.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub H264_parametrable_asks_for_a_resolution_then_encodes_with_the_settings()
+        Dim dir As String = NewFolder("h264param")
+        Dim clip As String = MakeClip(dir, "clip.mov")
+        OnForm(Sub(f)
+                   Encode(f, "H.264 (paramétrable)", clip)
+                   Assert.Contains("Problème de résolution|Vous devez choisir une résolution", Shown())
+                   Assert.Equal("<< Paramètres", f.settings.Text)
+                   SetValue(f, Form2.vpixels, "160x120", Form2.Button4)
+                   SetValue(f, Form2.vdebit, "300", Form2.Button3)
+                   SetValue(f, Form2.vaudio, "96", Form2.Button5)
+                   StartAndWait(f)
+                   Assert.Equal("Encodage en H.264 terminé !", f.boxencode.Text)
+               End Sub)
+        Assert.Contains("160x120", Run("ffprobe", "-v error -show_entries stream=width,height -of csv=s=x:p=0 """ & Path.Combine(dir, "clip_H.264.mp4") & """"))
+    End Sub
+
+    <Fact>
+    Public Sub Timelapse_turns_numbered_photos_into_a_video()
+        Dim dir As String = NewFolder("timelapse")
+        Run("ffmpeg", "-loglevel error -f lavfi -i testsrc=size=320x240:rate=25 -frames:v 10 """ & dir & "/photo%02d.jpg""")
+        OnForm(Sub(f)
+                   f.settings.PerformClick()
+                   Form2.autotime.Checked = True
+                   Form2.compress.Checked = True
+                   Encode(f, "Timelapse", Directory.GetFiles(dir))
+                   Assert.Equal("Timelapse terminé !", f.boxencode.Text)
+               End Sub)
+        Assert.True(File.Exists(Path.Combine(dir, "Timelapse.mp4")))
+        Assert.True(File.Exists(Path.Combine(dir, "photos", "000010.jpg")))
+    End Sub
+
+    <Fact>
+    Public Sub Loudness_shows_the_integrated_loudness_and_saves_the_analysis()
+        Dim dir As String = NewFolder("loudness")
+        Dim clip As String = MakeClip(dir, "clip.mp4")
+        Answers("Voulez-vous sauvegarder le résultat ?") = DialogResult.Yes
+        ChooseInDialog(Path.Combine(dir, "analyse"))
+        OnForm(Sub(f)
+                   Encode(f, "Loudness", clip)
+                   Assert.Equal("Analyse terminée !", f.boxencode.Text)
+               End Sub)
+        Assert.Contains(Shown(), Function(m) m.StartsWith("Analyse Loudness|Loudness : -") AndAlso m.EndsWith(" dBLUFS"))
+        Assert.True(File.Exists(Path.Combine(dir, "analyse.webm")))
+    End Sub
+
+    <Fact>
+    Public Sub QT_JPEG_and_video_image_take_their_size_from_the_panel()
+        Dim dir As String = NewFolder("jpeg")
+        Dim clip As String = MakeClip(dir, "clip.mp4")
+        OnForm(Sub(f)
+                   f.ListBox1.Items.Add(clip)
+                   f.ComboBox1.Text = "QT JPEG"
+                   SetValue(f, Form2.jpixels, "160x120", Form2.bjpeg)
+                   StartAndWait(f)
+                   Assert.Equal("Encodage en QT JPEG terminé !", f.boxencode.Text)
+                   f.ComboBox1.Text = "Image vidéo"
+                   WaitFor(f, Function() Form2.vignettes.Enabled)
+                   SetValue(f, Form2.vsize, "160x120", Form2.Button2)
+                   StartAndWait(f)
+                   Assert.Equal("Création d'image vidéo terminé !", f.boxencode.Text)
+               End Sub)
+        Assert.True(File.Exists(Path.Combine(dir, "clip_QT_JPEG.mov")))
+        Assert.True(File.Exists(Path.Combine(dir, "clip.jpg")))
+    End Sub
+
+    <Fact>
+    Public Sub DVD_not_burnt_is_authored_into_the_chosen_folder()
+        Dim dir As String = NewFolder("dvd")
+        Dim clip As String = MakeClip(dir, "clip.mp4")
+        Answers("Voulez-vous graver sur DVD ?") = DialogResult.No
+        ChooseInDialog(Path.Combine(dir, "mondvd"))
+        OnForm(Sub(f)
+                   Encode(f, "DVD", clip)
+                   Assert.Equal("Création DVD terminé !", f.boxencode.Text)
+               End Sub)
+        Assert.True(File.Exists(Path.Combine(dir, "mondvd", "VIDEO_TS", "VIDEO_TS.IFO")))
+        Assert.False(Directory.Exists(Path.Combine(dir, "temp")))
+    End Sub
+End Class
