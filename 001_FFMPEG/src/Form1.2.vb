@@ -5,7 +5,7 @@ Partial Public Class Form1
   Friend WithEvents prores As System.ComponentModel.BackgroundWorker
   Friend WithEvents mp3 As System.ComponentModel.BackgroundWorker
 
-  Private objdata As System.Diagnostics.Process
+  Private objdata As New System.Diagnostics.Process
   ''' <summary>
   ''' tc is shared and is used only as the drawtext font size in the DV path.
   ''' </summary>
@@ -18,7 +18,7 @@ Partial Public Class Form1
   ''' This encodes each listed file in turn to ProRes 422 HQ inside a hidden temp folder under the
   ''' output folder. It then moves the result next to the other outputs and deletes the folder.
   ''' </summary>
-  Private Sub proreshq_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+  Private Sub proreshq_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles proreshq.DoWork
 
     Dim data As String
 
@@ -149,7 +149,7 @@ Partial Public Class Form1
     Next
   End Sub
 
-  Private Sub proreshq_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+  Private Sub proreshq_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles proreshq.RunWorkerCompleted
 
     termine()
 
@@ -164,7 +164,7 @@ Partial Public Class Form1
 
 #Region "encodage en prores"
 
-  Private Sub prores_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+  Private Sub prores_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles prores.DoWork
 
     Dim data As String
 
@@ -266,7 +266,7 @@ Partial Public Class Form1
     Next
   End Sub
 
-  Private Sub prores_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+  Private Sub prores_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles prores.RunWorkerCompleted
 
     termine()
 
@@ -279,7 +279,7 @@ Partial Public Class Form1
 
 #Region "encodage en dv"
 
-  Private Sub DV_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+  Private Sub DV_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DV.DoWork
     Dim data As String
     Dim dvdata As String
     Dim encapointdsquot As String
@@ -428,7 +428,7 @@ Partial Public Class Form1
 
   End Sub
 
-  Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+  Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DV.RunWorkerCompleted
 
     termine()
 
@@ -441,7 +441,7 @@ Partial Public Class Form1
 
 #Region "encodage en h.264"
 
-  Private Sub h264_TBD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+  Private Sub h264_TBD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_TBD.DoWork
 
     Dim data As String
     Dim framedata As String
@@ -565,7 +565,7 @@ Partial Public Class Form1
 
   End Sub
 
-  Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+  Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_TBD.RunWorkerCompleted
 
     termine()
 

@@ -11,7 +11,7 @@ Partial Public Class Form1
     ''' Encodes every listed file at the BD preset (8000k video, 256k audio). h264_DS_DoWork and
     ''' h264_THD_DoWork repeat these steps and differ only in the bitrates passed to FFmpeg.
     ''' </summary>
-    Private Sub h264_BD_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_BD_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles h264_BD.DoWork
         For Each item As String In ListBox1.Items
 
             Dim fileframe As String
@@ -151,7 +151,7 @@ Partial Public Class Form1
     ''' Leaves the status alone when it already reads "Encodage annulé"; otherwise reports
     ''' completion.
     ''' </summary>
-    Private Sub h264_BD_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_BD_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_BD.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"
@@ -161,7 +161,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' DS preset: 20000k video, 320k audio. Steps are as in h264_BD_DoWork.
     ''' </summary>
-    Private Sub h264_DS_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_DS_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles h264_DS.DoWork
         For Each item As String In ListBox1.Items
 
             Dim fileframe As String
@@ -264,7 +264,7 @@ Partial Public Class Form1
         Next
     End Sub
 
-    Private Sub h264_DS_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_DS_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_DS.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"
@@ -274,7 +274,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' THD preset: 50000k video, 320k audio. Steps are as in h264_BD_DoWork.
     ''' </summary>
-    Private Sub h264_THD_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_THD_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles h264_THD.DoWork
         For Each item As String In ListBox1.Items
 
             Dim fileframe As String
@@ -377,7 +377,7 @@ Partial Public Class Form1
         Next
     End Sub
 
-    Private Sub h264_THD_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_THD_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_THD.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"

@@ -20,7 +20,7 @@ Partial Public Class Form1
     ''' For each queued file, this probes the file, builds the encoder arguments, encodes into a
     ''' hidden temp folder, then moves the result next to the chosen destination.
     ''' </summary>
-    Private Sub h264_parametrable_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub h264_parametrable_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_parametrable.DoWork
 
         For Each item As String In ListBox1.Items
             ' This lets the worker thread touch ListBox1, dest, boxencode and fencode without a
@@ -308,7 +308,7 @@ Partial Public Class Form1
         Next
     End Sub
 
-    Private Sub h264_parametrable_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub h264_parametrable_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_parametrable.RunWorkerCompleted
         termine()
         ' This parses as (boxencode.Text = "Encodage annulé") = False. The done message is shown
         ' only if neither the flag nor the label shows a cancel.

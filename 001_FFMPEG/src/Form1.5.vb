@@ -9,7 +9,7 @@ Partial Public Class Form1
 
     Private c As Integer
 
-    Private Sub Timelapse_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub Timelapse_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Timelapse.DoWork
         ' The worker reads and writes form controls directly. This switches off the cross-thread
         ' check that would otherwise throw in the debugger.
         Control.CheckForIllegalCrossThreadCalls = False
@@ -213,7 +213,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub Timelapse_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub Timelapse_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Timelapse.RunWorkerCompleted
         termine()
         ' The completion message is shown only when the run was neither cancelled nor already
         ' marked as cancelled in the status box.
@@ -224,7 +224,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Loudness_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub Loudness_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Loudness.DoWork
 
         ' This c is the file path and hides the Integer counter of the class.
         Dim c As String
@@ -322,14 +322,14 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub Loudness_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub Loudness_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Loudness.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Analyse terminée !"
         End If
     End Sub
 
-    Private Sub jpeg_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub jpeg_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles jpeg.DoWork
 
         Dim c As String
         For Each c In ListBox1.Items 'On parcours la liste de n à "n-1" (n étant le nombre de lignes de la liste) 

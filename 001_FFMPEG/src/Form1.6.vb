@@ -15,7 +15,7 @@ Partial Public Class Form1
 
     '==================== VIGNETTE ==========================
 
-    Private Sub jpeg_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub jpeg_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles jpeg.RunWorkerCompleted
         termine()
         ' The completion message is skipped when the batch was cancelled or the box already says
         ' it was.
@@ -28,7 +28,7 @@ Partial Public Class Form1
     ''' Runs one encoder call per listed file, producing a single JPEG frame at the Form2.taille
     ''' size.
     ''' </summary>
-    Private Sub Vignettes_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub Vignettes_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Vignettes.DoWork
         Dim fichier As String
 
         'Instruction de l'encodage
@@ -118,7 +118,7 @@ Partial Public Class Form1
             End Try
         Next
     End Sub
-    Private Sub Vignettes_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub Vignettes_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Vignettes.RunWorkerCompleted
         termine()
         ' The completion message is skipped when the batch was cancelled or the box already says
         ' it was.
@@ -130,7 +130,7 @@ Partial Public Class Form1
     '====================================== DVD =====================================
 
 
-    Private Sub dvd_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub dvd_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles dvd.DoWork
         Dim fichier As String
 
         'Instruction de l'encodage
@@ -221,7 +221,7 @@ Partial Public Class Form1
         Next
     End Sub
 
-    Private Sub dvd_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub dvd_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles dvd.RunWorkerCompleted
         termine()
         ' The completion message is skipped when the batch was cancelled or the box already says
         ' it was.
@@ -232,7 +232,7 @@ Partial Public Class Form1
 
     '===================================== BOUTON SETTINGS ==================================
 
-    Private Sub settings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub settings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles settings.Click
         If Form2.rate <> Nothing Then
             Form2.fps.Checked = True
         End If
@@ -371,7 +371,7 @@ Partial Public Class Form1
             Form2.jpixels.Enabled = False
         End If
     End Sub
-    Private Sub ListBox1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub ListBox1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles ListBox1.DragEnter
         If (e.Data.GetDataPresent(DataFormats.FileDrop)) Then
             e.Effect = DragDropEffects.All
         Else
@@ -379,7 +379,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub ListBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub ListBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles ListBox1.DragDrop
         Dim data As String() = e.Data.GetData("FileDrop", False)
         Dim i As Integer
         For i = 0 To data.Length - 1
@@ -399,13 +399,13 @@ Partial Public Class Form1
         Next
     End Sub
 
-    Private Sub dest_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub dest_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dest.DragEnter
         If (e.Data.GetDataPresent(DataFormats.FileDrop)) Then
             e.Effect = DragDropEffects.All
         End If
     End Sub
 
-    Private Sub dest_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub dest_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dest.DragDrop
 
         Dim data As String() = e.Data.GetData("FileDrop", True)
         Dim item As String
@@ -417,7 +417,114 @@ Partial Public Class Form1
             CheckBox2.Checked = False
         Next
     End Sub
-    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.EventArgs)
+    '==================== BOUTONS ==========================
+
+    Private Sub parcourir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles parcourir.Click
+        Dim dlg As New OpenFileDialog
+        dlg.RestoreDirectory = True
+        dlg.Multiselect = True
+        dlg.Title = "Importer les éléments"
+        If dlg.ShowDialog() = DialogResult.OK Then
+            ListBox1.Items.AddRange(dlg.FileNames)
+        End If
+    End Sub
+
+    Private Sub vider_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles vider.Click
+        Me.Text = nom
+        boxencode.ForeColor = Color.DarkGray
+        boxencode.Text = "Aucun fichier en cours d'encodage"
+        slash.Visible = False
+        fencode.Visible = False
+        ListBox1.Items.Clear()
+        Label2.Text = 0
+        ffmpeg.Text = Nothing
+        ProgressBar1.Value = 0
+    End Sub
+
+    ''' <summary>
+    ''' Checks the settings the chosen mode needs (the panel opens when one is missing), then starts
+    ''' that mode's worker and locks the controls.
+    ''' </summary>
+    Private Sub demarrer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles demarrer.Click
+        cancelled = False
+        entrelace = Nothing
+        tff = Nothing
+        If ComboBox1.Text = Nothing Then
+            MessageBox.Show("Choisir un encodeur", "Problème d'encodage", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Exit Sub
+        ElseIf ListBox1.Items.Count = 0 Then
+            MessageBox.Show("Aucun Fichier", "Liste vide", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Exit Sub
+        End If
+        ProgressBar1.Value = 0
+        Me.Text = nom
+        boxencode.ForeColor = Color.DarkGray
+        boxencode.Text = "Aucun fichier en cours d'encodage"
+
+        Dim manque As String = Nothing
+        If ComboBox1.Text = "H.264 (paramétrable)" Then
+            If Form2.pixels = Nothing Then
+                manque = "une résolution"
+            ElseIf Form2.debit = Nothing Then
+                manque = "un débit vidéo"
+            ElseIf Form2.audio = Nothing Then
+                manque = "un débit audio"
+            End If
+        ElseIf ComboBox1.Text = "Timelapse" Then
+            If Form2.framerate = Nothing And Form2.auto = Nothing Then
+                manque = "le nombre d'images par seconde"
+            ElseIf Form2.pixels = Nothing And Form2.compression = 1 And Form2.auto = Nothing Then
+                manque = "une résolution dans les paramètres H.264"
+            ElseIf Form2.debit = Nothing And Form2.compression = 1 And Form2.auto = Nothing Then
+                manque = "un débit vidéo dans les paramètres H.264"
+            End If
+        ElseIf ComboBox1.Text = "QT JPEG" And Form2.jpgpixels = Nothing Or ComboBox1.Text = "Image vidéo" And Form2.taille = Nothing Then
+            manque = "une résolution"
+        End If
+        If manque <> Nothing Then
+            If settings.Text = "Paramètres >>" Then
+                settings.PerformClick() 'ouvrir les paramètres
+            End If
+            MessageBox.Show("Vous devez choisir " & manque, "Paramètres", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Exit Sub
+        End If
+
+        Dim travaux As New Dictionary(Of String, System.ComponentModel.BackgroundWorker) From {
+            {"MP3", mp3}, {"AC3 vers PCM", AC3}, {"DNxHD 36", DNxHD36}, {"DNxHD 120", DNxHD120}, {"DNxHD 185 X", DNxHD185X},
+            {"Apple ProRes 422", prores}, {"Apple ProRes 422 HQ", proreshq}, {"DV PAL", DV},
+            {"H.264 (très bas débit)", h264_TBD}, {"H.264 (bas débit)", h264_BD}, {"H.264 (débit standard)", h264_DS},
+            {"H.264 (très haut débit)", h264_THD}, {"H.264 (paramétrable)", h264_parametrable}, {"Timelapse", Timelapse},
+            {"Loudness", Loudness}, {"QT JPEG", jpeg}, {"Image vidéo", Vignettes}, {"DVD", dvd}}
+        travaux(ComboBox1.Text).RunWorkerAsync()
+        comboxbox()
+    End Sub
+
+    ''' <summary>
+    ''' After a confirmation, stops the running ffmpeg and marks the run cancelled; the worker then
+    ''' removes its temp folder and termine() shows "Encodage annulé".
+    ''' </summary>
+    Private Sub cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cancel.Click
+        If MessageBox.Show("Êtes-vous sûr ?", "Arrêt de l'encodage", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then
+            Exit Sub
+        End If
+        cancelled = True
+        cancel.Enabled = False
+        Dim occupe As Boolean = False
+        For Each travail As System.ComponentModel.BackgroundWorker In New System.ComponentModel.BackgroundWorker() {mp3, AC3, DNxHD36, DNxHD120, DNxHD185X, prores, proreshq, DV, h264_TBD, h264_BD, h264_DS, h264_THD, h264_parametrable, Timelapse, Loudness, jpeg, Vignettes, dvd}
+            occupe = occupe Or travail.IsBusy
+            travail.CancelAsync()
+        Next
+        If occupe Then
+            Try
+                objProcess.Kill()
+            Catch
+            End Try
+        Else
+            termine()
+        End If
+    End Sub
+
+    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.FormClosed
         ' Closing goes through the cancel button, so it takes the same path as a user cancel.
         cancel.PerformClick()
     End Sub

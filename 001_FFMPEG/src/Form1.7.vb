@@ -16,17 +16,21 @@ Partial Public Class Form1
     Friend WithEvents tempsrestant As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents mediainfo As System.Windows.Forms.ToolStripMenuItem
 
-    Dim objinfo As Process
-    Dim objinfo2 As Process
+    Dim objinfo As New Process
+    Dim objinfo2 As New Process
 
 
-    Dim nom As String
+    Dim nom As String = My.Application.Info.Title
 
     ''' <summary>
     ''' Shared and filled by data(): duree is the duration in seconds, tc the integer part of the
     ''' height times 0.075.
     ''' </summary>
     Public Shared duree As String
+
+    Private Sub mediainfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mediainfo.Click
+        videoinfo()
+    End Sub
 
     ''' <summary>
     ''' For each selected file, runs MediaInfo twice, as plain text and as HTML, and adds one tab
@@ -225,7 +229,7 @@ Partial Public Class Form1
         Return 0
     End Function
 
-    Private Sub framedata_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub framedata_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles framedata.DoWork
         ' Lets this worker set ffmpeg.Text from its own thread without the cross-thread check
         ' throwing.
         Control.CheckForIllegalCrossThreadCalls = False
@@ -327,7 +331,7 @@ Partial Public Class Form1
         Return 0
     End Function
 
-    Private Sub progress_ProgressChanged(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
+    Private Sub progress_ProgressChanged(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles progress.ProgressChanged
         Try
             Dim resduree As String
             Dim resduree2 As String
@@ -485,7 +489,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Toggles between the raw output box and the progress bar, so only one is visible at a time.
     ''' </summary>
-    Private Sub ffmpegshow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ffmpegshow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ffmpegshow.Click
         If ffmpegshow.Checked = False Then
             ffmpeg.Visible = True
             ffmpegshow.Checked = True
@@ -501,7 +505,7 @@ Partial Public Class Form1
     ''' Re-applies the Form2 options on every tick from ComboBox1's text; a text matching no branch
     ''' leaves them as they were.
     ''' </summary>
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Label2.Text = ListBox1.Items.Count
 
         If fencode.Text = 1000 Or fencode.Text > 1000 Then

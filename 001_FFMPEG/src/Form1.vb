@@ -4,8 +4,8 @@ Partial Public Class Form1
     ''' Read after each encode; True ends the batch and discards the temp output.
     ''' </summary>
     Dim cancelled As Boolean
-    Private objProcess As System.Diagnostics.Process
-    Private objframe As System.Diagnostics.Process
+    Private objProcess As New System.Diagnostics.Process
+    Private objframe As New System.Diagnostics.Process
     ''' <summary>
     ''' Nothing until the interlacing state of the current file is known; the value 1 selects
     ''' interlaced handling.
@@ -25,7 +25,76 @@ Partial Public Class Form1
     Friend WithEvents boxencode As System.Windows.Forms.TextBox
     Friend WithEvents framedata As System.ComponentModel.BackgroundWorker
 
-    Private Sub mp3_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    ''' <summary>
+    ''' Converts each listed file to an MP3 at 320 kbit/s beside it (or in dest), cut at the in and
+    ''' out points of Form3 when they are set.
+    ''' </summary>
+    Private Sub mp3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mp3.DoWork
+        For Each line As String In ListBox1.Items
+            Dim dst As String
+            Dim chemin As String
+            Dim decoupe As String
+            Dim result As DialogResult
+            System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+            If CheckBox3.Checked = True Then
+                dst = dest.Text
+            Else
+                dst = System.IO.Path.GetDirectoryName(line)
+                dest.Text = dst
+            End If
+            Dim destination As String = System.IO.Path.GetFileName(line)
+            Dim temp As New System.IO.DirectoryInfo(dst)
+            temp.CreateSubdirectory("temp")
+            chemin = dst + "\temp\"
+            Dim tempD As New System.IO.DirectoryInfo(chemin)
+            tempD.Attributes = IO.FileAttributes.Hidden
+            Dim nx As String = System.IO.Path.GetFileNameWithoutExtension(destination)
+            Dim finaldst As String = dst + "\" + nx + ".mp3"
+
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4
+            ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4
+            Else
+                decoupe = Nothing
+            End If
+
+            If System.IO.File.Exists(finaldst) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nx & ".mp3 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                If result = DialogResult.No Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    cancel.PerformClick()
+                    Exit Sub
+                ElseIf result = DialogResult.Yes Then
+                    cancelled = False
+                End If
+            End If
+
+            Try
+                point()
+                boxencode.Text = "En cours d'encodage : " + destination
+                objProcess.StartInfo.Arguments = " -threads 8 -i """ & line & """" & decoupe & " -vn -acodec mp3 -b:a 320k -y """ & chemin & destination & """.mp3"
+                start()
+
+                If cancelled = True Then
+                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    Exit Sub
+                End If
+                If CheckBox2.Checked = True Then
+                    Process.Start(System.IO.Path.GetDirectoryName(line))
+                End If
+
+                My.Computer.FileSystem.MoveFile(chemin + destination + ".mp3", finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            Catch
+                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
+            End Try
+        Next
+    End Sub
+
+    Private Sub mp3_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles mp3.RunWorkerCompleted
         termine()
         ' The status is updated only when the run was not cancelled and the text is not already
         ' the cancellation message, so a cancel notice is never overwritten.
@@ -38,7 +107,7 @@ Partial Public Class Form1
     ''' Converts each listed file to MP4 with AAC audio. Unlike the DNxHD workers it does no frame
     ''' probe, trimming, rate forcing or interlace handling.
     ''' </summary>
-    Sub AC3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Sub AC3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles AC3.DoWork
         For Each line As String In ListBox1.Items
             Dim dst As String
             Dim destination As String
@@ -118,7 +187,7 @@ Partial Public Class Form1
 
         Next
     End Sub
-    Private Sub AC3_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub AC3_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles AC3.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Conversion en PCM terminée !"
@@ -129,7 +198,7 @@ Partial Public Class Form1
     ''' Probes the file with -show_frames before building the command, because whether and how to
     ''' handle interlacing depends on entrelace and tff, which this method only reads.
     ''' </summary>
-    Private Sub DNxHD36_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub DNxHD36_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD36.DoWork
         For Each line As String In ListBox1.Items
             Dim dst As String
             Dim destination As String
@@ -275,7 +344,7 @@ Partial Public Class Form1
             End Try
         Next
     End Sub
-    Private Sub DNxHD36_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub DNxHD36_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD36.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en DNxHD 36 terminé !"
@@ -286,7 +355,7 @@ Partial Public Class Form1
     ''' Same steps as DNxHD36_DoWork at 120 Mbit/s, except interlaced sources are kept interlaced
     ''' instead of being deinterlaced.
     ''' </summary>
-    Private Sub DNxHD120_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub DNxHD120_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD120.DoWork
         For Each line As String In ListBox1.Items
             Dim dst As String
             Dim destination As String
@@ -401,7 +470,7 @@ Partial Public Class Form1
             End Try
         Next
     End Sub
-    Private Sub DNxHD120_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub DNxHD120_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD120.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en DNxHD 120 terminé !"
@@ -412,7 +481,7 @@ Partial Public Class Form1
     ''' Same as the 120 worker at 185 Mbit/s with 10-bit 4:2:2 output. Here point() runs before the
     ''' overwrite prompt, not inside the Try.
     ''' </summary>
-    Private Sub DNxHD185X_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub DNxHD185X_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD185X.DoWork
         For Each line As String In ListBox1.Items
             Dim dst As String
             Dim destination As String
@@ -525,7 +594,7 @@ Partial Public Class Form1
             End Try
         Next
     End Sub
-    Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD185X.RunWorkerCompleted
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en DNxHD 185 X terminé !"

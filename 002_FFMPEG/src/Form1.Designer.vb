@@ -38,10 +38,10 @@ Partial Public Class Form1
         Me.ToolStripStatusLabel2 = New System.Windows.Forms.ToolStripStatusLabel
         Me.ToolStripStatusLabel3 = New System.Windows.Forms.ToolStripStatusLabel
         Me.ToolStripStatusLabel4 = New System.Windows.Forms.ToolStripStatusLabel
-        Me.ToolStripSplitButton1 = New System.Windows.Forms.ToolStripSplitButton
-        Me.ffmpegshow = New System.Windows.Forms.ToolStripMenuItem
         Me.ToolStripDropDownButton1 = New System.Windows.Forms.ToolStripDropDownButton
         Me.showffmpeg = New System.Windows.Forms.ToolStripMenuItem
+        Me.ToolStripSplitButton1 = New System.Windows.Forms.ToolStripSplitButton
+        Me.ffmpegshow = New System.Windows.Forms.ToolStripMenuItem
         Me.info = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.mediainfo = New System.Windows.Forms.ToolStripMenuItem
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
@@ -91,6 +91,7 @@ Partial Public Class Form1
         Me.filter.Size = New System.Drawing.Size(43, 13)
         Me.filter.Name = "filter"
         Me.filter.Text = "Filtre :"
+        Me.filter.AutoSize = True
         Me.choix.Controls.Add(Me.filter)
         Me.ComboBox2.Location = New System.Drawing.Point(209, 18)
         Me.ComboBox2.Size = New System.Drawing.Size(80, 21)
@@ -100,11 +101,13 @@ Partial Public Class Form1
         Me.Label1.Size = New System.Drawing.Size(60, 13)
         Me.Label1.Name = "Label1"
         Me.Label1.Text = "Fichiers :"
+        Me.Label1.AutoSize = True
         Me.choix.Controls.Add(Me.Label1)
         Me.Label2.Location = New System.Drawing.Point(362, 22)
         Me.Label2.Size = New System.Drawing.Size(70, 13)
         Me.Label2.Name = "Label2"
         Me.Label2.Text = "0"
+        Me.Label2.AutoSize = True
         Me.choix.Controls.Add(Me.Label2)
         Me.ListBox1.Location = New System.Drawing.Point(6, 48)
         Me.ListBox1.Size = New System.Drawing.Size(428, 146)
@@ -180,11 +183,13 @@ Partial Public Class Form1
         Me.fencode.Size = New System.Drawing.Size(40, 13)
         Me.fencode.Name = "fencode"
         Me.fencode.Text = "0"
+        Me.fencode.AutoSize = True
         Me.Panel1.Controls.Add(Me.fencode)
         Me.slash.Location = New System.Drawing.Point(40, 5)
         Me.slash.Size = New System.Drawing.Size(12, 13)
         Me.slash.Name = "slash"
         Me.slash.Text = "/"
+        Me.slash.AutoSize = True
         Me.Panel1.Controls.Add(Me.slash)
         Me.ListBox1.AllowDrop = True
         Me.ListBox1.HorizontalScrollbar = True

@@ -163,6 +163,22 @@ Public Module Harness
         Return found
     End Function
 
+    ''' <summary>Puts the files in the list, chooses the mode as a user does (which rebuilds the
+    ''' extension list), starts and waits.</summary>
+    Public Sub Encode(ByVal f As Form1, ByVal mode As String, ByVal ParamArray files() As String)
+        f.ListBox1.Items.AddRange(files)
+        f.ComboBox1.Text = mode
+        StartAndWait(f)
+    End Sub
+
+    ''' <summary>Opens the settings panel as a user does and gives a value to a field
+    ''' through its button.</summary>
+    Public Sub SetValue(ByVal f As Form1, ByVal field As Control, ByVal value As String, ByVal button As Button)
+        If f.settings.Text = "Paramètres >>" Then f.settings.PerformClick()
+        field.Text = value
+        button.PerformClick()
+    End Sub
+
     Public Function Shown() As String()
         SyncLock Messages
             Return Messages.ToArray()

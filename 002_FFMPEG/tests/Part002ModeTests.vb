@@ -1,14 +1,6 @@
 ''' <summary>Part 002's encoding modes, each started from the window on made media.</summary>
 Public Class Part002ModeTests
 
-    ''' <summary>Puts the files in the list, chooses the mode as a user does (which rebuilds the
-    ''' extension list), starts and waits.</summary>
-    Private Shared Sub Encode(ByVal f As Form1, ByVal mode As String, ByVal ParamArray files() As String)
-        f.ListBox1.Items.AddRange(files)
-        f.ComboBox1.Text = mode
-        StartAndWait(f)
-    End Sub
-
     <Theory>
     <InlineData("MP3", "clip.mp4", "", "clip.mp3", "Conversion en MP3 terminée !")>
     <InlineData("AC3 vers PCM", "clip.mkv", "-c:a ac3", "clip.mp4", "Conversion en PCM terminée !")>
@@ -32,14 +24,6 @@ Public Class Part002ModeTests
                End Sub)
         Assert.True(File.Exists(Path.Combine(dir, output)), output & " manque")
         Assert.False(Directory.Exists(Path.Combine(dir, "temp")))
-    End Sub
-
-    ''' <summary>Opens the settings panel as a user does and gives a value to a field
-    ''' through its button.</summary>
-    Friend Shared Sub SetValue(ByVal f As Form1, ByVal field As Control, ByVal value As String, ByVal button As Button)
-        If f.settings.Text = "Paramètres >>" Then f.settings.PerformClick()
-        field.Text = value
-        button.PerformClick()
     End Sub
 
     <Fact>
