@@ -23,6 +23,9 @@ link ffmpeg ffmpeg.exe
 link ffmpeg ffmpeg32.exe
 link ffprobe ffprobe.exe
 link mediainfo mediainfo/MediaInfo.exe
+# videoinfo() hands MediaInfo its own folder before the file and skips the sections of the two
+# files that the Windows folder holds, so the folder holds two here too.
+ln -sfn "$tools/mediainfo" mediainfo/MediaInfo.dll
 for t in dvdauthor/dvdauthor.exe cdburner/cdbxpcmd.exe HandBrake/HandBrake32.exe HandBrake/HandBrake64.exe \
          cdda2wav/cdda2wav.exe youtubedl/youtubedl.exe; do
     [ -e "$tools/$(basename "$(dirname "$t")")" ] && link "$(basename "$(dirname "$t")")" "$t"

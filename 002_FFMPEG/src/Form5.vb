@@ -11,8 +11,10 @@ Public Class Form5
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar
         Me.TabControl1 = New System.Windows.Forms.TabControl
         Me.SuspendLayout()
+        Me.TabControl1.Name = "TabControl1"
         Me.TabControl1.Location = New System.Drawing.Point(4, 4)
         Me.TabControl1.Size = New System.Drawing.Size(414, 332)
+        Me.ProgressBar1.Name = "ProgressBar1"
         Me.ProgressBar1.Location = New System.Drawing.Point(4, 340)
         Me.ProgressBar1.Size = New System.Drawing.Size(414, 12)
         Me.Controls.Add(Me.TabControl1)

@@ -29,46 +29,58 @@ Partial Class Form6
         Me.ok = New System.Windows.Forms.Button
         Me.annuler = New System.Windows.Forms.Button
         Me.SuspendLayout()
+        Me.Label1.Name = "Label1"
         Me.Label1.Location = New System.Drawing.Point(8, 11)
         Me.Label1.Size = New System.Drawing.Size(70, 20)
         Me.Label1.Text = "Adresse :"
         Me.Controls.Add(Me.Label1)
+        Me.adresse.Name = "adresse"
         Me.adresse.Location = New System.Drawing.Point(80, 8)
         Me.adresse.Size = New System.Drawing.Size(300, 20)
         Me.Controls.Add(Me.adresse)
+        Me.Label2.Name = "Label2"
         Me.Label2.Location = New System.Drawing.Point(8, 39)
         Me.Label2.Size = New System.Drawing.Size(70, 20)
         Me.Label2.Text = "Qualité :"
         Me.Controls.Add(Me.Label2)
+        Me.qualite.Name = "qualite"
         Me.qualite.Location = New System.Drawing.Point(80, 36)
         Me.qualite.Size = New System.Drawing.Size(150, 21)
         Me.Controls.Add(Me.qualite)
+        Me.Label3.Name = "Label3"
         Me.Label3.Location = New System.Drawing.Point(8, 67)
         Me.Label3.Size = New System.Drawing.Size(70, 20)
         Me.Label3.Text = "Compte :"
         Me.Controls.Add(Me.Label3)
+        Me.utilisateur.Name = "utilisateur"
         Me.utilisateur.Location = New System.Drawing.Point(80, 64)
         Me.utilisateur.Size = New System.Drawing.Size(145, 20)
         Me.Controls.Add(Me.utilisateur)
+        Me.motdepasse.Name = "motdepasse"
         Me.motdepasse.Location = New System.Drawing.Point(235, 64)
         Me.motdepasse.Size = New System.Drawing.Size(145, 20)
         Me.Controls.Add(Me.motdepasse)
+        Me.garder.Name = "garder"
         Me.garder.Location = New System.Drawing.Point(80, 92)
         Me.garder.Size = New System.Drawing.Size(90, 20)
         Me.garder.Text = "Vidéo"
         Me.Controls.Add(Me.garder)
+        Me.enmp3.Name = "enmp3"
         Me.enmp3.Location = New System.Drawing.Point(175, 92)
         Me.enmp3.Size = New System.Drawing.Size(90, 20)
         Me.enmp3.Text = "MP3"
         Me.Controls.Add(Me.enmp3)
+        Me.enwav.Name = "enwav"
         Me.enwav.Location = New System.Drawing.Point(270, 92)
         Me.enwav.Size = New System.Drawing.Size(90, 20)
         Me.enwav.Text = "WAV"
         Me.Controls.Add(Me.enwav)
+        Me.ok.Name = "ok"
         Me.ok.Location = New System.Drawing.Point(240, 122)
         Me.ok.Size = New System.Drawing.Size(68, 23)
         Me.ok.Text = "OK"
         Me.Controls.Add(Me.ok)
+        Me.annuler.Name = "annuler"
         Me.annuler.Location = New System.Drawing.Point(312, 122)
         Me.annuler.Size = New System.Drawing.Size(68, 23)
         Me.annuler.Text = "Annuler"

@@ -179,6 +179,32 @@ Public Module Harness
         button.PerformClick()
     End Sub
 
+    ''' <summary>Raises a control's event as Windows Forms does, through its protected On... method.</summary>
+    Public Sub Raise(ByVal control As Control, ByVal method As String, ByVal args As EventArgs)
+        control.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, New Object() {args})
+    End Sub
+
+    ''' <summary>What a drop of these files or folders from a file manager carries.</summary>
+    Public Function Dropping(ByVal ParamArray paths() As String) As DragEventArgs
+        Return New DragEventArgs(New DataObject(DataFormats.FileDrop, paths), 0, 0, 0, DragDropEffects.All, DragDropEffects.All)
+    End Function
+
+    ''' <summary>The next Form3 gets these in and out points (h, min, s, ms each) and OK.</summary>
+    Public Sub InAndOut(ByVal ParamArray points() As Integer)
+        Dialogs("Form3") = Sub(window)
+                               Dim boxes() As String = {"h1", "m1", "s1", "ms1", "h2", "m2", "s2", "ms2"}
+                               For i As Integer = 0 To 7
+                                   CType(window.Controls(boxes(i)), NumericUpDown).Value = points(i)
+                               Next
+                               CType(window.Controls("ok"), Button).PerformClick()
+                           End Sub
+    End Sub
+
+    ''' <summary>The duration of a media file in seconds, as ffprobe reads it.</summary>
+    Public Function Duration(ByVal file As String) As Double
+        Return Double.Parse(Run("ffprobe", "-v error -show_entries format=duration -of csv=p=0 """ & file & """").Trim(), Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     Public Function Shown() As String()
         SyncLock Messages
             Return Messages.ToArray()
