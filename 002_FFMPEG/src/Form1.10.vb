@@ -112,7 +112,7 @@ Partial Public Class Form1
             ' after both have run.
             objripcd.StartInfo.Arguments = "-J -no-infofile " & drive
             ripaudio()
-            objripcd.StartInfo.Arguments = "-H -alltracks " & destdir & "\temp\" & "Titre.wav -no-infofile -device " & disk
+            objripcd.StartInfo.Arguments = "-H -alltracks """ & destdir & "\temp\" & "Titre.wav"" -no-infofile -device " & disk
             ripaudio()
             If cancelled = True Then
                 My.Computer.FileSystem.DeleteDirectory(destdir & "\temp\", FileIO.DeleteDirectoryOption.DeleteAllContents)

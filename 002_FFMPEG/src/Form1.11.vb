@@ -427,6 +427,7 @@ Partial Public Class Form1
             Dim sappement As StreamReader = objrip.StandardOutput
             Dim keh As String = sappement.ReadLine()
             ffmpeg.Text = keh
+            If keh = Nothing Then Continue Do
 
             ' Reaching the muxing line sets 100 % and returns at once, without waiting for
             ' HandBrake to exit.
@@ -492,6 +493,7 @@ Partial Public Class Form1
             Dim sordu As StreamReader = objripcd.StandardError
             Dim kehlr As String = sordu.ReadLine()
             ffmpeg.Text = kehlr
+            If kehlr = Nothing Then Continue Do
 
             If kehlr.Contains("tracks:") Then
                 Dim TRbase() As String = kehlr.Split(",")

@@ -493,8 +493,7 @@ Partial Public Class Form1
 
         End If
         'AFFICHER DESTINATION POUR AUTRES FORMULES
-        If dest.Text <> "Identique à la source" And ComboBox1.Text <> "Web vidéo" Or _
-            dest.Text <> "Identique à la source" And ComboBox1.Text <> "CD RIP" Then
+        If dest.Text <> "Identique à la source" And ComboBox1.Text <> "Web vidéo" And ComboBox1.Text <> "CD RIP" Then
             ' Setting Checked raises this handler again.
             CheckBox3.Checked = True
         ElseIf ComboBox1.Text = "Web vidéo" And dest.Text <> Environment.GetFolderPath(Environment.SpecialFolder.Desktop) Or _

@@ -35,7 +35,7 @@ Partial Public Class Form1
                 Loop While check
 
                 Dim directory As String = Path.GetDirectoryName(fichier)
-                Dim directory2() As String = directory.Split("\")
+                Dim directory2() As String = directory.Split(Path.DirectorySeparatorChar)
                 ' The disc name is the folder that holds VIDEO_TS, so
                 ' D:\Films\Voyage\VIDEO_TS\VIDEO_TS.IFO gives Voyage.
                 Dim fichierfolder As String = directory2(directory2.Length - 2)
