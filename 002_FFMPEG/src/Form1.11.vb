@@ -692,7 +692,8 @@ Partial Public Class Form1
 
                 If infosdl <> Nothing Then
 
-                    If infosdl.Contains("ETA") Then
+                    ' A line whose ETA is "Unknown" has no time to show, and is passed over.
+                    If infosdl.Contains("ETA") And infosdl.Contains(":") Then
 
                         Dim Percent2() As String = infosdl.Split("%")
                         ' "[download]  45.3% of ..." leaves "  45.3", rewritten as "  45,3"
