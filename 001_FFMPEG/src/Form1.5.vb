@@ -108,18 +108,18 @@ Partial Public Class Form1
             If Form2.pass <> Nothing Then
                 ' Both passes write to the same file. Pass 2 overwrites the output of pass 1
                 ' through -y.
-                velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -pass 1 -r " & vrate & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & Chr(34) & "\Timelapse_2pass.mp4"
-                velo2 = "-i " & Chr(34) & nomcomplet & Chr(34) & " -pass 2 -r " & vrate & pixels0 & " -vcodec libx264 -aspect 16:9 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & Chr(34) & "\Timelapse_2pass.mp4"
+                velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -pass 1 -r " & vrate & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse_2pass.mp4" & Chr(34)
+                velo2 = "-i " & Chr(34) & nomcomplet & Chr(34) & " -pass 2 -r " & vrate & pixels0 & " -vcodec libx264 -aspect 16:9 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse_2pass.mp4" & Chr(34)
 
             Else
-                velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -r " & vrate & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & Chr(34) & "\Timelapse.mp4"
+                velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -r " & vrate & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse.mp4" & Chr(34)
                 velo2 = Nothing
             End If
 
         Else
             ' Without compression the stream is copied, so rate, size, pixel format and crop are
             ' not applied.
-            velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -vcodec copy -an -y " & Chr(34) & dest1 & Chr(34) & "\Timelapse.mp4"
+            velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -vcodec copy -an -y " & Chr(34) & dest1 & "\Timelapse.mp4" & Chr(34)
             velo2 = Nothing
         End If
 

@@ -173,6 +173,9 @@ Partial Public Class Form1
                 videobis = videobis.Substring(videobis.IndexOf("Video:"))
                 Dim infovd() As String
                 infovd = videobis.Split(",")
+                ' The size field goes in the third place: a pixel format such as "yuvj420p(pc,
+                ' bt470bg/unknown/unknown)" holds commas too.
+                infovd(2) = Array.Find(infovd, Function(field) System.Text.RegularExpressions.Regex.IsMatch(field, "^ \d+x\d+"))
 
                 Dim temp As String
                 temp = infovd(2).Substring(infovd(2).IndexOf("x") + 1)
