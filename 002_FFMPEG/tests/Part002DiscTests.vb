@@ -14,8 +14,8 @@ Public Class Part002DiscTests
     ''' <summary>A DVD folder (VIDEO_TS) authored from a made clip, as a burnt disc holds it.</summary>
     ''' <summary>A DVD folder (VIDEO_TS) authored from a made clip with the program's own dvd.xml,
     ''' as a burnt disc holds it.</summary>
-    Private Shared Function AuthorDisc(ByVal folder As String) As String
-        Dim clip As String = MakeClip(folder, "film.mpg", 2, "-target pal-dvd")
+    Private Shared Function AuthorDisc(ByVal folder As String, Optional ByVal seconds As Integer = 2) As String
+        Dim clip As String = MakeClip(folder, "film.mpg", seconds, "-target pal-dvd")
         File.WriteAllText(Path.Combine(folder, "dvd.xml"), File.ReadAllText(Path.Combine(Work, "dvdauthor", "dvd.xml")).Replace("path", clip))
         Run("dvdauthor", "-x """ & Path.Combine(folder, "dvd.xml") & """ -o """ & Path.Combine(folder, "dvd") & """")
         Return Path.Combine(folder, "dvd")
@@ -84,5 +84,21 @@ Public Class Part002DiscTests
                End Sub)
         Assert.Equal({"Titre_01.wav", "Titre_02.wav"}, Directory.GetFiles(outputs).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
         Assert.Equal("s16,44100,2", Run("ffprobe", "-v error -show_entries stream=sample_fmt,sample_rate,channels -of csv=p=0 """ & Path.Combine(outputs, "Titre_02.wav") & """").Trim())
+    End Sub
+
+    <Fact>
+    Public Sub A_cancelled_DVD_rip_leaves_no_file()
+        Dim dir As String = NewFolder("ripcancel")
+        Directory.Move(AuthorDisc(dir, 40), Tray)
+        ChooseInDialog(Path.Combine(dir, "film"))
+        OnForm(Sub(f)
+                   f.ComboBox1.Text = "DVD RIP"
+                   f.demarrer.PerformClick()
+                   WaitFor(f, Function() f.ffmpeg.Text IsNot Nothing AndAlso f.ffmpeg.Text.Contains("Encoding:"))
+                   f.cancel.PerformClick()
+                   WaitFor(f, Function() f.demarrer.Enabled)
+                   Assert.Equal("Encodage annulé", f.boxencode.Text)
+               End Sub)
+        Assert.False(File.Exists(Path.Combine(dir, "film.mp4")))
     End Sub
 End Class
