@@ -63,7 +63,7 @@ Public Class Part002WindowTests
                    f.ListBox1.Items.Add(clip)
                    f.ComboBox1.Text = "DNxHD 185 X"
                    f.demarrer.PerformClick()
-                   WaitFor(f, Function() f.cancel.Enabled AndAlso f.ffmpeg.Text.Contains("time="))
+                   WaitFor(f, Function() f.cancel.Enabled AndAlso f.ProgressBar1.Value > 0 AndAlso f.tempsrestant.Text.StartsWith("Temps restant : ") AndAlso f.Text.Contains("% - "))
                    f.cancel.PerformClick()
                    WaitFor(f, Function() f.demarrer.Enabled)
                    Assert.Contains("Arrêt de l'encodage|Êtes-vous sûr ?", Shown())
