@@ -441,6 +441,16 @@ Partial Public Class Form1
         ProgressBar1.Value = 0
     End Sub
 
+    ''' <summary>Each mode of ComboBox1 and the worker that runs it.</summary>
+    Private Function travaux() As Dictionary(Of String, System.ComponentModel.BackgroundWorker)
+        Return New Dictionary(Of String, System.ComponentModel.BackgroundWorker) From {
+            {"MP3", mp3}, {"AC3 vers PCM", AC3}, {"DNxHD 36", DNxHD36}, {"DNxHD 120", DNxHD120}, {"DNxHD 185 X", DNxHD185X},
+            {"Apple ProRes 422", prores}, {"Apple ProRes 422 HQ", proreshq}, {"DV PAL", DV},
+            {"H.264 (très bas débit)", h264_TBD}, {"H.264 (bas débit)", h264_BD}, {"H.264 (débit standard)", h264_DS},
+            {"H.264 (très haut débit)", h264_THD}, {"H.264 (paramétrable)", h264_parametrable}, {"Timelapse", Timelapse},
+            {"Loudness", Loudness}, {"QT JPEG", jpeg}, {"Image vidéo", Vignettes}, {"DVD", dvd}}
+    End Function
+
     ''' <summary>
     ''' Checks the settings the chosen mode needs (the panel opens when one is missing), then starts
     ''' that mode's worker and locks the controls.
@@ -489,13 +499,7 @@ Partial Public Class Form1
             Exit Sub
         End If
 
-        Dim travaux As New Dictionary(Of String, System.ComponentModel.BackgroundWorker) From {
-            {"MP3", mp3}, {"AC3 vers PCM", AC3}, {"DNxHD 36", DNxHD36}, {"DNxHD 120", DNxHD120}, {"DNxHD 185 X", DNxHD185X},
-            {"Apple ProRes 422", prores}, {"Apple ProRes 422 HQ", proreshq}, {"DV PAL", DV},
-            {"H.264 (très bas débit)", h264_TBD}, {"H.264 (bas débit)", h264_BD}, {"H.264 (débit standard)", h264_DS},
-            {"H.264 (très haut débit)", h264_THD}, {"H.264 (paramétrable)", h264_parametrable}, {"Timelapse", Timelapse},
-            {"Loudness", Loudness}, {"QT JPEG", jpeg}, {"Image vidéo", Vignettes}, {"DVD", dvd}}
-        travaux(ComboBox1.Text).RunWorkerAsync()
+        travaux()(ComboBox1.Text).RunWorkerAsync()
         comboxbox()
     End Sub
 
@@ -510,7 +514,7 @@ Partial Public Class Form1
         cancelled = True
         cancel.Enabled = False
         Dim occupe As Boolean = False
-        For Each travail As System.ComponentModel.BackgroundWorker In New System.ComponentModel.BackgroundWorker() {mp3, AC3, DNxHD36, DNxHD120, DNxHD185X, prores, proreshq, DV, h264_TBD, h264_BD, h264_DS, h264_THD, h264_parametrable, Timelapse, Loudness, jpeg, Vignettes, dvd}
+        For Each travail As System.ComponentModel.BackgroundWorker In travaux().Values
             occupe = occupe Or travail.IsBusy
             travail.CancelAsync()
         Next
