@@ -131,7 +131,7 @@ Partial Public Class Form1
           Dim inputdir As System.IO.FileInfo
           inputdir = My.Computer.FileSystem.GetFileInfo(f)
           f = inputdir.DirectoryName
-          System.Diagnostics.Process.Start(f)
+          Explorateur.ouvrir(f)
         End If
 
 
@@ -253,7 +253,7 @@ Partial Public Class Form1
           Dim inputdir As System.IO.FileInfo
           inputdir = My.Computer.FileSystem.GetFileInfo(f)
           f = inputdir.DirectoryName
-          System.Diagnostics.Process.Start(f)
+          Explorateur.ouvrir(f)
         End If
         My.Computer.FileSystem.MoveFile(temps, nomfin, True)
         My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -412,7 +412,7 @@ Partial Public Class Form1
           Dim inputdir As System.IO.FileInfo
           inputdir = My.Computer.FileSystem.GetFileInfo(f)
           f = inputdir.DirectoryName
-          System.Diagnostics.Process.Start(f)
+          Explorateur.ouvrir(f)
         End If
 
 
@@ -548,7 +548,7 @@ Partial Public Class Form1
           Dim inputdir As System.IO.FileInfo
           inputdir = My.Computer.FileSystem.GetFileInfo(f)
           f = inputdir.DirectoryName
-          System.Diagnostics.Process.Start(f)
+          Explorateur.ouvrir(f)
         End If
 
 

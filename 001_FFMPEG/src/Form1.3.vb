@@ -127,7 +127,7 @@ Partial Public Class Form1
                         ' item is reused to hold the source file's folder, which is what gets
                         ' opened, even when output goes to a chosen folder.
                         item = fileDirectory.DirectoryName
-                        Process.Start(item)
+                        Explorateur.ouvrir(item)
                     End If
 
                     ' Overwrite is True because any existing destination was already confirmed
@@ -248,7 +248,7 @@ Partial Public Class Form1
                     If CheckBox2.Checked = True Then
                         Dim fileDirectory As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(item)
                         item = fileDirectory.DirectoryName
-                        Process.Start(item)
+                        Explorateur.ouvrir(item)
                     End If
 
                     My.Computer.FileSystem.MoveFile(mp4, h264dest, True)
@@ -361,7 +361,7 @@ Partial Public Class Form1
                     If CheckBox2.Checked = True Then
                         Dim fileDirectory As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(item)
                         item = fileDirectory.DirectoryName
-                        Process.Start(item)
+                        Explorateur.ouvrir(item)
                     End If
 
                     My.Computer.FileSystem.MoveFile(mp4, h264dest, True)

@@ -293,7 +293,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
             Dim pathf As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(item)
                     item = pathf.DirectoryName
-                    Process.Start(item)
+                    Explorateur.ouvrir(item)
                 End If
 
                 ' Overwrite is True because the user already agreed, or no file existed.

@@ -195,7 +195,7 @@ Partial Public Class Form1
 
                 Dim openfolder As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(d)
                 d = openfolder.DirectoryName
-                System.Diagnostics.Process.Start(d)
+                Explorateur.ouvrir(d)
 
             End If
 
@@ -460,7 +460,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     Dim openfolder As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(c)
                     c = openfolder.DirectoryName
-                    System.Diagnostics.Process.Start(c)
+                    Explorateur.ouvrir(c)
                 End If
                 ' destfile equals the encoder output path sourcemp4 plus .mov.
                 My.Computer.FileSystem.MoveFile(destfile, mov, True)

@@ -105,7 +105,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     Dim deleteted As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
                     Dim directory As String = deleteted.DirectoryName
-                    System.Diagnostics.Process.Start(directory)
+                    Explorateur.ouvrir(directory)
                 End If
                 ' Overwrite is True, so an earlier Yes replaces the existing file. The file only
                 ' reaches the destination after the encoder call returned without an exception.
@@ -208,7 +208,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     Dim deleteted As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
                     Dim directory As String = deleteted.DirectoryName
-                    System.Diagnostics.Process.Start(directory)
+                    Explorateur.ouvrir(directory)
                 End If
                 My.Computer.FileSystem.MoveFile(nomtemp, destination, True)
                 My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)

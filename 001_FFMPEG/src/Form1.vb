@@ -81,7 +81,7 @@ Partial Public Class Form1
                     Exit Sub
                 End If
                 If CheckBox2.Checked = True Then
-                    Process.Start(System.IO.Path.GetDirectoryName(line))
+                    Explorateur.ouvrir(System.IO.Path.GetDirectoryName(line))
                 End If
 
                 My.Computer.FileSystem.MoveFile(chemin + destination + ".mp3", finaldst, True)
@@ -173,7 +173,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     f = My.Computer.FileSystem.GetFileInfo(line)
                     line = f.DirectoryName
-                    Process.Start(line)
+                    Explorateur.ouvrir(line)
                 End If
 
                 My.Computer.FileSystem.MoveFile(avi, finaldst, True)
@@ -330,7 +330,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     f = My.Computer.FileSystem.GetFileInfo(line)
                     line = f.DirectoryName
-                    Process.Start(line)
+                    Explorateur.ouvrir(line)
                 End If
                 ' The encode writes into a hidden temp folder and only a finished file is moved to
                 ' its final name, so an interrupted run never leaves a partial file under that
@@ -459,7 +459,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     f = My.Computer.FileSystem.GetFileInfo(line)
                     line = f.DirectoryName
-                    Process.Start(line)
+                    Explorateur.ouvrir(line)
                 End If
                 My.Computer.FileSystem.MoveFile(avi, finaldst, True)
                 My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -583,7 +583,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     f = My.Computer.FileSystem.GetFileInfo(line)
                     line = f.DirectoryName
-                    Process.Start(line)
+                    Explorateur.ouvrir(line)
                 End If
                 My.Computer.FileSystem.MoveFile(avi, finaldst, True)
                 My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)

@@ -617,7 +617,7 @@ Partial Public Class Form1
                 If Me.CheckBox2.Checked = True Then
                     Dim fi As FileInfo = My.Computer.FileSystem.GetFileInfo(fichiers)
                     Dim dire As String = fi.DirectoryName
-                    Process.Start(dire)
+                    Explorateur.ouvrir(dire)
                 End If
 
                 ' Overwrite is True because an existing file was already confirmed above.

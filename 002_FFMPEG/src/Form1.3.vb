@@ -108,7 +108,7 @@ Partial Public Class Form1
                     foo = info.DirectoryName
 
 
-                    Process.Start(foo)
+                    Explorateur.ouvrir(foo)
 
                 End If
 
@@ -209,7 +209,7 @@ Partial Public Class Form1
 
                     foo = info.DirectoryName
 
-                    Process.Start(foo)
+                    Explorateur.ouvrir(foo)
 
                 End If
 
@@ -362,7 +362,7 @@ Partial Public Class Form1
 
                     foo = info.DirectoryName
 
-                    Process.Start(foo)
+                    Explorateur.ouvrir(foo)
 
                 End If
                 ' Encodage copie du nom 
@@ -504,7 +504,7 @@ Partial Public Class Form1
 
                     foo = info.DirectoryName
 
-                    Process.Start(foo)
+                    Explorateur.ouvrir(foo)
 
                 End If
                 ' Encodage copie du nom 

@@ -145,7 +145,7 @@ Partial Public Class Form1
                     ' Reuses the loop variable to open the source file's folder, which may differ
                     ' from repertoirefinal when CheckBox3 is set.
                     fichier = objFileInfo.DirectoryName
-                    Process.Start(fichier)
+                    Explorateur.ouvrir(fichier)
                 End If
 
                 ' Overwrite is True because an existing file was already confirmed at the prompt.
@@ -255,7 +255,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked Then
                     Dim objFileInfo As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
                     fichier = objFileInfo.DirectoryName
-                    Process.Start(fichier)
+                    Explorateur.ouvrir(fichier)
                 End If
 
                 My.Computer.FileSystem.MoveFile(destination_fichiertemp, destination_fichier, True)
@@ -355,7 +355,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked Then
                     Dim objFileInfo As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
                     fichier = objFileInfo.DirectoryName
-                    Process.Start(fichier)
+                    Explorateur.ouvrir(fichier)
                 End If
 
                 My.Computer.FileSystem.MoveFile(destination_fichiertemp, destination_fichier, True)

@@ -184,7 +184,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
                     fileName = value.DirectoryName
-                    System.Diagnostics.Process.Start(fileName)
+                    Explorateur.ouvrir(fileName)
                 End If
 
                 ' The overwrite flag True is where a Yes to the prompt takes effect.
@@ -326,7 +326,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
                     fileName = value.DirectoryName
-                    System.Diagnostics.Process.Start(fileName)
+                    Explorateur.ouvrir(fileName)
                 End If
 
                 My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)
@@ -444,7 +444,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
                     fileName = value.DirectoryName
-                    System.Diagnostics.Process.Start(fileName)
+                    Explorateur.ouvrir(fileName)
                 End If
 
                 My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)
@@ -562,7 +562,7 @@ Partial Public Class Form1
                 If CheckBox2.Checked = True Then
                     Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
                     fileName = value.DirectoryName
-                    System.Diagnostics.Process.Start(fileName)
+                    Explorateur.ouvrir(fileName)
                 End If
 
                 My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)

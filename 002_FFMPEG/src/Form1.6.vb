@@ -122,7 +122,7 @@ Partial Public Class Form1
                     Dim info As IO.FileInfo
                     info = My.Computer.FileSystem.GetFileInfo(row)
                     row = info.DirectoryName
-                    Process.Start(row)
+                    Explorateur.ouvrir(row)
                 End If
 
                 ' Overwrite is True because an existing target was already confirmed above.
@@ -414,7 +414,7 @@ Partial Public Class Form1
                     Dim info As IO.FileInfo
                     info = My.Computer.FileSystem.GetFileInfo(row)
                     row = info.DirectoryName
-                    Process.Start(row)
+                    Explorateur.ouvrir(row)
                 End If
 
                 My.Computer.FileSystem.MoveFile(T_target, target, True)

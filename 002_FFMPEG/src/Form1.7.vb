@@ -200,7 +200,7 @@ Partial Public Class Form1
             If CheckBox2.Checked = True Then
                 Dim mySelectedFile As FileInfo = My.Computer.FileSystem.GetFileInfo(premier)
                 premier = mySelectedFile.DirectoryName
-                Process.Start(premier)
+                Explorateur.ouvrir(premier)
             End If
         Catch ex As Exception
             If Form2.compression = 1 Then

@@ -194,14 +194,14 @@ Partial Public Class Form1
                     Return
                 End If
 
-                ' Process.Start on a folder path opens that folder. This is the source folder, not
+                ' Explorateur.ouvrir opens that folder. This is the source folder, not
                 ' Destination.
                 If CheckBox2.Checked Then
                     Dim Files As FileInfo = My.Computer.FileSystem.GetFileInfo(item)
 
                     item = Files.DirectoryName
 
-                    Process.Start(item)
+                    Explorateur.ouvrir(item)
                 End If
 
                 ' Overwrite is True because any existing out was already approved for replacement
@@ -337,7 +337,7 @@ Partial Public Class Form1
 
                     item = Files.DirectoryName
 
-                    Process.Start(item)
+                    Explorateur.ouvrir(item)
 
                 End If
 

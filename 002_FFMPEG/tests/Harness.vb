@@ -205,6 +205,21 @@ Public Module Harness
         Return Double.Parse(Run("ffprobe", "-v error -show_entries format=duration -of csv=p=0 """ & file & """").Trim(), Globalization.CultureInfo.InvariantCulture)
     End Function
 
+    ''' <summary>Runs the action with tests/bureau/xdg-open first on the PATH, which only notes the
+    ''' folder it is given (a desktop opens it in its file manager), and returns the folders noted.</summary>
+    Public Function FoldersOpened(ByVal action As Action) As String()
+        Dim noted As String = Path.Combine(NewFolder("ouverts"), "ouverts")
+        Dim before As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Root & "/002_FFMPEG/tests/bureau:" & before)
+        Environment.SetEnvironmentVariable("OUVERTS", noted)
+        Try
+            action()
+        Finally
+            Environment.SetEnvironmentVariable("PATH", before)
+        End Try
+        Return If(File.Exists(noted), File.ReadAllLines(noted), New String() {})
+    End Function
+
     Public Function Shown() As String()
         SyncLock Messages
             Return Messages.ToArray()

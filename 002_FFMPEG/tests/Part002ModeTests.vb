@@ -14,15 +14,17 @@ Public Class Part002ModeTests
     <InlineData("DNxHD 36", "clip.mov", "-s 1920x1080", "clip_DNxHD_36.mov", "Encodage en DNxHD 36 terminé !")>
     <InlineData("DNxHD 120", "clip.mov", "-s 1920x1080", "clip_DNxHD_120.mov", "Encodage en DNxHD 120 terminé !")>
     <InlineData("DNxHD 185 X", "clip.mov", "-s 1920x1080", "clip_DNxHD_185_X.mov", "Encodage en DNxHD 185 X terminé !")>
-    Public Sub Mode_writes_its_output_beside_each_source(ByVal mode As String, ByVal source As String, ByVal sourceOptions As String, ByVal output As String, ByVal status As String)
+    Public Sub Mode_writes_its_output_beside_each_source_and_opens_its_folder(ByVal mode As String, ByVal source As String, ByVal sourceOptions As String, ByVal output As String, ByVal status As String)
         Dim dir As String = NewFolder(mode.Replace(" ", "").Replace("(", "").Replace(")", ""))
         Dim clip As String = MakeClip(dir, source, 1, sourceOptions)
         Dim other As String = MakeClip(dir, source.Replace("clip", "autre"), 1, sourceOptions)
-        OnForm(Sub(f)
-                   Encode(f, mode, clip, other)
-                   Assert.Equal(status, f.boxencode.Text)
-                   Assert.Equal("2", f.fencode.Text)
-               End Sub)
+        Dim opened() As String = FoldersOpened(Sub() OnForm(Sub(f)
+                                                                 f.CheckBox2.Checked = True
+                                                                 Encode(f, mode, clip, other)
+                                                                 Assert.Equal(status, f.boxencode.Text)
+                                                                 Assert.Equal("2", f.fencode.Text)
+                                                             End Sub))
+        Assert.Equal({dir, dir}, opened)
         Assert.True(File.Exists(Path.Combine(dir, output)), output & " manque")
         Assert.True(File.Exists(Path.Combine(dir, output.Replace("clip", "autre"))))
         Assert.False(Directory.Exists(Path.Combine(dir, "temp")))
