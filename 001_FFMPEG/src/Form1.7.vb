@@ -324,7 +324,7 @@ Partial Public Class Form1
                 MessageBox.Show("Loudness : " & loudnessres.Replace("LUFS", "") & " dBLUFS", "Analyse Loudness", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
 
-        Loop Until objProcess.HasExited
+        Loop Until ligne Is Nothing
 
         objProcess.WaitForExit()
         objProcess.Close()

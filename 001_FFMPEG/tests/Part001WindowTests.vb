@@ -70,11 +70,10 @@ Public Class Part001WindowTests
     End Sub
 
     <Fact>
-    Public Sub In_and_out_points_cut_the_video_image_and_the_loudness_is_shown()
+    Public Sub In_and_out_points_cut_the_video_image()
         Dim dir As String = NewFolder("inout001")
         Dim clip As String = MakeClip(dir, "clip.mp4", 3)
         InAndOut(0, 0, 1, 0, 0, 0, 1, 0)
-        Answers("Voulez-vous sauvegarder le résultat ?") = DialogResult.No
         OnForm(Sub(f)
                    f.ListBox1.Items.Add(clip)
                    f.ComboBox1.Text = "Image vidéo"
@@ -82,12 +81,21 @@ Public Class Part001WindowTests
                    Form2.inandout.Checked = True
                    StartAndWait(f)
                    Assert.Equal("Création d'image vidéo terminé !", f.boxencode.Text)
-                   f.ComboBox1.Text = "Loudness"
-                   StartAndWait(f)
-                   Assert.Equal("Analyse terminée !", f.boxencode.Text)
                End Sub)
         Assert.True(File.Exists(Path.Combine(dir, "clip.jpg")))
-        Assert.Contains(Shown(), Function(m) m.StartsWith("Analyse Loudness|Loudness : -") AndAlso m.EndsWith(" dBLUFS"))
+    End Sub
+
+    <Fact>
+    Public Sub Loudness_shows_the_measured_value_of_each_file()
+        Dim dir As String = NewFolder("loudness001")
+        Dim clips() As String = {MakeClip(dir, "un.mp4", 1), MakeClip(dir, "deux.mp4", 1)}
+        Answers("Voulez-vous sauvegarder le résultat ?") = DialogResult.No
+        ' Each box is left open while ffmpeg ends its analysis, as a user reading it does.
+        Hold = 2000
+        OnForm(Sub(f) Encode(f, "Loudness", clips))
+        Dim measured = Shown().Where(Function(m) m.StartsWith("Analyse Loudness|Loudness : -") AndAlso Not m.Contains("-70.0"))
+        Assert.Equal(2, measured.Count())
+        Assert.All(measured, Sub(m) Assert.EndsWith(" dBLUFS", m))
     End Sub
 
     <Fact>

@@ -21,6 +21,8 @@ Public Module Harness
     ''' <summary>What to do with another modal window, by its type name (Form6,
     ''' FolderBrowserDialog...). It runs on the window's own thread.</summary>
     Public ReadOnly Dialogs As New Dictionary(Of String, Action(Of Form))
+    ''' <summary>How long, in ms, each message box stays open before it is answered.</summary>
+    Public Hold As Integer
     ''' <summary>The tests, run one after the other on the one UI thread, as the program has one.</summary>
     Private ReadOnly Jobs As New System.Collections.Concurrent.BlockingCollection(Of Action)
 
@@ -108,6 +110,7 @@ Public Module Harness
                          My.Forms.Form5 = Nothing
                          Answers.Clear()
                          Dialogs.Clear()
+                         Hold = 0
                          done.Set()
                      End Try
                  End Sub)
@@ -245,6 +248,7 @@ Public Module Harness
                         SyncLock Messages
                             Messages.Add(window.Text & "|" & text)
                         End SyncLock
+                        Thread.Sleep(Hold)
                         window.Invoke(Sub() window.DialogResult = answer)
                     Else
                         For Each pair In Dialogs.ToArray()
