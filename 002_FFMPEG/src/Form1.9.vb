@@ -51,7 +51,6 @@ Partial Public Class Form1
                     reponse = MessageBox.Show("Voulez-vous faire une nouvelle copie ?", "DVD terminé", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                     If reponse = DialogResult.Yes Then
                         MessageBox.Show("Insérez un nouveau DVD", "Nouvelle copie", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:" + fichierfolder + " -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
                         boxencode.ForeColor = Color.DarkGray
                         boxencode.Text = "Vérification du disque"
 
@@ -60,6 +59,7 @@ Partial Public Class Form1
                             checkdisk()
                         Loop While check
 
+                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:" + fichierfolder + " -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
                         burndvd()
 
                     End If
@@ -264,7 +264,6 @@ Partial Public Class Form1
                     reponse2 = MessageBox.Show("Voulez-vous faire une nouvelle copie ?", "DVD terminé", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                     If reponse2 = DialogResult.Yes Then
                         MessageBox.Show("Insérez un nouveau DVD", "Nouvelle copie", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:" + fichiernom2 + " -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
                         boxencode.ForeColor = Color.DarkGray
                         boxencode.Text = "Vérification du disque"
 
@@ -273,6 +272,7 @@ Partial Public Class Form1
                             checkdisk()
                         Loop While check
 
+                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:" + fichiernom2 + " -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
                         burndvd()
 
                     End If

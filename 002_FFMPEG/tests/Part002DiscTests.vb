@@ -22,16 +22,24 @@ Public Class Part002DiscTests
     End Function
 
     <Fact>
-    Public Sub DVD_is_burnt_onto_a_blank_disc_then_kept()
+    Public Sub DVD_is_burnt_onto_a_blank_disc_then_copied_again_and_kept()
         Dim dir As String = NewFolder("burn")
         Dim clip As String = MakeClip(dir, "clip.mp4")
-        Answers("Voulez-vous faire une nouvelle copie ?") = DialogResult.No
         ChooseInDialog(Path.Combine(dir, "copie"))
+        Hold = 1000
         OnForm(Sub(f)
-                   Encode(f, "DVD", clip)
+                   f.ListBox1.Items.Add(clip)
+                   f.ComboBox1.Text = "DVD"
+                   f.demarrer.PerformClick()
+                   ' The burnt disc goes back in for the new copy: it is asked out, and while the
+                   ' box is open the tray is left empty, a blank disc.
+                   WaitFor(f, Function() Shown().Contains("Lecteur DVD|Veuillez insérer un DVD vierge"))
+                   Answers("Voulez-vous faire une nouvelle copie ?") = DialogResult.No
+                   Directory.Delete(Tray, True)
+                   WaitFor(f, Function() f.demarrer.Enabled)
                    Assert.Equal("Création DVD terminé !", f.boxencode.Text)
                End Sub)
-        Assert.True(File.Exists(Path.Combine(Tray, "VIDEO_TS", "VIDEO_TS.IFO")), "le disque gravé est éjecté")
+        Assert.True(File.Exists(Path.Combine(Tray, "VIDEO_TS", "VIDEO_TS.IFO")), "la nouvelle copie est gravée puis éjectée")
         Assert.Equal("clip", File.ReadAllText(Path.Combine(Tray, ".label")).Trim())
         Assert.True(File.Exists(Path.Combine(dir, "copie", "VIDEO_TS", "VIDEO_TS.IFO")))
         Assert.False(Directory.Exists(Path.Combine(dir, "temp")))
