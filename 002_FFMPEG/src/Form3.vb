@@ -16,6 +16,11 @@ Public Class Form3
     Public Shared manuelinout As String
 
     Private Sub ok_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ok.Click
+        ' Mono's NumericUpDown may leave the text typed into a box out of its Value, so each box
+        ' first takes the text it shows, within its bounds.
+        For Each box As NumericUpDown In {h1, m1, s1, ms1, h2, m2, s2, ms2}
+            box.Value = Math.Max(box.Minimum, Math.Min(box.Maximum, CDec(Val(box.Text))))
+        Next
         start1 = h1.Value.ToString("00")
         start2 = m1.Value.ToString("00")
         start3 = s1.Value.ToString("00")

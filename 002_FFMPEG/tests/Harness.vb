@@ -192,12 +192,13 @@ Public Module Harness
         Return New DragEventArgs(New DataObject(DataFormats.FileDrop, paths), 0, 0, 0, DragDropEffects.All, DragDropEffects.All)
     End Function
 
-    ''' <summary>The next Form3 gets these in and out points (h, min, s, ms each) and OK.</summary>
+    ''' <summary>The next Form3 gets these in and out points (h, min, s, ms each) typed into
+    ''' its boxes, and OK.</summary>
     Public Sub InAndOut(ByVal ParamArray points() As Integer)
         Dialogs("Form3") = Sub(window)
                                Dim boxes() As String = {"h1", "m1", "s1", "ms1", "h2", "m2", "s2", "ms2"}
                                For i As Integer = 0 To 7
-                                   CType(window.Controls(boxes(i)), NumericUpDown).Value = points(i)
+                                   window.Controls(boxes(i)).Text = points(i).ToString()
                                Next
                                CType(window.Controls("ok"), Button).PerformClick()
                            End Sub
