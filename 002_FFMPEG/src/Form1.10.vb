@@ -149,7 +149,7 @@ Partial Public Class Form1
             dloadtitlecomplete()
             If cancelled = True Then Exit Sub
             Dim destdir As String = dest.Text
-            Dim webnamefinal As String = destdir & webname.Replace("""", "")
+            Dim webnamefinal As String = destdir & "\" & webname.Replace("""", "")
             Dim webnameshort As String = webname.Replace("""", "")
             ''* Création dossier temporaire
             Dim subtemp2 As New DirectoryInfo(destdir)

@@ -41,8 +41,8 @@ Public Class Part002WebTests
     End Sub
 
     ''' <summary>Downloads from the address with the Form6 choice given, into a chosen folder.</summary>
-    Private Function Download(ByVal url As String, ByVal choice As String) As String
-        Dim outputs As String = NewFolder("web" & choice)
+    Private Function Download(ByVal url As String, ByVal choice As String, Optional ByVal outputs As String = Nothing) As String
+        If outputs Is Nothing Then outputs = NewFolder("web" & choice)
         ChooseInDialog(outputs)
         Dialogs("Form6") = Sub(window)
                                window.Controls("adresse").Text = url
@@ -59,8 +59,13 @@ Public Class Part002WebTests
     End Function
 
     <Fact>
-    Public Sub Web_video_is_downloaded_into_the_destination()
+    Public Sub Web_video_is_downloaded_into_the_destination_and_asks_before_overwriting()
         Dim outputs As String = Download(address & "clip.mp4", "garder")
+        Assert.Equal(New FileInfo(Path.Combine(served, "clip.mp4")).Length, New FileInfo(Path.Combine(outputs, "clip.mp4")).Length)
+        Assert.False(Directory.Exists(Path.Combine(outputs, "temp")))
+        File.WriteAllText(Path.Combine(outputs, "clip.mp4"), "ancienne copie")
+        Download(address & "clip.mp4", "garder", outputs)
+        Assert.Contains("Le fichier clip.mp4 existe déjà|Voulez-vous écraser le fichier ?", Shown())
         Assert.Equal(New FileInfo(Path.Combine(served, "clip.mp4")).Length, New FileInfo(Path.Combine(outputs, "clip.mp4")).Length)
         Assert.False(Directory.Exists(Path.Combine(outputs, "temp")))
     End Sub
