@@ -108,11 +108,11 @@ Partial Public Class Form1
             If Form2.pass <> Nothing Then
                 ' Both passes write to the same file. Pass 2 overwrites the output of pass 1
                 ' through -y.
-                velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -pass 1 -r " & vrate & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse_2pass.mp4" & Chr(34)
-                velo2 = "-i " & Chr(34) & nomcomplet & Chr(34) & " -pass 2 -r " & vrate & pixels0 & " -vcodec libx264 -aspect 16:9 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse_2pass.mp4" & Chr(34)
+                velo = "-r " & vrate & " -i " & Chr(34) & nomcomplet & Chr(34) & " -pass 1" & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse_2pass.mp4" & Chr(34)
+                velo2 = "-r " & vrate & " -i " & Chr(34) & nomcomplet & Chr(34) & " -pass 2" & pixels0 & " -vcodec libx264 -aspect 16:9 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse_2pass.mp4" & Chr(34)
 
             Else
-                velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -r " & vrate & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse.mp4" & Chr(34)
+                velo = "-r " & vrate & " -i " & Chr(34) & nomcomplet & Chr(34) & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse.mp4" & Chr(34)
                 velo2 = Nothing
             End If
 

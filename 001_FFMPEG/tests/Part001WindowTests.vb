@@ -110,11 +110,14 @@ Public Class Part001WindowTests
                    Assert.Contains("JPEG", Form5.TabControl1.TabPages(0).Controls(0).Text)
                    Assert.Same(f.info, f.ListBox1.ContextMenuStrip)
                    f.settings.PerformClick()
-                   Form2.autotime.Checked = True
+                   SetValue(f, Form2.vpixels, "Source", Form2.Button4)
+                   SetValue(f, Form2.vdebit, "2000", Form2.Button3)
+                   SetValue(f, Form2.frame, "10", Form2.Button6)
                    Form2.compress.Checked = True
                    Encode(f, "Timelapse")
                    Assert.Equal("Timelapse terminé !", f.boxencode.Text)
                End Sub)
-        Assert.True(File.Exists(Path.Combine(dir, "Timelapse.mp4")))
+        ' Each of the 10 images is one frame at the chosen 10 images a second.
+        Assert.Equal("10/1,10", Run("ffprobe", "-v error -count_frames -show_entries stream=avg_frame_rate,nb_read_frames -of csv=p=0 """ & Path.Combine(dir, "Timelapse.mp4") & """").Trim())
     End Sub
 End Class
