@@ -92,7 +92,10 @@ Public Class Part001WindowTests
         Answers("Voulez-vous sauvegarder le résultat ?") = DialogResult.No
         ' Each box is left open while ffmpeg ends its analysis, as a user reading it does.
         Hold = 2000
-        OnForm(Sub(f) Encode(f, "Loudness", clips))
+        OnForm(Sub(f)
+                   Encode(f, "Loudness", clips)
+                   Assert.Equal("Analyse terminée !", f.boxencode.Text)
+               End Sub)
         Dim measured = Shown().Where(Function(m) m.StartsWith("Analyse Loudness|Loudness : -") AndAlso Not m.Contains("-70.0"))
         Assert.Equal(2, measured.Count())
         Assert.All(measured, Sub(m) Assert.EndsWith(" dBLUFS", m))
