@@ -213,7 +213,7 @@ Partial Public Class Form1
             ' WorkerReportsProgress set, or ReportProgress throws.
             progress.ReportProgress(0, debut)
 
-        Loop Until objProcess.HasExited = True
+        Loop Until objProcess.StandardError.EndOfStream
 
         objProcess.WaitForExit()
         Me.cancel.Enabled = False

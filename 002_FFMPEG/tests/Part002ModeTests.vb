@@ -68,11 +68,16 @@ Public Class Part002ModeTests
         Dim clip As String = MakeClip(dir, "clip.mp4")
         Answers("Voulez-vous sauvegarder le résultat ?") = DialogResult.Yes
         ChooseInDialog(Path.Combine(dir, "analyse"))
+        ' The box is left open while ffmpeg ends its analysis, as a user reading it does.
+        Hold = 2000
         OnForm(Sub(f)
                    Encode(f, "Loudness", clip)
                    Assert.Equal("Analyse terminée !", f.boxencode.Text)
                End Sub)
-        Assert.Contains(Shown(), Function(m) m.StartsWith("Analyse Loudness|Loudness : -") AndAlso m.EndsWith(" dBLUFS"))
+        ' The integrated loudness that ffmpeg itself reports for the clip, last in its summary.
+        Dim report As String = Run("sh", "-c ""ffmpeg -nostats -i '" & clip & "' -af ebur128 -f null - 2>&1""")
+        Dim measured As String = report.Substring(report.LastIndexOf("I:") + 2).Split({"LUFS"}, StringSplitOptions.None)(0).Trim()
+        Assert.Contains("Analyse Loudness|Loudness : " & measured & " dBLUFS", Shown())
         Assert.True(File.Exists(Path.Combine(dir, "analyse.webm")))
     End Sub
 
