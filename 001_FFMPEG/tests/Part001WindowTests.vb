@@ -31,6 +31,9 @@ Public Class Part001WindowTests
         Dim clip As String = MakeClip(dir, "clip.mp4", 60, "-s 1920x1080")
         File.WriteAllText(Path.Combine(dir, "clip.mp3"), "gardé")
         Answers("Voulez-vous écraser le fichier ?") = DialogResult.No
+        ' The box is answered after a user's pause, once demarrer has locked the window; answered
+        ' at once, the worker's cancel click could come before the cancel button is enabled.
+        Hold = 1000
         OnForm(Sub(f)
                    Encode(f, "MP3", clip)
                    Assert.Equal("Encodage annulé", f.boxencode.Text)

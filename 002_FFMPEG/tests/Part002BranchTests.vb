@@ -9,6 +9,9 @@ Public Class Part002BranchTests
         Dim other As String = MakeClip(dir, "autre.mp4")
         File.WriteAllText(Path.Combine(dir, "clip.wav"), "gardé")
         Answers("Voulez-vous écraser le fichier ?") = DialogResult.No
+        ' The box is answered after a user's pause, once demarrer has locked the window; answered
+        ' at once, the worker's cancel click could come before the cancel button is enabled.
+        Hold = 1000
         OnForm(Sub(f)
                    Encode(f, "WAV", clip, other)
                    Assert.Equal("Encodage annulé", f.boxencode.Text)
