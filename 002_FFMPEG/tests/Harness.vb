@@ -153,7 +153,11 @@ Public Module Harness
                                     Else
                                         CType(owner, FolderBrowserDialog).SelectedPath = chosen
                                     End If
-                                    controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open" OrElse b.Text = "OK").PerformClick()
+                                    Dim ok As Button = controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open" OrElse b.Text = "OK")
+                                    ' Focus leaves the name box first, as a user's click does, so its caret is gone before
+                                    ' the window beneath repaints: Mono can crash when one thread ends a caret that another draws.
+                                    ok.Focus()
+                                    ok.PerformClick()
                                 End Sub
     End Sub
 
