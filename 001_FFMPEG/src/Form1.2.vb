@@ -46,13 +46,14 @@ Partial Public Class Form1
       '' Création du dossier temporaire
       Dim temp As System.IO.DirectoryInfo
       temp = New System.IO.DirectoryInfo(pp)
-      ' CreateSubdirectory also succeeds when temp already exists. Any existing temp folder in the
-      ' output folder is used and then deleted with all its contents.
-      temp.CreateSubdirectory("temp")
+      ' The working folder takes a name that no folder holds yet, so a user's own temp folder is
+      ' neither used nor deleted.
+      Dim nomtravail As String = Explorateur.nomtemp(pp)
+      temp.CreateSubdirectory(nomtravail)
 
       Dim cacher As System.IO.DirectoryInfo
       Dim dossiertemp As String
-      dossiertemp = pp & "\temp\"
+      dossiertemp = pp & "\" & nomtravail & "\"
 
       ' Dossier temporaire caché
       cacher = New System.IO.DirectoryInfo(dossiertemp)
@@ -71,7 +72,7 @@ Partial Public Class Form1
       Dim nomfin As String
       nomfin = pp & "\" & fichiersansext & "_ProRes_422_HQ.mov"
 
-      dossier = pp & "\temp\" & fichier
+      dossier = pp & "\" & nomtravail & "\" & fichier
 
       Dim encapointdsquot As String
 
@@ -189,11 +190,12 @@ Partial Public Class Form1
       '' Création du dossier temporaire
       Dim temp As System.IO.DirectoryInfo
       temp = New System.IO.DirectoryInfo(pp)
-      temp.CreateSubdirectory("temp")
+      Dim nomtravail As String = Explorateur.nomtemp(pp)
+      temp.CreateSubdirectory(nomtravail)
 
       Dim cacher As System.IO.DirectoryInfo
       Dim dossiertemp As String
-      dossiertemp = pp & "\temp\"
+      dossiertemp = pp & "\" & nomtravail & "\"
 
       ' Dossier temporaire caché
       cacher = New System.IO.DirectoryInfo(dossiertemp)
@@ -210,7 +212,7 @@ Partial Public Class Form1
       Dim nomfin As String
       nomfin = pp & "\" & fichiersansext & "_ProRes_422.mov"
 
-      dossier = pp & "\temp\" & fichier
+      dossier = pp & "\" & nomtravail & "\" & fichier
 
       Dim encapointdsquot As String
 
@@ -313,10 +315,11 @@ Partial Public Class Form1
       '' Création du dossier temporaire
       Dim temp As System.IO.DirectoryInfo
       temp = New System.IO.DirectoryInfo(pp)
-      temp.CreateSubdirectory("temp")
+      Dim nomtravail As String = Explorateur.nomtemp(pp)
+      temp.CreateSubdirectory(nomtravail)
       Dim cacher As System.IO.DirectoryInfo
       Dim dossiertemp As String
-      dossiertemp = pp & "\temp\"
+      dossiertemp = pp & "\" & nomtravail & "\"
 
       ' Dossier temporaire caché
       cacher = New System.IO.DirectoryInfo(dossiertemp)
@@ -326,7 +329,7 @@ Partial Public Class Form1
       temps = dossiertemp & fichier & ".mov"
       Dim fichiersansext As String
       fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
-      dossier = pp & "\temp\" & fichier
+      dossier = pp & "\" & nomtravail & "\" & fichier
 
       Dim timecode1 As String = Form2.timecode1
       Dim timecode2 As String = Form2.timecode2
@@ -481,11 +484,12 @@ Partial Public Class Form1
       '' Création du dossier temporaire
       Dim temp As System.IO.DirectoryInfo
       temp = New System.IO.DirectoryInfo(pp)
-      temp.CreateSubdirectory("temp")
+      Dim nomtravail As String = Explorateur.nomtemp(pp)
+      temp.CreateSubdirectory(nomtravail)
 
       Dim cacher As System.IO.DirectoryInfo
       Dim dossiertemp As String
-      dossiertemp = pp & "\temp\"
+      dossiertemp = pp & "\" & nomtravail & "\"
 
       ' Dossier temporaire caché
       cacher = New System.IO.DirectoryInfo(dossiertemp)
@@ -503,7 +507,7 @@ Partial Public Class Form1
       Dim nomfin As String
       nomfin = pp & "\" & fichiersansext & "_H.264.mp4"
 
-      dossier = pp & "\temp\" & fichier
+      dossier = pp & "\" & nomtravail & "\" & fichier
 
       Dim pixformat As String
       pixformat = "-pix_fmt yuv420p"

@@ -56,11 +56,12 @@ Partial Public Class Form1
 
             Dim ApplicationPath As New DirectoryInfo(destdirectory)
 
-            ' CreateSubdirectory does nothing if temp already exists. It is needed on every pass
-            ' because each way out of the loop body deletes it.
-            ApplicationPath.CreateSubdirectory("temp")
+            ' A new working folder is needed on every pass because each way out of the loop body
+            ' deletes it; its name is one that no folder holds yet.
+            Dim nomtravail As String = Explorateur.nomtemp(destdirectory)
+            ApplicationPath.CreateSubdirectory(nomtravail)
 
-            outrep = destdirectory & "\temp\"
+            outrep = destdirectory & "\" & nomtravail & "\"
 
             Dim tempdir = New DirectoryInfo(outrep)
 
@@ -78,7 +79,7 @@ Partial Public Class Form1
 
             h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
 
-            inputpath = destdirectory & "\temp\" & outdestframe
+            inputpath = destdirectory & "\" & nomtravail & "\" & outdestframe
 
             Dim pixfmt As String
             Dim yadif As String
@@ -197,9 +198,10 @@ Partial Public Class Form1
 
             Dim ApplicationPath As New DirectoryInfo(destdirectory)
 
-            ApplicationPath.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(destdirectory)
+            ApplicationPath.CreateSubdirectory(nomtravail)
 
-            outrep = destdirectory & "\temp\"
+            outrep = destdirectory & "\" & nomtravail & "\"
 
             Dim tempdir = New DirectoryInfo(outrep)
 
@@ -211,7 +213,7 @@ Partial Public Class Form1
 
             h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
 
-            inputpath = destdirectory & "\temp\" & outdestframe
+            inputpath = destdirectory & "\" & nomtravail & "\" & outdestframe
 
             Dim pixfmt As String
             Dim yadif As String
@@ -310,9 +312,10 @@ Partial Public Class Form1
 
             Dim ApplicationPath As New DirectoryInfo(destdirectory)
 
-            ApplicationPath.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(destdirectory)
+            ApplicationPath.CreateSubdirectory(nomtravail)
 
-            outrep = destdirectory & "\temp\"
+            outrep = destdirectory & "\" & nomtravail & "\"
 
             Dim tempdir = New DirectoryInfo(outrep)
 
@@ -324,7 +327,7 @@ Partial Public Class Form1
 
             h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
 
-            inputpath = destdirectory & "\temp\" & outdestframe
+            inputpath = destdirectory & "\" & nomtravail & "\" & outdestframe
 
             Dim pixfmt As String
             Dim yadif As String

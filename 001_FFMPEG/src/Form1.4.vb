@@ -66,13 +66,13 @@ Partial Public Class Form1
             Dim fileName As String = System.IO.Path.GetFileName(item)
 
             Dim di As New DirectoryInfo(dossier)
-            ' Creating an existing subdirectory does not fail, so a leftover temp folder is
-            ' reused.
-            di.CreateSubdirectory("temp")
+            ' An existing temp folder is left alone: the working folder takes a free name.
+            Dim nomtravail As String = Explorateur.nomtemp(dossier)
+            di.CreateSubdirectory(nomtravail)
 
             Dim Folder As String
 
-            Folder = dossier & "\temp\"
+            Folder = dossier & "\" & nomtravail & "\"
 
             Dim MyFolderInfo As New DirectoryInfo(Folder)
 
@@ -89,7 +89,7 @@ Partial Public Class Form1
             ' name shorter than four characters throws.
             videoname = fileName.Substring(0, fileName.Length - 4)
 
-            Dim myvideo As String = dossier & "\temp\" & fileName
+            Dim myvideo As String = dossier & "\" & nomtravail & "\" & fileName
             Dim color As String
 
             If Form2.color = Nothing Then

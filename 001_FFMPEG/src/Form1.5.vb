@@ -235,8 +235,9 @@ Partial Public Class Form1
             Dim dossier As String = Path.GetDirectoryName(c)
             Dim nom As String = (Path.GetFileName(c))
             Dim allo As New DirectoryInfo(dossier)
-            allo.CreateSubdirectory("temp")
-            Dim temp As String = dossier & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dossier)
+            allo.CreateSubdirectory(nomtravail)
+            Dim temp As String = dossier & "\" & nomtravail & "\"
 
             Dim hidden As New DirectoryInfo(temp)
             ' The assignment replaces the folder's whole attribute set with Hidden rather than
@@ -248,7 +249,7 @@ Partial Public Class Form1
             ' outside the Try.
             Dim namef As String = nom.Substring(0, nom.Length - 4)
             Dim final As String = dossier & "\" & namef & "_loudness.webm"
-            Dim sourcemp4 As String = dossier & "\temp\" & nom
+            Dim sourcemp4 As String = dossier & "\" & nomtravail & "\" & nom
             Dim tc As String
             ' If start and length are both set, the output is trimmed with -ss and -t. For
             ' example, 00,01,30,500 gives -ss 00:01:30.500. With a start alone only -ss is passed,
@@ -358,14 +359,15 @@ Partial Public Class Form1
             ' Here temp is created under the destination folder, while the loudness pass creates
             ' it under the source folder.
             Dim allo As New DirectoryInfo(dest1)
-            allo.CreateSubdirectory("temp")
-            Dim temp As String = dest1 & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dest1)
+            allo.CreateSubdirectory(nomtravail)
+            Dim temp As String = dest1 & "\" & nomtravail & "\"
 
             Dim hidden As New DirectoryInfo(temp)
             hidden.Attributes = FileAttributes.Hidden
             Dim destfile As String = temp & nom & ".mov"
             Dim namef As String = nom.Substring(0, nom.Length - 4)
-            Dim sourcemp4 As String = dest1 & "\temp\" & nom
+            Dim sourcemp4 As String = dest1 & "\" & nomtravail & "\" & nom
             Dim tc As String
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
                 tc = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & "")

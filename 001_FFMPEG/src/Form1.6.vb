@@ -52,10 +52,11 @@ Partial Public Class Form1
 
             'création de dossier temporaire
             Dim tempdir As New DirectoryInfo(appdir)
-            ' CreateSubdirectory does not fail when temp already exists. The folder is deleted
-            ' after every file, so each file starts with an empty one.
-            tempdir.CreateSubdirectory("temp")
-            Dim temppath As String = appdir & "\temp\"
+            ' The working folder takes a name that no folder holds yet. It is deleted after every
+            ' file, so each file starts with an empty one.
+            Dim nomtravail As String = Explorateur.nomtemp(appdir)
+            tempdir.CreateSubdirectory(nomtravail)
+            Dim temppath As String = appdir & "\" & nomtravail & "\"
             Dim tempdir2 As New DirectoryInfo(temppath)
             ' This assignment replaces all attributes with Hidden alone.
             tempdir2.Attributes = FileAttributes.Hidden
@@ -64,7 +65,7 @@ Partial Public Class Form1
             ' three-letter extension.
             Dim nom As String = nomfichier.Substring(0, nomfichier.Length - 4)
             Dim destination As String = appdir & "\" & nom & ".jpg"
-            Dim temp As String = appdir & "\temp\" & nomfichier
+            Dim temp As String = appdir & "\" & nomtravail & "\" & nomfichier
 
             'Paramètres de temps
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
@@ -150,14 +151,15 @@ Partial Public Class Form1
             End If
             Dim nomfichier As String = Path.GetFileName(fichier)
             Dim tempdir As New DirectoryInfo(appdir)
-            tempdir.CreateSubdirectory("temp")
-            Dim temppath As String = appdir & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(appdir)
+            tempdir.CreateSubdirectory(nomtravail)
+            Dim temppath As String = appdir & "\" & nomtravail & "\"
             Dim tempdir2 As New DirectoryInfo(temppath)
             tempdir2.Attributes = FileAttributes.Hidden
             Dim nomtemp As String = temppath & nomfichier & ".mpg"
             Dim nom As String = nomfichier.Substring(0, nomfichier.Length - 4)
             Dim destination As String = appdir & "\" & nom & "_DVD.mpg"
-            Dim temp As String = appdir & "\temp\" & nomfichier
+            Dim temp As String = appdir & "\" & nomtravail & "\" & nomfichier
 
             'Paramètres de temps
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then

@@ -44,8 +44,9 @@ Partial Public Class Form1
             End If
             Dim destination As String = System.IO.Path.GetFileName(line)
             Dim temp As New System.IO.DirectoryInfo(dst)
-            temp.CreateSubdirectory("temp")
-            chemin = dst + "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dst)
+            temp.CreateSubdirectory(nomtravail)
+            chemin = dst + "\" + nomtravail + "\"
             Dim tempD As New System.IO.DirectoryInfo(chemin)
             tempD.Attributes = IO.FileAttributes.Hidden
             Dim nx As String = System.IO.Path.GetFileNameWithoutExtension(destination)
@@ -132,8 +133,9 @@ Partial Public Class Form1
             End If
             destination = System.IO.Path.GetFileName(line)
             temp = New System.IO.DirectoryInfo(dst)
-            temp.CreateSubdirectory("temp")
-            chemin = dst + "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dst)
+            temp.CreateSubdirectory(nomtravail)
+            chemin = dst + "\" + nomtravail + "\"
             tempD = New System.IO.DirectoryInfo(chemin)
             tempD.Attributes = IO.FileAttributes.Hidden
             ' Temp output is the full source name plus ".mp4" ("clip.avi" becomes
@@ -143,7 +145,7 @@ Partial Public Class Form1
             ' Removing four characters assumes a three-letter extension; "clip.avi" gives
             ' "clip.mp4" in dst.
             finaldst = dst + "\" + pasExt + ".mp4"
-            fichier = dst & "\temp\" & destination
+            fichier = dst & "\" & nomtravail & "\" & destination
 
             If System.IO.File.Exists(finaldst) Then
                 result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & pasExt & ".mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
@@ -242,8 +244,9 @@ Partial Public Class Form1
             temp = New System.IO.DirectoryInfo(dst)
             ' The temp subfolder is created inside the output folder, so the final move stays on
             ' the same volume.
-            temp.CreateSubdirectory("temp")
-            chemin = dst + "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dst)
+            temp.CreateSubdirectory(nomtravail)
+            chemin = dst + "\" + nomtravail + "\"
             tempD = New System.IO.DirectoryInfo(chemin)
             ' Assigning Attributes replaces every existing attribute with Hidden alone; it does
             ' not add Hidden to them.
@@ -253,7 +256,7 @@ Partial Public Class Form1
             ' "clip.avi" gives "clip" and the final name "clip_DNxHD_36.mov".
             pasExt = destination.Substring(0, destination.Length - 4)
             finaldst = dst + "\" + pasExt + "_DNxHD_36.mov"
-            fichier = dst & "\temp\" & destination
+            fichier = dst & "\" & nomtravail & "\" & destination
             ' si écart défini
             If Form3.start1 <> Nothing _
             And Form3.start2 <> Nothing _
@@ -392,14 +395,15 @@ Partial Public Class Form1
             End If
             destination = System.IO.Path.GetFileName(line)
             temp = New System.IO.DirectoryInfo(dst)
-            temp.CreateSubdirectory("temp")
-            chemin = dst + "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dst)
+            temp.CreateSubdirectory(nomtravail)
+            chemin = dst + "\" + nomtravail + "\"
             tempD = New System.IO.DirectoryInfo(chemin)
             tempD.Attributes = IO.FileAttributes.Hidden
             avi = chemin + destination + ".mov"
             pasExt = destination.Substring(0, destination.Length - 4)
             finaldst = dst + "\" + pasExt + "_DNxHD_120.mov"
-            fichier = dst & "\temp\" & destination
+            fichier = dst & "\" & nomtravail & "\" & destination
 
             ' si écart défini
             If Form3.start1 <> Nothing _
@@ -518,14 +522,15 @@ Partial Public Class Form1
             End If
             destination = System.IO.Path.GetFileName(line)
             temp = New System.IO.DirectoryInfo(dst)
-            temp.CreateSubdirectory("temp")
-            chemin = dst + "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dst)
+            temp.CreateSubdirectory(nomtravail)
+            chemin = dst + "\" + nomtravail + "\"
             tempD = New System.IO.DirectoryInfo(chemin)
             tempD.Attributes = IO.FileAttributes.Hidden
             avi = chemin + destination + ".mov"
             pasExt = destination.Substring(0, destination.Length - 4)
             finaldst = dst + "\" + pasExt + "_DNxHD_185_X.mov"
-            fichier = dst & "\temp\" & destination
+            fichier = dst & "\" & nomtravail & "\" & destination
 
             ' si écart défini
             If Form3.start1 <> Nothing _

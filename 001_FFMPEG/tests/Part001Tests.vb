@@ -28,6 +28,8 @@ Public Class Part001Tests
     Public Sub Mode_writes_its_output_beside_the_source_and_opens_its_folder(ByVal mode As String, ByVal source As String, ByVal sourceOptions As String, ByVal output As String, ByVal status As String)
         Dim dir As String = NewFolder(mode.Replace(" ", "").Replace("(", "").Replace(")", ""))
         Dim clip As String = MakeClip(dir, source, 1, sourceOptions)
+        ' A folder of the user's named temp stands beside the sources.
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(dir, "temp")).FullName, "mien.txt"), "à moi")
         Dim opened() As String = FoldersOpened(Sub() OnForm(Sub(f)
                                                                  f.CheckBox2.Checked = True
                                                                  Encode(f, mode, clip)
@@ -35,7 +37,8 @@ Public Class Part001Tests
                                                              End Sub))
         Assert.Equal({dir}, opened)
         Assert.True(File.Exists(Path.Combine(dir, output)), output & " manque")
-        Assert.False(Directory.Exists(Path.Combine(dir, "temp")))
+        Assert.Equal("à moi", File.ReadAllText(Path.Combine(dir, "temp", "mien.txt")))
+        Assert.False(Directory.Exists(Path.Combine(dir, "temp1")))
     End Sub
 
     <Fact>

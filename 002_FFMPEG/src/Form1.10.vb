@@ -101,8 +101,9 @@ Partial Public Class Form1
         If cancelled = True Then Exit Sub
         Dim destdir As String = dest.Text
         Dim subtemp As New DirectoryInfo(destdir)
-        subtemp.CreateSubdirectory("temp")
-        Dim subtemp2 As New DirectoryInfo(destdir & "\temp\")
+        Dim nomtravail As String = Explorateur.nomtemp(destdir)
+        subtemp.CreateSubdirectory(nomtravail)
+        Dim subtemp2 As New DirectoryInfo(destdir & "\" & nomtravail & "\")
         ' This assignment replaces any other attributes of the folder with Hidden alone.
         subtemp2.Attributes = FileAttributes.Hidden
         boxencode.Text = "CD en cours : " & drive
@@ -112,19 +113,19 @@ Partial Public Class Form1
             ' after both have run.
             objripcd.StartInfo.Arguments = "-J -no-infofile " & drive
             ripaudio()
-            objripcd.StartInfo.Arguments = "-H -alltracks """ & destdir & "\temp\" & "Titre.wav"" -no-infofile -device " & disk
+            objripcd.StartInfo.Arguments = "-H -alltracks """ & destdir & "\" & nomtravail & "\" & "Titre.wav"" -no-infofile -device " & disk
             ripaudio()
             If cancelled = True Then
-                My.Computer.FileSystem.DeleteDirectory(destdir & "\temp\", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(destdir & "\" & nomtravail & "\", FileIO.DeleteDirectoryOption.DeleteAllContents)
                 Exit Sub
             End If
             ' Tracks reach the destination only after the whole rip has finished. MoveFile throws
             ' if a file of the same name is already there, which sends control to the Catch.
-            For Each s As String In Directory.GetFiles(destdir & "\temp\")
+            For Each s As String In Directory.GetFiles(destdir & "\" & nomtravail & "\")
                 Dim source As String = System.IO.Path.GetFileName(s)
                 My.Computer.FileSystem.MoveFile(s, destdir & "\" & source)
             Next
-        Catch : My.Computer.FileSystem.DeleteDirectory(destdir & "\temp\", FileIO.DeleteDirectoryOption.DeleteAllContents)
+        Catch : My.Computer.FileSystem.DeleteDirectory(destdir & "\" & nomtravail & "\", FileIO.DeleteDirectoryOption.DeleteAllContents)
             cancelled = True
             MessageBox.Show("Problème de récupération", "Erreur CD", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
@@ -153,13 +154,14 @@ Partial Public Class Form1
             Dim webnameshort As String = webname.Replace("""", "")
             ''* Création dossier temporaire
             Dim subtemp2 As New DirectoryInfo(destdir)
-            subtemp2.CreateSubdirectory("temp")
-            Dim subtempdir As String = destdir & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(destdir)
+            subtemp2.CreateSubdirectory(nomtravail)
+            Dim subtempdir As String = destdir & "\" & nomtravail & "\"
             Dim subtemp As New DirectoryInfo(subtempdir)
             subtemp.Attributes = FileAttributes.Hidden
             ' The download goes into the hidden temp folder and is moved out only once it
             ' succeeds. Cancelling or failing removes temp, so destdir is left untouched.
-            Dim destinationtemp As String = destdir & "\temp\" & webnameshort
+            Dim destinationtemp As String = destdir & "\" & nomtravail & "\" & webnameshort
             If File.Exists(webnamefinal) Then
                 Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & System.IO.Path.GetFileName(webnamefinal) & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If reponse = DialogResult.No Then
@@ -188,7 +190,7 @@ Partial Public Class Form1
             End Try
             ' Only the last extension is removed, e.g. "clip.webm" becomes "clip".
             Dim webnamefilename As String = System.IO.Path.GetFileNameWithoutExtension(webnameshort)
-            Dim webnametempfinal As String = destdir & "\temp\" & webnameshort
+            Dim webnametempfinal As String = destdir & "\" & nomtravail & "\" & webnameshort
             ''*** Mp3
             If Form6.mp3 = 1 Then
                 Dim destinationfinal As String = destdir & "\" & webnamefilename & ".mp3"

@@ -546,12 +546,13 @@ Partial Public Class Form1
 
             Dim name As String = System.IO.Path.GetFileName(fichiers) 'Nom fichier avec extension
             Dim pardefaut As New DirectoryInfo(fileuse)
-            ' CreateSubdirectory does nothing if temp already exists, so repeated files reuse one
-            ' hidden folder.
-            pardefaut.CreateSubdirectory("temp")
+            ' The working folder takes a name that no folder holds yet, so a user's own temp
+            ' folder is neither used nor deleted.
+            Dim nomtravail As String = Explorateur.nomtemp(fileuse)
+            pardefaut.CreateSubdirectory(nomtravail)
 
 
-            Dim repertoireTempo As String = fileuse & "\temp\"
+            Dim repertoireTempo As String = fileuse & "\" & nomtravail & "\"
             Dim filetemp As New DirectoryInfo(repertoireTempo)
             filetemp.Attributes = FileAttributes.Hidden
             ' The temp name keeps the source extension, for example "clip.mov" becomes
@@ -562,7 +563,7 @@ Partial Public Class Form1
             Dim namesansext As String = System.IO.Path.GetFileNameWithoutExtension(name)
 
             desti = (fileuse & "\" & namesansext & ".wav")
-            Dim sansexts As String = (fileuse & "\temp\" & name)
+            Dim sansexts As String = (fileuse & "\" & nomtravail & "\" & name)
             Dim dureepoint As String
 
             ' Trim options come from Form3. With start and length set, "00","01","30","5" and

@@ -30,8 +30,9 @@ Partial Public Class Form1
             ' The encode goes into a hidden temp subfolder of the destination, and only a finished
             ' file is moved to its final name. This keeps a partial output from replacing an
             ' existing file.
-            destdir.CreateSubdirectory("temp")
-            Dim destdir2 As String = dest_path & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dest_path)
+            destdir.CreateSubdirectory(nomtravail)
+            Dim destdir2 As String = dest_path & "\" & nomtravail & "\"
             Dim dInfo As New IO.DirectoryInfo(destdir2)
             dInfo.Attributes = IO.FileAttributes.Hidden
             Dim filefin As String = destdir2 & fileName & ".mp3"
@@ -39,7 +40,7 @@ Partial Public Class Form1
             ' Final name is the source name with its extension swapped, e.g. "C:\v\clip.avi" gives
             ' "C:\v\clip.mp3".
             Dim Exists As String = dest_path & "\" & nom30 & ".mp3"
-            Dim fileout As String = dest_path & "\temp\" & fileName
+            Dim fileout As String = dest_path & "\" & nomtravail & "\" & fileName
 
             'récupération de la translation
 
@@ -160,14 +161,15 @@ Partial Public Class Form1
 
             Dim fileName As String = IO.Path.GetFileName(foo)
             Dim destdir As IO.DirectoryInfo = New IO.DirectoryInfo(dest_path)
-            destdir.CreateSubdirectory("temp")
-            Dim destdir2 As String = dest_path & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dest_path)
+            destdir.CreateSubdirectory(nomtravail)
+            Dim destdir2 As String = dest_path & "\" & nomtravail & "\"
             Dim dInfo As New IO.DirectoryInfo(destdir2)
             dInfo.Attributes = IO.FileAttributes.Hidden
             Dim filefin As String = destdir2 & fileName & ".mp4"
             Dim nom30 As String = IO.Path.GetFileNameWithoutExtension(fileName)
             Dim Exists As String = dest_path & "\" & nom30 & ".mp4"
-            Dim fileout As String = dest_path & "\temp\" & fileName
+            Dim fileout As String = dest_path & "\" & nomtravail & "\" & fileName
 
             If IO.File.Exists(Exists) Then
                 Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom30 & ".mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
@@ -273,8 +275,9 @@ Partial Public Class Form1
 
             Dim fileName As String = IO.Path.GetFileName(foo)
             Dim destdir As IO.DirectoryInfo = New IO.DirectoryInfo(dest_path)
-            destdir.CreateSubdirectory("temp")
-            Dim destdir2 As String = dest_path & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dest_path)
+            destdir.CreateSubdirectory(nomtravail)
+            Dim destdir2 As String = dest_path & "\" & nomtravail & "\"
             Dim dInfo As New IO.DirectoryInfo(destdir2)
             dInfo.Attributes = IO.FileAttributes.Hidden
             Dim filefin As String = destdir2 & fileName & ".mov"
@@ -283,7 +286,7 @@ Partial Public Class Form1
             ' For example, "C:\v\clip.mxf" goes through "C:\v\temp\clip.mxf.mov" to
             ' "C:\v\clip_DNxHD_36.mov".
             Dim Exists As String = dest_path & "\" & nom30 & "_DNxHD_36" & ".mov"
-            Dim fileout As String = dest_path & "\temp\" & fileName
+            Dim fileout As String = dest_path & "\" & nomtravail & "\" & fileName
 
             'récupération de la translation
 
@@ -422,15 +425,16 @@ Partial Public Class Form1
 
             Dim fileName As String = IO.Path.GetFileName(foo)
             Dim destdir As IO.DirectoryInfo = New IO.DirectoryInfo(dest_path)
-            destdir.CreateSubdirectory("temp")
-            Dim destdir2 As String = dest_path & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(dest_path)
+            destdir.CreateSubdirectory(nomtravail)
+            Dim destdir2 As String = dest_path & "\" & nomtravail & "\"
             Dim dInfo As New IO.DirectoryInfo(destdir2)
             dInfo.Attributes = IO.FileAttributes.Hidden
             Dim filefin As String = destdir2 & fileName & ".mov"
             Dim nom30 As String = IO.Path.GetFileNameWithoutExtension(fileName)
             ' The 120 suffix lets both DNxHD variants of one source sit side by side.
             Dim Exists As String = dest_path & "\" & nom30 & "_DNxHD_120" & ".mov"
-            Dim fileout As String = dest_path & "\temp\" & fileName
+            Dim fileout As String = dest_path & "\" & nomtravail & "\" & fileName
 
             'récupération de la translation
 

@@ -57,10 +57,11 @@ Partial Public Class Form1
             nomfichier = Path.GetFileName(fichier)
 
             Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
-            ' CreateSubdirectory does not fail if temp already exists.
-            repertoiretemp.CreateSubdirectory("temp")
+            ' The working folder takes a name that no folder holds yet.
+            Dim nomtravail As String = Explorateur.nomtemp(repertoirefinal)
+            repertoiretemp.CreateSubdirectory(nomtravail)
 
-            Dim temp2 As String = repertoirefinal + "\temp\"
+            Dim temp2 As String = repertoirefinal + "\" + nomtravail + "\"
 
             Dim myDir As New DirectoryInfo(temp2)
             ' Assigning Attributes replaces the folder's attributes rather than adding Hidden to
@@ -72,7 +73,7 @@ Partial Public Class Form1
             destination_fichiertemp = temp2 + nomfichier + ".mov"
             nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
             destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_DNxHD_185_X.mov"
-            fichierfinal = repertoirefinal + "\temp\" + nomfichier
+            fichierfinal = repertoirefinal + "\" + nomtravail + "\" + nomfichier
 
             ' Length is used only when all four start parts are also set. A length without a start
             ' is ignored.
@@ -200,9 +201,10 @@ Partial Public Class Form1
             nomfichier = Path.GetFileName(fichier)
 
             Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
-            repertoiretemp.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(repertoirefinal)
+            repertoiretemp.CreateSubdirectory(nomtravail)
 
-            Dim temp2 As String = repertoirefinal + "\temp\"
+            Dim temp2 As String = repertoirefinal + "\" + nomtravail + "\"
 
             Dim myDir As New DirectoryInfo(temp2)
             myDir.Attributes = FileAttributes.Hidden
@@ -210,7 +212,7 @@ Partial Public Class Form1
             destination_fichiertemp = temp2 + nomfichier + ".mov"
             nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
             destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_ProRes_422_HQ.mov"
-            fichierfinal = repertoirefinal + "\temp\" + nomfichier
+            fichierfinal = repertoirefinal + "\" + nomtravail + "\" + nomfichier
 
 
             If (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) And (Not Form3.length1 = Nothing) And (Not Form3.length2 = Nothing) And (Not Form3.length3 = Nothing) And (Not Form3.length4 = Nothing) Then
@@ -304,9 +306,10 @@ Partial Public Class Form1
             nomfichier = Path.GetFileName(fichier)
 
             Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
-            repertoiretemp.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(repertoirefinal)
+            repertoiretemp.CreateSubdirectory(nomtravail)
 
-            Dim temp2 As String = repertoirefinal + "\temp\"
+            Dim temp2 As String = repertoirefinal + "\" + nomtravail + "\"
 
             Dim myDir As New DirectoryInfo(temp2)
             myDir.Attributes = FileAttributes.Hidden
@@ -314,7 +317,7 @@ Partial Public Class Form1
             destination_fichiertemp = temp2 + nomfichier + ".mov"
             nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
             destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_ProRes_422.mov"
-            fichierfinal = repertoirefinal + "\temp\" + nomfichier
+            fichierfinal = repertoirefinal + "\" + nomtravail + "\" + nomfichier
 
             If (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) And (Not Form3.length1 = Nothing) And (Not Form3.length2 = Nothing) And (Not Form3.length3 = Nothing) And (Not Form3.length4 = Nothing) Then
                 temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""

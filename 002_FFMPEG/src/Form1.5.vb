@@ -64,10 +64,11 @@ Partial Public Class Form1
             Dim remdiraudiolimpid As String = Path.GetFileName(fileName)
 
             Dim mainDir As New DirectoryInfo(sourcedir)
-            ' Does not fail if temp already exists from an earlier file.
-            mainDir.CreateSubdirectory("temp")
+            ' The working folder takes a name that no folder holds yet.
+            Dim nomtravail As String = Explorateur.nomtemp(sourcedir)
+            mainDir.CreateSubdirectory(nomtravail)
 
-            Dim tempdir As String = sourcedir & "\temp" & "\"
+            Dim tempdir As String = sourcedir & "\" & nomtravail & "\"
             Dim reptemp As New DirectoryInfo(tempdir)
             ' This assignment replaces the whole attribute set rather than adding Hidden to it.
             reptemp.Attributes = IO.FileAttributes.Hidden
@@ -77,7 +78,7 @@ Partial Public Class Form1
             Dim remdiraudio As String = tempdir & remdiraudiolimpid & ".mov"
 
             fichier_sans_extension = Path.GetFileNameWithoutExtension(remdiraudiolimpid)
-            fichierfinal = sourcedir & "\temp" & "\" & remdiraudiolimpid
+            fichierfinal = sourcedir & "\" & nomtravail & "\" & remdiraudiolimpid
 
             tcode1 = Form2.timecode1
             tcode2 = Form2.timecode2
@@ -263,9 +264,10 @@ Partial Public Class Form1
             Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
 
             Dim Commain As New DirectoryInfo(ComSourcedir)
-            Commain.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(ComSourcedir)
+            Commain.CreateSubdirectory(nomtravail)
 
-            Dim Comtemp As String = ComSourcedir & "\temp" & "\"
+            Dim Comtemp As String = ComSourcedir & "\" & nomtravail & "\"
             Dim ComCom As New DirectoryInfo(Comtemp)
             ComCom.Attributes = IO.FileAttributes.Hidden
 
@@ -274,7 +276,7 @@ Partial Public Class Form1
             Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
             ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
             fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
-            Comfichierfinal = ComSourcedir & "\temp" & "\" & ComRemdiraudiolimpid
+            Comfichierfinal = ComSourcedir & "\" & nomtravail & "\" & ComRemdiraudiolimpid
             ' Forces 4:2:0 chroma, so sources in other pixel formats still give an output common
             ' H.264 players decode.
             remineter = "-pix_fmt yuv420p"
@@ -389,16 +391,17 @@ Partial Public Class Form1
             Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
 
             Dim Commain As New DirectoryInfo(ComSourcedir)
-            Commain.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(ComSourcedir)
+            Commain.CreateSubdirectory(nomtravail)
 
-            Dim Comtemp As String = ComSourcedir & "\temp" & "\"
+            Dim Comtemp As String = ComSourcedir & "\" & nomtravail & "\"
             Dim ComCom As New DirectoryInfo(Comtemp)
             ComCom.Attributes = IO.FileAttributes.Hidden
 
             Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
             ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
             fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
-            Comfichierfinal = ComSourcedir & "\temp" & "\" & ComRemdiraudiolimpid
+            Comfichierfinal = ComSourcedir & "\" & nomtravail & "\" & ComRemdiraudiolimpid
             remineter = "-pix_fmt yuv420p"
             ' The string entrelace is converted to a number for this comparison.
             If entrelace = 1 Then
@@ -507,16 +510,17 @@ Partial Public Class Form1
             Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
 
             Dim Commain As New DirectoryInfo(ComSourcedir)
-            Commain.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(ComSourcedir)
+            Commain.CreateSubdirectory(nomtravail)
 
-            Dim Comtemp As String = ComSourcedir & "\temp" & "\"
+            Dim Comtemp As String = ComSourcedir & "\" & nomtravail & "\"
             Dim ComCom As New DirectoryInfo(Comtemp)
             ComCom.Attributes = IO.FileAttributes.Hidden
 
             Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
             ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
             fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
-            Comfichierfinal = ComSourcedir & "\temp" & "\" & ComRemdiraudiolimpid
+            Comfichierfinal = ComSourcedir & "\" & nomtravail & "\" & ComRemdiraudiolimpid
             remineter = "-pix_fmt yuv420p"
             ' The string entrelace is converted to a number for this comparison.
             If entrelace = 1 Then

@@ -49,10 +49,11 @@ Partial Public Class Form1
             filename = Path.GetFileName(row)
 
             Dim WorkFolder As New DirectoryInfo(dest) 'creation du dossier temps
-            ' CreateSubdirectory does not fail if temp already exists.
-            WorkFolder.CreateSubdirectory("temp")
+            ' The working folder takes a name that no folder holds yet.
+            Dim nomtravail As String = Explorateur.nomtemp(dest)
+            WorkFolder.CreateSubdirectory(nomtravail)
             Dim temp As String
-            temp = dest & "\temp\"
+            temp = dest & "\" & nomtravail & "\"
             Dim TempFolder As New DirectoryInfo(temp) 'caché
             ' Assigning the attributes replaces the folder's other attributes; it does not add
             ' Hidden to them.
@@ -70,7 +71,7 @@ Partial Public Class Form1
             target = dest & "\" & name & "_H.264" & ComboBox2.Text
 
             Dim tempSource As String
-            tempSource = dest & "\temp\" & filename
+            tempSource = dest & "\" & nomtravail & "\" & filename
 
             '########Definie la couleur ########
             Dim P_color As String
@@ -205,9 +206,10 @@ Partial Public Class Form1
             filename = Path.GetFileName(row)
 
             Dim WorkFolder As New DirectoryInfo(dest) 'creation du dossier temps
-            WorkFolder.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(dest)
+            WorkFolder.CreateSubdirectory(nomtravail)
             Dim temp As String
-            temp = dest & "\temp\"
+            temp = dest & "\" & nomtravail & "\"
             Dim TempFolder As New DirectoryInfo(temp) 'caché
             TempFolder.Attributes = FileAttributes.Hidden
             Dim T_target As String
@@ -219,7 +221,7 @@ Partial Public Class Form1
             name = Path.GetFileNameWithoutExtension(filename)
 
             Dim tempSource As String
-            tempSource = dest & "\temp\" & filename
+            tempSource = dest & "\" & nomtravail & "\" & filename
 
             '########Definie la couleur SI elle existe########
             Dim P_color As String

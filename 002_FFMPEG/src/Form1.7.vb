@@ -241,8 +241,9 @@ Partial Public Class Form1
             Dim di As New IO.DirectoryInfo(src)
             ' Each source folder gets a hidden temp folder that is deleted on every exit path,
             ' along with anything else inside it.
-            di.CreateSubdirectory("temp")
-            Dim dirtemp As String = src & "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(src)
+            di.CreateSubdirectory(nomtravail)
+            Dim dirtemp As String = src & "\" & nomtravail & "\"
             Dim fileatt As DirectoryInfo = New DirectoryInfo(dirtemp)
             fileatt.Attributes = FileAttributes.Hidden
             Dim dstfile As String = dirtemp & filename & ".webm"
@@ -250,7 +251,7 @@ Partial Public Class Form1
             ' This path is only used for the existence check; the file is written only where the
             ' save dialog points.
             Dim destination As String = src & "\" & fnamesrc & "_loudness.webm"
-            Dim dst As String = src & "\temp\" & filename
+            Dim dst As String = src & "\" & nomtravail & "\" & filename
             Dim time As String
             ' A duration (-t) is added only when all four start fields and all four length fields
             ' are set. Length alone is ignored, and start alone gives a seek with no duration.

@@ -59,13 +59,14 @@ Partial Public Class Form1
 
             '---------------- [CREATION DOSSIER TEMP] ----------------
             Dim dir As New System.IO.DirectoryInfo(Destination)
-            ' CreateSubdirectory does not fail if temp already exists.
-            dir.CreateSubdirectory("temp")
+            ' The working folder takes a name that no folder holds yet.
+            Dim nomtravail As String = Explorateur.nomtemp(Destination)
+            dir.CreateSubdirectory(nomtravail)
 
 
             Dim temPath As String
             Dim tp As String
-            temPath = Destination + "\temp\"
+            temPath = Destination + "\" + nomtravail + "\"
             Dim dir3 As New System.IO.DirectoryInfo(temPath)
             ' Assigning Attributes replaces every attribute of the folder with Hidden alone.
             dir3.Attributes = System.IO.FileAttributes.Hidden
@@ -77,7 +78,7 @@ Partial Public Class Form1
             '------ [NETTOYAGE NOM] ------'
             Dim nomnom As String
             nomnom = System.IO.Path.GetFileNameWithoutExtension(nom)
-            tp = Destination + "\temp\" + nom
+            tp = Destination + "\" + nomtravail + "\" + nom
 
             Dim decoupe As String
 
@@ -263,11 +264,12 @@ Partial Public Class Form1
 
             '---------------- [CREATION DOSSIER TEMP] ----------------
             Dim dir As New System.IO.DirectoryInfo(Destination)
-            dir.CreateSubdirectory("temp")
+            Dim nomtravail As String = Explorateur.nomtemp(Destination)
+            dir.CreateSubdirectory(nomtravail)
 
             Dim temPath As String
             Dim tp As String
-            temPath = Destination + "\temp\"
+            temPath = Destination + "\" + nomtravail + "\"
             Dim dir3 As New System.IO.DirectoryInfo(temPath)
             dir3.Attributes = System.IO.FileAttributes.Hidden
 
@@ -287,7 +289,7 @@ Partial Public Class Form1
 
             out = Destination + "\" + nomnom + ".jpg"
 
-            tp = Destination + "\temp\" + nom
+            tp = Destination + "\" + nomtravail + "\" + nom
 
             '------ [DECOUPE/LONGUEUR] ------'
 

@@ -91,8 +91,9 @@ Partial Public Class Form1
 
             ' The temp folder sits beside the source and is hidden. The steps below delete it when
             ' they stop or finish.
-            chemin.CreateSubdirectory("temp")
-            Dim dossiertemp As String = fichierdossier + "\temp\"
+            Dim nomtravail As String = Explorateur.nomtemp(fichierdossier)
+            chemin.CreateSubdirectory(nomtravail)
+            Dim dossiertemp As String = fichierdossier + "\" + nomtravail + "\"
             Dim cheminhidden As New DirectoryInfo(dossiertemp)
             cheminhidden.Attributes = FileAttributes.Hidden
 
@@ -102,7 +103,7 @@ Partial Public Class Form1
 
             Dim fichiernom3 As String = Path.GetFileNameWithoutExtension(fichiernom)
 
-            Dim cmdfilesource As String = fichierdossier + "\temp\" + fichiernom
+            Dim cmdfilesource As String = fichierdossier + "\" + nomtravail + "\" + fichiernom
             Dim time1 As String = Form2.timecode1
             Dim time2 As String = Form2.timecode2
             Dim time3 As String = Form2.timecode3

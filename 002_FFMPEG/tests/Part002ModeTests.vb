@@ -18,6 +18,8 @@ Public Class Part002ModeTests
         Dim dir As String = NewFolder(mode.Replace(" ", "").Replace("(", "").Replace(")", ""))
         Dim clip As String = MakeClip(dir, source, 1, sourceOptions)
         Dim other As String = MakeClip(dir, source.Replace("clip", "autre"), 1, sourceOptions)
+        ' A folder of the user's named temp stands beside the sources.
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(dir, "temp")).FullName, "mien.txt"), "à moi")
         Dim opened() As String = FoldersOpened(Sub() OnForm(Sub(f)
                                                                  f.CheckBox2.Checked = True
                                                                  Encode(f, mode, clip, other)
@@ -27,7 +29,8 @@ Public Class Part002ModeTests
         Assert.Equal({dir, dir}, opened)
         Assert.True(File.Exists(Path.Combine(dir, output)), output & " manque")
         Assert.True(File.Exists(Path.Combine(dir, output.Replace("clip", "autre"))))
-        Assert.False(Directory.Exists(Path.Combine(dir, "temp")))
+        Assert.Equal("à moi", File.ReadAllText(Path.Combine(dir, "temp", "mien.txt")))
+        Assert.False(Directory.Exists(Path.Combine(dir, "temp1")))
     End Sub
 
     <Fact>
