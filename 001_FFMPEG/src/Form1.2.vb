@@ -452,18 +452,19 @@ Partial Public Class Form1
     For Each f As String In ListBox1.Items
       Control.CheckForIllegalCrossThreadCalls = False
 
-      ' The wait below runs only while entrelace is empty. Nothing here clears it, so after the
-      ' first file a value from an earlier file is reused without waiting.
+      ' entrelace and tff are cleared for each file, so the wait below gets this file's values.
       framedata = "-i " & Chr(34) & f & Chr(34) & " -show_frames"
       Me.objframe.StartInfo.Arguments = framedata
+      entrelace = Nothing
+      tff = Nothing
       Me.framedata.RunWorkerAsync()
 
       If entrelace = Nothing Then
-        ' This polls every 100 ms until the framedata worker sets entrelace. The interlace choice
-        ' below depends on it.
+        ' This polls every 100 ms until the framedata worker has set entrelace and tff and
+        ' ended. The interlace choice below depends on them.
         Do
           System.Threading.Thread.Sleep(100)
-        Loop Until entrelace <> Nothing
+        Loop While Me.framedata.IsBusy
       End If
 
       Dim pp As String

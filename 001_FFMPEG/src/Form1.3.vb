@@ -25,16 +25,18 @@ Partial Public Class Form1
             Form1.CheckForIllegalCrossThreadCalls = False
             fileframe = "-i """ & item & """ -show_frames"
             objframe.StartInfo.Arguments = fileframe
-            ' RunWorkerAsync throws InvalidOperationException if framedata is still busy, so the
-            ' run for the previous file must have finished.
+            ' RunWorkerAsync throws InvalidOperationException if framedata is still busy; the wait
+            ' below lets the run for the previous file finish.
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
-            ' Blocks this thread, polling every 100 ms, until entrelace holds a value. Nothing
-            ' here times out, so it waits as long as entrelace stays Nothing.
+            ' Blocks this thread, polling every 100 ms, until framedata has read this file's
+            ' entrelace and tff and ended. Nothing here times out.
             If entrelace = Nothing Then
                 Do
                     Thread.Sleep(100)
-                Loop While entrelace = Nothing
+                Loop While framedata.IsBusy
             End If
 
             Dim inputpath As String
@@ -173,12 +175,14 @@ Partial Public Class Form1
             Form1.CheckForIllegalCrossThreadCalls = False
             fileframe = "-i """ & item & """ -show_frames"
             objframe.StartInfo.Arguments = fileframe
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
             If entrelace = Nothing Then
                 Do
                     Thread.Sleep(100)
-                Loop While entrelace = Nothing
+                Loop While framedata.IsBusy
             End If
 
             Dim inputpath As String
@@ -287,12 +291,14 @@ Partial Public Class Form1
             Form1.CheckForIllegalCrossThreadCalls = False
             fileframe = "-i """ & item & """ -show_frames"
             objframe.StartInfo.Arguments = fileframe
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
             If entrelace = Nothing Then
                 Do
                     Thread.Sleep(100)
-                Loop While entrelace = Nothing
+                Loop While framedata.IsBusy
             End If
 
             Dim inputpath As String

@@ -28,13 +28,14 @@ Partial Public Class Form1
             Control.CheckForIllegalCrossThreadCalls = False
             Dim commandframe As String = "-i " & """" & item & """" & " -show_frames"
             objframe.StartInfo.Arguments = commandframe
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
-            ' This polls every 100 ms until entrelace has a value. Nothing in the loop sets it, so
-            ' only another thread can end the wait. entrelace is never cleared between items, so
-            ' after the first item later items skip this wait.
+            ' This polls every 100 ms until framedata has read this item's entrelace and tff and
+            ' ended; they are cleared for each item.
             If entrelace = Nothing Then
-                Do While entrelace = Nothing
+                Do While framedata.IsBusy
                     System.Threading.Thread.Sleep(100)
                 Loop
             End If

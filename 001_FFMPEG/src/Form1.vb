@@ -224,13 +224,15 @@ Partial Public Class Form1
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
             relatif = "-i """ & line & """ -show_frames"
             objframe.StartInfo.Arguments = relatif
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
-            ' Blocks this worker in 100 ms steps until entrelace holds a value; Nothing means the
-            ' interlacing state is not known yet.
+            ' Blocks this worker in 100 ms steps until framedata has read this file's entrelace
+            ' and tff and ended; Nothing means the interlacing state is not known yet.
             If entrelace = Nothing Then
                 Do
                     Threading.Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
             ' When CheckBox3 is unchecked, output goes next to each source file, and dest.Text is
             ' overwritten to show that folder.
@@ -381,11 +383,13 @@ Partial Public Class Form1
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
             relatif = "-i """ & line & """ -show_frames"
             objframe.StartInfo.Arguments = relatif
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
             If entrelace = Nothing Then
                 Do
                     Threading.Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
             If CheckBox3.Checked = True Then
                 dst = dest.Text
@@ -508,11 +512,13 @@ Partial Public Class Form1
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
             relatif = "-i """ & line & """ -show_frames"
             objframe.StartInfo.Arguments = relatif
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
             If entrelace = Nothing Then
                 Do
                     Threading.Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
             If CheckBox3.Checked = True Then
                 dst = dest.Text

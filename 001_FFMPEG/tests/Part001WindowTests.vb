@@ -126,4 +126,18 @@ Public Class Part001WindowTests
         ' Each of the 10 images is one frame at the chosen 10 images a second.
         Assert.Equal("10/1,10", Run("ffprobe", "-v error -count_frames -show_entries stream=avg_frame_rate,nb_read_frames -of csv=p=0 """ & Path.Combine(dir, "Timelapse.mp4") & """").Trim())
     End Sub
+
+    <Fact>
+    Public Sub Each_file_of_a_DNxHD_batch_keeps_its_own_interlacing()
+        Dim dir As String = NewFolder("entrelace001")
+        Dim interlacedClip As String = MakeClip(dir, "entrelace.mov", 1, "-s 1920x1080 -c:v mpeg2video -flags +ildct+ilme -top 1")
+        Dim progressiveClip As String = MakeClip(dir, "progressif.mov", 1, "-s 1920x1080 -pix_fmt yuv420p")
+        File.WriteAllText(Path.Combine(dir, "entrelace_DNxHD_120.mov"), "ancien")
+        OnForm(Sub(f)
+                   Encode(f, "DNxHD 120", interlacedClip, progressiveClip)
+                   Assert.Equal("Encodage en DNxHD 120 terminé !", f.boxencode.Text)
+               End Sub)
+        Assert.Equal("1", Interlaced(Path.Combine(dir, "entrelace_DNxHD_120.mov")))
+        Assert.Equal("0", Interlaced(Path.Combine(dir, "progressif_DNxHD_120.mov")))
+    End Sub
 End Class

@@ -253,14 +253,16 @@ Partial Public Class Form1
             ' options below.
             commandframe = "-i " & """" & foo & """" & " -show_frames"
             objframe.StartInfo.Arguments = commandframe
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
-            ' Polls every 100 ms until the framedata worker sets entrelace. If entrelace is
-            ' already set, the wait is skipped and the current value is used.
+            ' Polls every 100 ms until the framedata worker has set this file's entrelace and tff
+            ' and ended.
             If entrelace = Nothing Then
                 Do
                     Threading.Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
             'recherche des infos et des parametres
             Dim dest_path As String
@@ -405,12 +407,14 @@ Partial Public Class Form1
             Dim commandframe As String
             commandframe = "-i " & """" & foo & """" & " -show_frames"
             objframe.StartInfo.Arguments = commandframe
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
             If entrelace = Nothing Then
                 Do
                     Threading.Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
             'recherche des infos et des parametres
             Dim dest_path As String

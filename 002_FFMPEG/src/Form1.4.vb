@@ -34,16 +34,18 @@ Partial Public Class Form1
             'On récupère les images du clip sélectionné
             framex = "-i " + Chr(34) + fichier + Chr(34) + " -show_frames"
             objframe.StartInfo.Arguments = framex
-            ' RunWorkerAsync throws if framedata is still busy, so the probe of one file must
-            ' finish before the next loop pass.
+            ' RunWorkerAsync throws if framedata is still busy, so the wait below lets the probe
+            ' of one file finish before the next loop pass.
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
-            ' Blocks this worker, polling every 100 ms, until entrelace holds a value. The
-            ' interlace flags below depend on it.
+            ' Blocks this worker, polling every 100 ms, until framedata has set entrelace and tff
+            ' and ended. The interlace flags below depend on them.
             If entrelace = Nothing Then
                 Do
                     Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
 
             If CheckBox3.Checked = True Then

@@ -243,15 +243,17 @@ Partial Public Class Form1
 
             Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
             objframe.StartInfo.Arguments = fileframe
-            ' RunWorkerAsync throws if framedata is still busy with the previous file.
+            ' RunWorkerAsync throws if framedata is still busy; the wait below lets it finish.
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
-            ' Polls every 100 ms with no timeout. The wait ends only when another thread sets
-            ' entrelace, and it is skipped entirely while entrelace already holds a value.
+            ' Polls every 100 ms with no timeout, until framedata has set this file's entrelace
+            ' and tff and ended.
             If entrelace = Nothing Then
                 Do
                     System.Threading.Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
 
 
@@ -373,12 +375,14 @@ Partial Public Class Form1
 
             Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
             objframe.StartInfo.Arguments = fileframe
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
             If entrelace = Nothing Then
                 Do
                     System.Threading.Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
 
 
@@ -492,12 +496,14 @@ Partial Public Class Form1
 
             Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
             objframe.StartInfo.Arguments = fileframe
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
 
             If entrelace = Nothing Then
                 Do
                     System.Threading.Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
 
 

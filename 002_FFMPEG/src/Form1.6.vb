@@ -27,13 +27,15 @@ Partial Public Class Form1
             Dim selectentrelace As String
             selectentrelace = "-i """ & row & """ -show_frames"
             objframe.StartInfo.Arguments = selectentrelace
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
-            ' For a String, "= Nothing" is also true for "", so the wait goes on until framedata
-            ' stores a non-empty value. The wait only happens while entrelace is still empty.
+            ' entrelace and tff are cleared for each file; the wait goes on until framedata has
+            ' stored this file's values and ended.
             If entrelace = Nothing Then
                 Do
                     Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
 
             '########Definie la destination ########
@@ -164,11 +166,13 @@ Partial Public Class Form1
             Dim selectentrelace As String
             selectentrelace = "-i """ & row & """ -show_frames"
             objframe.StartInfo.Arguments = selectentrelace
+            entrelace = Nothing
+            tff = Nothing
             framedata.RunWorkerAsync()
             If entrelace = Nothing Then
                 Do
                     Thread.Sleep(100)
-                Loop Until entrelace <> Nothing
+                Loop While framedata.IsBusy
             End If
 
             '########Verifie les TimeCode########

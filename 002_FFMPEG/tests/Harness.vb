@@ -213,6 +213,11 @@ Public Module Harness
         Return Double.Parse(Run("ffprobe", "-v error -show_entries format=duration -of csv=p=0 """ & file & """").Trim(), Globalization.CultureInfo.InvariantCulture)
     End Function
 
+    ''' <summary>"1" when the first frame of the file's video is interlaced, "0" when not.</summary>
+    Public Function Interlaced(ByVal file As String) As String
+        Return Run("ffprobe", "-v error -select_streams v -show_entries frame=interlaced_frame -read_intervals %+#1 -of csv=p=0 """ & file & """").Trim()
+    End Function
+
     ''' <summary>Runs the action with tests/bureau/xdg-open first on the PATH, which only notes the
     ''' folder it is given (a desktop opens it in its file manager), and returns the folders noted.</summary>
     Public Function FoldersOpened(ByVal action As Action) As String()
