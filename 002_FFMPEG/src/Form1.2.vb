@@ -529,6 +529,7 @@ Partial Public Class Form1
         Dim temp As String
         Dim desti As String
         Dim fileuse As String
+        Dim echec As Boolean
         For Each fichiers As String In Me.ListBox1.Items
 
             ' The worker thread writes to form controls such as dest and boxencode, and this
@@ -628,11 +629,12 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(repertoireTempo, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Me.cancelled = True
+                echec = True
 
             End Try
 
         Next
+        cancelled = cancelled Or echec
     End Sub
 
     Private Sub wave_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles wave.RunWorkerCompleted

@@ -8,6 +8,7 @@ Partial Public Class Form1
 
     Private Sub mp3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mp3.DoWork
 
+        Dim echec As Boolean
         For Each foo As String In ListBox1.items
 
             ' Disabled so this worker thread can read and write the form's controls directly
@@ -124,9 +125,10 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
         Next
+        cancelled = cancelled Or echec
 
     End Sub
 
@@ -146,6 +148,7 @@ Partial Public Class Form1
 
     Sub AC3_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles AC3.DoWork
 
+        Dim echec As Boolean
         For Each foo As String In ListBox1.items
 
             Control.CheckForIllegalCrossThreadCalls = False
@@ -222,9 +225,10 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
         Next
+        cancelled = cancelled Or echec
 
     End Sub
 
@@ -242,6 +246,7 @@ Partial Public Class Form1
 
     Private Sub DNxHD36_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD36.DoWork
 
+        Dim echec As Boolean
         For Each foo As String In ListBox1.items
 
             Control.CheckForIllegalCrossThreadCalls = False
@@ -378,11 +383,12 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
 
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
 
@@ -398,6 +404,7 @@ Partial Public Class Form1
 
     Private Sub DNxHD120_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD120.DoWork
 
+        Dim echec As Boolean
         For Each foo As String In ListBox1.items
 
             Control.CheckForIllegalCrossThreadCalls = False
@@ -523,11 +530,12 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
 
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
 

@@ -13,6 +13,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub DNxHD185X_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD185X.DoWork
 
+        Dim echec As Boolean
         For Each fichier As String In ListBox1.Items
             Dim destination As String
             Dim framex As String
@@ -156,14 +157,15 @@ Partial Public Class Form1
                 My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                ' Any failure removes the temp folder and sets cancelled so the completion handler
-                ' shows no success. The loop then goes on to the next file.
+                ' Any failure removes the temp folder and marks the run as failed, so the completion
+                ' handler shows no success. The loop then goes on to the next file.
                 My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
     Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD185X.RunWorkerCompleted
@@ -181,6 +183,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub proreshq_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles proreshq.DoWork
 
+        Dim echec As Boolean
         For Each fichier As String In ListBox1.Items
             Dim destination As String
             Dim repertoirefinal As String
@@ -268,10 +271,11 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
     Private Sub proreshq_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles proreshq.RunWorkerCompleted
@@ -286,6 +290,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub prores_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles prores.DoWork
 
+        Dim echec As Boolean
         For Each fichier As String In ListBox1.Items
             Dim destination As String
             Dim repertoirefinal As String
@@ -369,10 +374,11 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
     ''' <summary>

@@ -37,6 +37,7 @@ Partial Public Class Form1
         Dim arguments As String
         Dim arguamee As String
         Dim fichierfinal As String
+        Dim echec As Boolean
         For Each fileName As String In ListBox1.Items
             ' Lets this worker thread write dest.Text and boxencode.Text directly.
             Control.CheckForIllegalCrossThreadCalls = False
@@ -195,17 +196,18 @@ Partial Public Class Form1
 
             Catch
 
-                ' After a failure the loop still moves on to the next file. cancelled stays True,
-                ' which hides the finished message, unless a later prompt answered Yes resets it.
+                ' After a failure the loop still moves on to the next file. cancelled is set once the
+                ' loop has ended, which hides the finished message.
                 My.Computer.FileSystem.DeleteDirectory(tempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
 
             End Try
 
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
     Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DV.RunWorkerCompleted
@@ -237,6 +239,7 @@ Partial Public Class Form1
         Dim remineter As String
         Dim fichierwithex As String
         Dim Comfichierfinal As String
+        Dim echec As Boolean
         For Each fileName As String In ListBox1.Items
 
             Control.CheckForIllegalCrossThreadCalls = False
@@ -338,15 +341,16 @@ Partial Public Class Form1
 
             Catch
 
-                ' A failure here also lets the loop continue, with cancelled left True.
+                ' A failure here also lets the loop continue; cancelled is set once it has ended.
                 My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
 
             End Try
 
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
     Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_TBD.RunWorkerCompleted
@@ -369,6 +373,7 @@ Partial Public Class Form1
         Dim remineter As String
         Dim fichierwithex As String
         Dim Comfichierfinal As String
+        Dim echec As Boolean
         For Each fileName As String In ListBox1.Items
 
             Control.CheckForIllegalCrossThreadCalls = False
@@ -461,12 +466,13 @@ Partial Public Class Form1
 
                 My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
 
             End Try
 
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
     Private Sub h264_BD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_BD.RunWorkerCompleted
@@ -490,6 +496,7 @@ Partial Public Class Form1
         Dim remineter As String
         Dim fichierwithex As String
         Dim Comfichierfinal As String
+        Dim echec As Boolean
         For Each fileName As String In ListBox1.Items
 
             Control.CheckForIllegalCrossThreadCalls = False
@@ -582,12 +589,13 @@ Partial Public Class Form1
 
                 My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
 
             End Try
 
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
     Private Sub h264_DS_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_DS.RunWorkerCompleted

@@ -20,6 +20,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub h264_THD_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_THD.DoWork
 
+        Dim echec As Boolean
         For Each row As String In ListBox1.Items
 
             '########Verifie le scan entrelacé########
@@ -135,10 +136,11 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
 
         Next
+        cancelled = cancelled Or echec
     End Sub
 
 
@@ -159,6 +161,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub h264_parametrable_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_parametrable.DoWork
 
+        Dim echec As Boolean
         For Each row As String In ListBox1.Items
 
             '########Verifie le scan entrelacé########
@@ -429,8 +432,9 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
         Next
+        cancelled = cancelled Or echec
     End Sub
 End Class

@@ -234,6 +234,7 @@ Partial Public Class Form1
     End Sub
     Private Sub Loudness_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Loudness.DoWork
         Dim commande As String
+        Dim echec As Boolean
         For Each Str1 As String In ListBox1.Items
             Control.CheckForIllegalCrossThreadCalls = False
             Dim src As String = Path.GetDirectoryName(Str1)
@@ -325,10 +326,11 @@ Partial Public Class Form1
             Catch ex As Exception
                 My.Computer.FileSystem.DeleteDirectory(dirtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
 
         Next
+        cancelled = cancelled Or echec
 
     End Sub
     Private Sub Loudness_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Loudness.RunWorkerCompleted

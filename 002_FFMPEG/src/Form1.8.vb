@@ -22,6 +22,7 @@ Partial Public Class Form1
 
         ' Items are processed one after another. Each item gets its own temp folder under its
         ' destination, and that folder is removed again before the next item starts.
+        Dim echec As Boolean
         For Each item As String In ListBox1.Items
 
             ' This lets the worker thread read and write form controls such as dest, boxencode and
@@ -213,14 +214,14 @@ Partial Public Class Form1
 
             Catch
                 ' An error cleans up and reports, but the loop still moves on to the next item.
-                ' The cancelled flag it sets hides the completion message unless a later Yes at an
-                ' overwrite prompt clears it.
+                ' cancelled is set once the loop has ended, which hides the completion message.
                 My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
 
         Next
+        cancelled = cancelled Or echec
     End Sub
 
     Sub jpeg_RunWorkerCompleted(ByVal sender As Object, _
@@ -241,6 +242,7 @@ Partial Public Class Form1
     Sub Vignettes_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Vignettes.DoWork
         '---------------- [DECLARATIONS] ---------------
         Dim line As String
+        Dim echec As Boolean
         For Each item As String In ListBox1.Items
 
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
@@ -350,9 +352,10 @@ Partial Public Class Form1
             Catch
                 My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                cancelled = True
+                echec = True
             End Try
         Next
+        cancelled = cancelled Or echec
     End Sub
 
     Sub Vignettes_RunWorkerCompleted(ByVal sender As Object, _

@@ -92,4 +92,18 @@ Public Class Part002BranchTests
         Assert.Equal("1", Interlaced(Path.Combine(dir, "entrelace_DNxHD_120.mov")))
         Assert.Equal("0", Interlaced(Path.Combine(dir, "progressif_DNxHD_120.mov")))
     End Sub
+
+    <Fact>
+    Public Sub A_file_that_fails_leaves_the_next_one_encoded()
+        Dim dir As String = NewFolder("echec")
+        Dim broken As String = Path.Combine(dir, "abime.mp4")
+        File.WriteAllText(broken, "pas une vidéo")
+        Dim clip As String = MakeClip(dir, "clip.mp4")
+        OnForm(Sub(f)
+                   Encode(f, "DV PAL", broken, clip)
+                   Assert.Equal("Encodage annulé", f.boxencode.Text)
+               End Sub)
+        Assert.Contains("Erreur|Problème d'encodage", Shown())
+        Assert.True(File.Exists(Path.Combine(dir, "clip_DV.mov")))
+    End Sub
 End Class
