@@ -336,16 +336,8 @@ Partial Public Class Form1
       Dim timecode3 As String = Form2.timecode3
       Dim timecode4 As String = Form2.timecode4
 
-      If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-        ' The burned-in timecode is shifted back by the trim start only when both start and length
-        ' are set. A start alone leaves it as entered in Form2.
-        timecode1 = timecode1 - Form3.start1
-        timecode2 = timecode2 - Form3.start2
-        timecode3 = timecode3 - Form3.start3
-        ' Only Form3.start4 is divided by 40, because / binds tighter than -. The strings convert
-        ' to numbers here and the result goes back to a String. For example, timecode4 "10" with
-        ' start4 "80" gives "8".
-        timecode4 = timecode4 - Form3.start4 / 40
+      If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+        Form3.decale(timecode1, timecode2, timecode3, timecode4)
       End If
 
       If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then

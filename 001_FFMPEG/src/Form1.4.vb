@@ -135,15 +135,9 @@ Partial Public Class Form1
             Dim timecode4 As String = Form2.timecode4
 
 
-            ' The burned-in timecode is shifted back by the trim start only when both start and
-            ' length are set. A start-only trim leaves it unshifted.
-            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                timecode1 = timecode1 - Form3.start1
-                timecode2 = timecode2 - Form3.start2
-                timecode3 = timecode3 - Form3.start3
-                ' Division binds before subtraction, so only start4 is divided by 40. With
-                ' timecode4 "10" and start4 "20" the result is 10 - 0.5 = 9.5.
-                timecode4 = timecode4 - Form3.start4 / 40
+            ' The burned-in timecode is shifted back by the trim start, with or without a length.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                Form3.decale(timecode1, timecode2, timecode3, timecode4)
             End If
 
             Dim crop As String

@@ -382,17 +382,9 @@ Partial Public Class Form1
             Dim sec As String = Form2.timecode3
             Dim frame As String = Form2.timecode4
 
-            ' The overlay timecode is shifted back by the trim start only when both start and
-            ' length are set. The string fields are converted implicitly for the subtraction.
-            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                hour = hour - Form3.start1
-                min = min - Form3.start2
-                sec = sec - Form3.start3
-                ' The fraction of the trim start is turned into frames at 40 ms each, matching
-                ' r=25 in drawtext. For example, a start of 00:00:10.200 takes 200 / 40 = 5 frames
-                ' off the timecode.
-                frame = frame - (Form3.start4 / 40)
-
+            ' The overlay timecode is shifted back by the trim start, with or without a length.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                Form3.decale(hour, min, sec, frame)
             End If
             Dim croped As String
             If entrelace = 1 And Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing Then

@@ -89,15 +89,8 @@ Partial Public Class Form1
 
             ' Shifts the burned-in timecode back by the trim start, so the first kept frame shows
             ' the start time minus the offset.
-            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-
-                tcode1 = tcode1 - Form3.start1
-                tcode2 = tcode2 - Form3.start2
-                tcode3 = tcode3 - Form3.start3
-                ' Division binds first, so only start4 is divided by 40. For example, tcode4 20
-                ' and start4 400 give 20 - 10 = 10.
-                tcode4 = tcode4 - Form3.start4 / 40
-
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                Form3.decale(tcode1, tcode2, tcode3, tcode4)
             End If
 
             ' A length is used only together with a start. A start alone trims the head only.

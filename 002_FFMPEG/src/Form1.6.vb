@@ -284,15 +284,10 @@ Partial Public Class Form1
             timecode3 = Form2.timecode3
             timecode4 = Form2.timecode4
 
-            ' Shifts the burned timecode back by the trim start, but only when a length is also
-            ' set; a start-only trim keeps the timecode as entered. At r=25 one frame is 40 ms, so
-            ' start4 in milliseconds becomes frames: 200 / 40 = 5. The subtraction converts the
-            ' strings to numbers and back.
-            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                timecode1 = timecode1 - Form3.start1
-                timecode2 = timecode2 - Form3.start2
-                timecode3 = timecode3 - Form3.start3
-                timecode4 = timecode4 - (Form3.start4 / 40)
+            ' Shifts the burned timecode back by the trim start, with or without a length. At r=25
+            ' one frame is 40 ms, so start4 in milliseconds becomes frames: 200 / 40 = 5.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                Form3.decale(timecode1, timecode2, timecode3, timecode4)
             End If
 
             '########Definie le crop########

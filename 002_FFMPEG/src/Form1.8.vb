@@ -102,14 +102,8 @@ Partial Public Class Form1
             z = Form2.timecode3
             sd = Form2.timecode4
 
-            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                ' Late-bound subtraction turns the strings into numbers and back, so the burned
-                ' timecode starts at the trim point. For example, start4 "20" takes 0.5 off sd. A
-                ' non-numeric field throws here, outside the Try, and ends the batch.
-                x = x - Form3.start1
-                y = y - Form3.start2
-                z = z - Form3.start3
-                sd = sd - Form3.start4 / 40
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                Form3.decale(x, y, z, sd)
             End If
 
             Dim yadif As String

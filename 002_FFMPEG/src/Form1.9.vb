@@ -109,17 +109,9 @@ Partial Public Class Form1
             Dim time3 As String = Form2.timecode3
             Dim time4 As String = Form2.timecode4
 
-            ' The shift applies only when both start and length are set; a trim with only a start
-            ' leaves the timecode unshifted.
-            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                ' This shifts the burned timecode back by the trim start, field by field. The text
-                ' is converted to a number and back, so "05" minus "02" is stored as "3".
-                time1 = time1 - Form3.start1
-                time2 = time2 - Form3.start2
-                time3 = time3 - Form3.start3
-                ' The last field is reduced by start4 divided by 40, so a start4 of "20" takes off
-                ' 0.5.
-                time4 = time4 - (Form3.start4 / 40)
+            ' The shift applies whenever a start is set, with or without a length.
+            If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
+                Form3.decale(time1, time2, time3, time4)
             End If
 
 

@@ -41,6 +41,21 @@ Public Class Form3
         DialogResult = DialogResult.OK
     End Sub
 
+    ''' <summary>
+    ''' Moves the timecode hh, mm, ss, ff (25 images a second) back by the in point, so that the
+    ''' first image kept shows it: the fields borrow from each other, the milliseconds count as
+    ''' the images from the first one kept, and a time before midnight goes round the day.
+    ''' </summary>
+    Public Shared Sub decale(ByRef heures As String, ByRef minutes As String, ByRef secondes As String, ByRef images As String)
+        Dim total As Long = ((CLng(heures) * 60 + CLng(minutes)) * 60 + CLng(secondes)) * 25 + CLng(images)
+        total -= ((CLng(start1) * 60 + CLng(start2)) * 60 + CLng(start3)) * 25 + CLng(Math.Ceiling(CLng(start4) / 40))
+        total = (total Mod 2160000 + 2160000) Mod 2160000
+        heures = total \ 90000
+        minutes = total \ 1500 Mod 60
+        secondes = total \ 25 Mod 60
+        images = total Mod 25
+    End Sub
+
     Public Shared Sub clear()
         start1 = Nothing
         start2 = Nothing

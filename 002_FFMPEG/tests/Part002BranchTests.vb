@@ -106,4 +106,29 @@ Public Class Part002BranchTests
         Assert.Contains("Erreur|Problème d'encodage", Shown())
         Assert.True(File.Exists(Path.Combine(dir, "clip_DV.mov")))
     End Sub
+
+    <Fact>
+    Public Sub Timecode_moved_back_by_the_in_point_shows_as_entered_on_the_first_image_kept()
+        ' The same still picture, once whole and once cut at 1.5 s (more seconds than the timecode
+        ' has): the first image of each shows 10:00:00:00.
+        Dim firstImages As New List(Of String)
+        For Each cut As Boolean In {False, True}
+            Dim dir As String = NewFolder("decale" & cut.ToString())
+            Dim clip As String = MakeClip(dir, "fixe.mkv", 3, "-vf drawbox=c=blue:t=fill -c:v ffv1")
+            If cut Then InAndOut(0, 0, 1, 500, 0, 0, 1, 0)
+            OnForm(Sub(f)
+                       f.ListBox1.Items.Add(clip)
+                       f.ComboBox1.Text = "DV PAL"
+                       f.settings.PerformClick()
+                       WaitFor(f, Function() Form2.timecode.Enabled AndAlso Not Form2.h264.Enabled)
+                       Form2.tc.Checked = True
+                       Form2.tc1.Text = "10"
+                       Form2.Button8.PerformClick()
+                       Form2.inandout.Checked = cut
+                       StartAndWait(f)
+                   End Sub)
+            firstImages.Add(Run("ffmpeg", "-v error -i """ & Path.Combine(dir, "fixe_DV_TC.mov") & """ -frames:v 1 -an -f md5 -"))
+        Next
+        Assert.Equal(firstImages(0), firstImages(1))
+    End Sub
 End Class
