@@ -152,6 +152,7 @@ Partial Public Class Form1
 
   Private Sub proreshq_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles proreshq.RunWorkerCompleted
 
+    If e.Error IsNot Nothing Then cancelled = True
     termine()
 
     ' The completion text is shown only if the batch was not cancelled and the cancel text is not
@@ -270,6 +271,7 @@ Partial Public Class Form1
 
   Private Sub prores_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles prores.RunWorkerCompleted
 
+    If e.Error IsNot Nothing Then cancelled = True
     termine()
 
     If cancelled = False And boxencode.Text <> "Encodage annulé" Then
@@ -425,6 +427,7 @@ Partial Public Class Form1
 
   Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DV.RunWorkerCompleted
 
+    If e.Error IsNot Nothing Then cancelled = True
     termine()
 
     If cancelled = False And boxencode.Text <> "Encodage annulé" Then
@@ -564,6 +567,7 @@ Partial Public Class Form1
 
   Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_TBD.RunWorkerCompleted
 
+    If e.Error IsNot Nothing Then cancelled = True
     termine()
 
     If cancelled = False And boxencode.Text <> "Encodage annulé" Then

@@ -155,6 +155,7 @@ Partial Public Class Form1
     ''' completion.
     ''' </summary>
     Private Sub h264_BD_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_BD.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"
@@ -271,6 +272,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub h264_DS_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_DS.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"
@@ -387,6 +389,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub h264_THD_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_THD.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"

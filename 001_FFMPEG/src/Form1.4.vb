@@ -304,6 +304,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub h264_parametrable_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_parametrable.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' This parses as (boxencode.Text = "Encodage annulé") = False. The done message is shown
         ' only if neither the flag nor the label shows a cancel.

@@ -214,6 +214,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Timelapse_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Timelapse.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' The completion message is shown only when the run was neither cancelled nor already
         ' marked as cancelled in the status box.
@@ -324,6 +325,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Loudness_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Loudness.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Analyse terminée !"

@@ -16,6 +16,7 @@ Partial Public Class Form1
     '==================== VIGNETTE ==========================
 
     Private Sub jpeg_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles jpeg.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' The completion message is skipped when the batch was cancelled or the box already says
         ' it was.
@@ -120,6 +121,7 @@ Partial Public Class Form1
         Next
     End Sub
     Private Sub Vignettes_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Vignettes.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' The completion message is skipped when the batch was cancelled or the box already says
         ' it was.
@@ -224,6 +226,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub dvd_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles dvd.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' The completion message is skipped when the batch was cancelled or the box already says
         ' it was.

@@ -96,6 +96,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub mp3_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles mp3.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' The status is updated only when the run was not cancelled and the text is not already
         ' the cancellation message, so a cancel notice is never overwritten.
@@ -190,6 +191,7 @@ Partial Public Class Form1
         Next
     End Sub
     Private Sub AC3_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles AC3.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Conversion en PCM terminée !"
@@ -350,6 +352,7 @@ Partial Public Class Form1
         Next
     End Sub
     Private Sub DNxHD36_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD36.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en DNxHD 36 terminé !"
@@ -479,6 +482,7 @@ Partial Public Class Form1
         Next
     End Sub
     Private Sub DNxHD120_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD120.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en DNxHD 120 terminé !"
@@ -606,6 +610,7 @@ Partial Public Class Form1
         Next
     End Sub
     Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD185X.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en DNxHD 185 X terminé !"

@@ -163,4 +163,15 @@ Public Class Part001WindowTests
         Next
         Assert.Equal(firstImages(0), firstImages(1))
     End Sub
+
+    <Fact>
+    Public Sub A_file_dropped_as_the_destination_ends_the_run_without_success()
+        Dim dir As String = NewFolder("fichierdest001")
+        Dim clip As String = MakeClip(dir, "clip.mp4")
+        OnForm(Sub(f)
+                   Raise(f.dest, "OnDragDrop", Dropping(clip))
+                   Encode(f, "MP3", clip)
+                   Assert.Equal("Encodage annulé", f.boxencode.Text)
+               End Sub)
+    End Sub
 End Class

@@ -87,6 +87,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub rip_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles rip.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If (cancelled = False) And boxencode.Text <> "Encodage annulé" Then boxencode.Text = "Récupération du DVD terminé !"
     End Sub
@@ -132,6 +133,7 @@ Partial Public Class Form1
         End Try
     End Sub
     Private Sub ripcd_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles ripcd.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If (cancelled = False) And boxencode.Text <> "Encodage annulé" Then boxencode.Text = "Récupération du CD terminé !"
     End Sub
@@ -228,6 +230,7 @@ Partial Public Class Form1
         End If
     End Sub
     Private Sub youtube_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles youtube.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If (cancelled = False) And boxencode.Text <> "Encodage annulé" Then boxencode.Text = "Téléchargement terminé !"
     End Sub

@@ -638,6 +638,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub wave_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles wave.RunWorkerCompleted
+        If e.Error IsNot Nothing Then Me.cancelled = True
         Me.termine()
         ' The success text appears only if the run was not cancelled and the status was not
         ' replaced by "Encodage annulé".

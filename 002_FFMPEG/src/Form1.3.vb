@@ -134,6 +134,7 @@ Partial Public Class Form1
 
     Private Sub mp3_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles mp3.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
 
         ' "Encodage annulé" in boxencode marks a cancel, so the success text does not overwrite
@@ -234,6 +235,7 @@ Partial Public Class Form1
 
     Private Sub AC3_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles AC3.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
 
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
@@ -394,6 +396,7 @@ Partial Public Class Form1
 
     Private Sub DNxHD36_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD36.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
 
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
@@ -541,6 +544,7 @@ Partial Public Class Form1
 
     Private Sub DNxHD120_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD120.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
 
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then

@@ -169,6 +169,7 @@ Partial Public Class Form1
 
     End Sub
     Private Sub DNxHD185X_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DNxHD185X.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' The success text is shown only if nothing cancelled and the box was not already set to
         ' the cancel message.
@@ -279,6 +280,7 @@ Partial Public Class Form1
 
     End Sub
     Private Sub proreshq_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles proreshq.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en Apple ProRes terminé !"
@@ -386,6 +388,7 @@ Partial Public Class Form1
     ''' ran.
     ''' </summary>
     Private Sub prores_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles prores.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en Apple ProRes terminé !"

@@ -205,6 +205,7 @@ Partial Public Class Form1
     End Sub
     Private Sub DV_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles DV.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' The message is kept if the status already reads "Encodage annulé", which is set outside
         ' these handlers.
@@ -348,6 +349,7 @@ Partial Public Class Form1
     End Sub
     Private Sub h264_TBD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_TBD.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"
@@ -470,6 +472,7 @@ Partial Public Class Form1
     End Sub
     Private Sub h264_BD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_BD.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"
@@ -593,6 +596,7 @@ Partial Public Class Form1
     End Sub
     Private Sub h264_DS_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_DS.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"

@@ -145,6 +145,7 @@ Partial Public Class Form1
 
 
     Private Sub h264_THD_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_THD.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
 
         ' Keeps the "Encodage annulé" status if it was set, rather than replacing it with the done

@@ -8,6 +8,7 @@ Partial Public Class Form1
     Inherits DevComponents.DotNetBar.Office2007Form
 
     Private Sub h264_parametrable_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles h264_parametrable.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Encodage en H.264 terminé !"
@@ -222,6 +223,7 @@ Partial Public Class Form1
         b = 0
     End Sub
     Private Sub Timelapse_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Timelapse.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' The listed paths no longer exist after the move, so the list cannot be reused.
         ListBox1.Items.Clear()
@@ -334,6 +336,7 @@ Partial Public Class Form1
 
     End Sub
     Private Sub Loudness_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Loudness.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Analyse terminée !"

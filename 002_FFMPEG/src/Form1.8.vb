@@ -220,6 +220,7 @@ Partial Public Class Form1
 
     Sub jpeg_RunWorkerCompleted(ByVal sender As Object, _
        ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles jpeg.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
 
         ' The success text is shown only when no cancel or error happened and the box does not
@@ -354,6 +355,7 @@ Partial Public Class Form1
 
     Sub Vignettes_RunWorkerCompleted(ByVal sender As Object, _
        ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Vignettes.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         If Not cancelled And boxencode.Text <> "Encodage annulé" Then
             boxencode.Text = "Création d'image vidéo terminé !"

@@ -429,6 +429,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub dvd_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles dvd.RunWorkerCompleted
+        If e.Error IsNot Nothing Then cancelled = True
         termine()
         ' A status already set to "Encodage annulé" also suppresses the success text.
         If cancelled = False And boxencode.Text <> "Encodage annulé" Then
