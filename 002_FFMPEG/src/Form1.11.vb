@@ -647,7 +647,10 @@ Partial Public Class Form1
                 Dim sortie1 As StreamReader = objweb.StandardOutput
                 Dim infosdl1 As String = sortie1.ReadLine()
                 ffmpeg.Text = infosdl1
-                If cancelled = True Then
+                ' The end of the output with no name in it (an address that gives no file) ends
+                ' the run.
+                If cancelled = True Or infosdl1 Is Nothing Then
+                    cancelled = True
                     Exit Do
                 End If
                 ' A line with no extension yields "", which VB treats as Nothing, so reading
@@ -669,6 +672,10 @@ Partial Public Class Form1
             Do
                 Dim sortie2 As StreamReader = objweb.StandardOutput
                 Dim infosdl2 As String = sortie2.ReadLine()
+                If infosdl2 Is Nothing Then
+                    cancelled = True
+                    Exit Do
+                End If
                 If infosdl2 <> Nothing Then
                     webname = (infosdl2 & webnameext)
                 End If

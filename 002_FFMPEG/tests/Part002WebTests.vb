@@ -80,5 +80,11 @@ Public Class Part002WebTests
     Public Sub A_wrong_web_address_says_so()
         Download(address & "absent.mp4", "garder")
         Assert.Contains("Erreur de téléchargement|URL invalide", Shown())
+        ' Where nothing answers, the downloader gives no file name and the run ends.
+        Dim free As New TcpListener(IPAddress.Loopback, 0)
+        free.Start()
+        Dim closed As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
+        free.Stop()
+        Download("http://127.0.0.1:" & closed & "/video.mp4", "garder")
     End Sub
 End Class
