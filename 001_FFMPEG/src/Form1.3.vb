@@ -74,10 +74,8 @@ Partial Public Class Form1
             ' D:\v\temp\clip.avi.mp4.
             mp4 = outrep & outdestframe & ".mp4"
 
-            ' Drops the last four characters, which assumes a dot and a three-letter extension.
-            ' "clip.avi" gives "clip", "clip.mpeg" gives "clip.", and a name under four characters
-            ' throws before the Try.
-            Dim filefname As String = outdestframe.Substring(0, outdestframe.Length - 4)
+            ' Drops the extension, whatever its length: "clip.avi" and "clip.mpeg" give "clip".
+            Dim filefname As String = System.IO.Path.GetFileNameWithoutExtension(outdestframe)
 
             h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
 
@@ -214,7 +212,7 @@ Partial Public Class Form1
 
             mp4 = outrep & outdestframe & ".mp4"
 
-            Dim filefname As String = outdestframe.Substring(0, outdestframe.Length - 4)
+            Dim filefname As String = System.IO.Path.GetFileNameWithoutExtension(outdestframe)
 
             h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
 
@@ -331,7 +329,7 @@ Partial Public Class Form1
 
             mp4 = outrep & outdestframe & ".mp4"
 
-            Dim filefname As String = outdestframe.Substring(0, outdestframe.Length - 4)
+            Dim filefname As String = System.IO.Path.GetFileNameWithoutExtension(outdestframe)
 
             h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
 

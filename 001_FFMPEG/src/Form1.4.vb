@@ -86,9 +86,8 @@ Partial Public Class Form1
             minfichier = Folder & fileName & ".mp4"
 
             Dim videoname As String
-            ' This assumes a dot plus a three-letter extension: "clip.avi" gives "clip". A file
-            ' name shorter than four characters throws.
-            videoname = fileName.Substring(0, fileName.Length - 4)
+            ' The name without its extension: "clip.avi" gives "clip".
+            videoname = System.IO.Path.GetFileNameWithoutExtension(fileName)
 
             Dim myvideo As String = dossier & "\" & nomtravail & "\" & fileName
             Dim color As String

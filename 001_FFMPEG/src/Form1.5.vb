@@ -245,10 +245,8 @@ Partial Public Class Form1
             ' adding the flag.
             hidden.Attributes = FileAttributes.Hidden
             Dim dest As String = temp & nom & ".webm"
-            ' Dropping the last four characters assumes a dot plus a three-letter extension. For
-            ' example, clip.mp4 gives clip. A name shorter than four characters throws here,
-            ' outside the Try.
-            Dim namef As String = nom.Substring(0, nom.Length - 4)
+            ' The name without its extension: clip.mp4 gives clip.
+            Dim namef As String = System.IO.Path.GetFileNameWithoutExtension(nom)
             Dim final As String = dossier & "\" & namef & "_loudness.webm"
             Dim sourcemp4 As String = dossier & "\" & nomtravail & "\" & nom
             Dim tc As String
@@ -368,7 +366,7 @@ Partial Public Class Form1
             Dim hidden As New DirectoryInfo(temp)
             hidden.Attributes = FileAttributes.Hidden
             Dim destfile As String = temp & nom & ".mov"
-            Dim namef As String = nom.Substring(0, nom.Length - 4)
+            Dim namef As String = System.IO.Path.GetFileNameWithoutExtension(nom)
             Dim sourcemp4 As String = dest1 & "\" & nomtravail & "\" & nom
             Dim tc As String
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then

@@ -62,9 +62,8 @@ Partial Public Class Form1
             ' This assignment replaces all attributes with Hidden alone.
             tempdir2.Attributes = FileAttributes.Hidden
             Dim nomtemp As String = temppath & nomfichier & ".jpg"
-            ' Drops the last four characters, so "clip.avi" gives "clip". This assumes a
-            ' three-letter extension.
-            Dim nom As String = nomfichier.Substring(0, nomfichier.Length - 4)
+            ' Drops the extension, so "clip.avi" gives "clip".
+            Dim nom As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
             Dim destination As String = appdir & "\" & nom & ".jpg"
             Dim temp As String = appdir & "\" & nomtravail & "\" & nomfichier
 
@@ -159,7 +158,7 @@ Partial Public Class Form1
             Dim tempdir2 As New DirectoryInfo(temppath)
             tempdir2.Attributes = FileAttributes.Hidden
             Dim nomtemp As String = temppath & nomfichier & ".mpg"
-            Dim nom As String = nomfichier.Substring(0, nomfichier.Length - 4)
+            Dim nom As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
             Dim destination As String = appdir & "\" & nom & "_DVD.mpg"
             Dim temp As String = appdir & "\" & nomtravail & "\" & nomfichier
 

@@ -142,9 +142,8 @@ Partial Public Class Form1
             ' Temp output is the full source name plus ".mp4" ("clip.avi" becomes
             ' "temp\clip.avi.mp4"), which matches what the -y argument writes.
             avi = chemin + destination + ".mp4"
-            pasExt = destination.Substring(0, destination.Length - 4)
-            ' Removing four characters assumes a three-letter extension; "clip.avi" gives
-            ' "clip.mp4" in dst.
+            pasExt = System.IO.Path.GetFileNameWithoutExtension(destination)
+            ' Without its extension, "clip.avi" gives "clip.mp4" in dst.
             finaldst = dst + "\" + pasExt + ".mp4"
             fichier = dst & "\" & nomtravail & "\" & destination
 
@@ -256,9 +255,8 @@ Partial Public Class Form1
             ' not add Hidden to them.
             tempD.Attributes = IO.FileAttributes.Hidden
             avi = chemin + destination + ".mov"
-            ' Drops the last four characters, so it assumes a dot plus a three-letter extension:
-            ' "clip.avi" gives "clip" and the final name "clip_DNxHD_36.mov".
-            pasExt = destination.Substring(0, destination.Length - 4)
+            ' Drops the extension: "clip.avi" gives "clip" and the final name "clip_DNxHD_36.mov".
+            pasExt = System.IO.Path.GetFileNameWithoutExtension(destination)
             finaldst = dst + "\" + pasExt + "_DNxHD_36.mov"
             fichier = dst & "\" & nomtravail & "\" & destination
             ' si écart défini
@@ -408,7 +406,7 @@ Partial Public Class Form1
             tempD = New System.IO.DirectoryInfo(chemin)
             tempD.Attributes = IO.FileAttributes.Hidden
             avi = chemin + destination + ".mov"
-            pasExt = destination.Substring(0, destination.Length - 4)
+            pasExt = System.IO.Path.GetFileNameWithoutExtension(destination)
             finaldst = dst + "\" + pasExt + "_DNxHD_120.mov"
             fichier = dst & "\" & nomtravail & "\" & destination
 
@@ -538,7 +536,7 @@ Partial Public Class Form1
             tempD = New System.IO.DirectoryInfo(chemin)
             tempD.Attributes = IO.FileAttributes.Hidden
             avi = chemin + destination + ".mov"
-            pasExt = destination.Substring(0, destination.Length - 4)
+            pasExt = System.IO.Path.GetFileNameWithoutExtension(destination)
             finaldst = dst + "\" + pasExt + "_DNxHD_185_X.mov"
             fichier = dst & "\" & nomtravail & "\" & destination
 
