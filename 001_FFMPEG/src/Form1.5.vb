@@ -123,12 +123,16 @@ Partial Public Class Form1
             velo2 = Nothing
         End If
 
-        If IO.File.Exists(dest1 & "\Timelapse.mp4") Then
+        ' The file that this run writes: the two passes write Timelapse_2pass.mp4.
+        Dim sortie As String = "Timelapse.mp4"
+        If Form2.compression = 1 And Form2.pass <> Nothing Then sortie = "Timelapse_2pass.mp4"
+        If IO.File.Exists(dest1 & "\" & sortie) Then
             Dim response As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", _
-            "Le fichier Timelapse.mp4 existe déjà", _
+            "Le fichier " & sortie & " existe déjà", _
             MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
             If response = DialogResult.No Then
 
+                c = 0
                 cancel.PerformClick()
 
                 Exit Sub
@@ -151,9 +155,9 @@ Partial Public Class Form1
                     c = 0
                     fencode.Text = 0
                     If Form2.compression = 1 Then
-                        My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
+                        If IO.File.Exists(dest1 & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
                     Else
-                        My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
+                        If IO.File.Exists(dest1 & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
                     End If
                     Exit Sub
                 End If
@@ -165,9 +169,9 @@ Partial Public Class Form1
                     c = 0
                     fencode.Text = 0
                     If Form2.compression = 1 Then
-                        My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
+                        If IO.File.Exists(dest1 & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
                     Else
-                        My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
+                        If IO.File.Exists(dest1 & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
                     End If
                     Exit Sub
                 End If
@@ -184,9 +188,9 @@ Partial Public Class Form1
                 c = 0
                 fencode.Text = 0
                 If Form2.compression = 1 Then
-                    My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse.mp4")
+                    If IO.File.Exists(dest1 & "\Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse.mp4")
                 Else
-                    My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse.mp4")
+                    If IO.File.Exists(dest1 & "\Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse.mp4")
                 End If
                 Exit Sub
             End If
@@ -200,10 +204,11 @@ Partial Public Class Form1
             End If
 
         Catch
+            ' Only an output that this run has begun is deleted.
             If Form2.compression = 1 Then
-                My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse.mp4")
+                If IO.File.Exists(dest1 & "\" & sortie) Then My.Computer.FileSystem.DeleteFile(dest1 & "\" & sortie)
             Else
-                My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse.mp4")
+                If IO.File.Exists(dest1 & "\" & sortie) Then My.Computer.FileSystem.DeleteFile(dest1 & "\" & sortie)
             End If
             MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
             My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)

@@ -174,4 +174,31 @@ Public Class Part001WindowTests
                    Assert.Equal("Encodage annulé", f.boxencode.Text)
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub Timelapse_in_two_passes_asks_before_overwriting_and_the_next_run_numbers_from_one()
+        Dim dir As String = NewFolder("timelapse2pass001")
+        Run("ffmpeg", "-loglevel error -f lavfi -i testsrc=size=320x240:rate=25 -frames:v 10 """ & dir & "/photo%02d.jpg""")
+        File.WriteAllText(Path.Combine(dir, "Timelapse_2pass.mp4"), "ancien")
+        Answers("Voulez-vous écraser le fichier ?") = DialogResult.No
+        ' The box is answered after a user's pause, once demarrer has locked the window.
+        Hold = 1000
+        OnForm(Sub(f)
+                   f.settings.PerformClick()
+                   SetValue(f, Form2.vpixels, "Source", Form2.Button4)
+                   SetValue(f, Form2.vdebit, "2000", Form2.Button3)
+                   SetValue(f, Form2.frame, "10", Form2.Button6)
+                   Form2.compress.Checked = True
+                   Form2.passages.Checked = True
+                   Encode(f, "Timelapse", Directory.GetFiles(dir, "*.jpg"))
+                   Assert.Equal("Encodage annulé", f.boxencode.Text)
+                   f.ListBox1.Items.Clear()
+                   Encode(f, "Timelapse", Directory.GetFiles(Path.Combine(dir, "photos")))
+                   Assert.Equal("Timelapse terminé !", f.boxencode.Text)
+               End Sub)
+        Assert.Contains("Le fichier Timelapse_2pass.mp4 existe déjà|Voulez-vous écraser le fichier ?", Shown())
+        Assert.Equal("ancien", File.ReadAllText(Path.Combine(dir, "Timelapse_2pass.mp4")))
+        Assert.True(File.Exists(Path.Combine(dir, "photos", "photos", "000001.jpg")))
+        Assert.True(File.Exists(Path.Combine(dir, "photos", "Timelapse_2pass.mp4")))
+    End Sub
 End Class

@@ -120,6 +120,7 @@ Partial Public Class Form1
                     Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse_2pass.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                     If msgbox = DialogResult.No Then
                         cancelled = True
+                        b = 0
                         Exit Sub
                     ElseIf msgbox = DialogResult.Yes Then
                         cancelled = False
@@ -134,6 +135,7 @@ Partial Public Class Form1
                     Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                     If msgbox = DialogResult.No Then
                         cancelled = True
+                        b = 0
                         Exit Sub
                     ElseIf msgbox = DialogResult.Yes Then
                         cancelled = False
@@ -147,6 +149,7 @@ Partial Public Class Form1
                 Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse.avi existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If msgbox = DialogResult.No Then
                     cancelled = True
+                    b = 0
                     Exit Sub
                 ElseIf msgbox = DialogResult.Yes Then
                     cancelled = False
@@ -170,7 +173,7 @@ Partial Public Class Form1
                 If cancelled = True Then
                     b = 0
                     fencode.Text = 0
-                    My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
+                    If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
                     Exit Sub
                 End If
                 objProcess.StartInfo.Arguments = commande1
@@ -178,7 +181,7 @@ Partial Public Class Form1
                 If cancelled = True Then
                     b = 0
                     fencode.Text = 0
-                    My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
+                    If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
                     Exit Sub
                 End If
             Else
@@ -188,9 +191,9 @@ Partial Public Class Form1
                     b = 0
                     fencode.Text = 0
                     If Form2.compression = 1 Then
-                        My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.mp4")
+                        If File.Exists(des & "\" & "Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.mp4")
                     Else
-                        My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.avi")
+                        If File.Exists(des & "\" & "Timelapse.avi") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.avi")
                     End If
                     Exit Sub
                 End If
@@ -206,12 +209,12 @@ Partial Public Class Form1
         Catch ex As Exception
             If Form2.compression = 1 Then
                 If Form2.pass <> Nothing Then
-                    My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
+                    If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
                 Else
-                    My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.mp4")
+                    If File.Exists(des & "\" & "Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.mp4")
                 End If
             Else
-                My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.avi")
+                If File.Exists(des & "\" & "Timelapse.avi") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.avi")
             End If
             MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
 

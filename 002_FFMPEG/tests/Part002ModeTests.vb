@@ -66,6 +66,27 @@ Public Class Part002ModeTests
     End Sub
 
     <Fact>
+    Public Sub Timelapse_kept_from_overwriting_leaves_the_next_run_numbered_from_one()
+        Dim dir As String = NewFolder("timelapsegarde")
+        Run("ffmpeg", "-loglevel error -f lavfi -i testsrc=size=320x240:rate=25 -frames:v 10 """ & dir & "/photo%02d.jpg""")
+        File.WriteAllText(Path.Combine(dir, "Timelapse.mp4"), "ancien")
+        Answers("Voulez-vous écraser le fichier ?") = DialogResult.No
+        OnForm(Sub(f)
+                   f.settings.PerformClick()
+                   Form2.autotime.Checked = True
+                   Form2.compress.Checked = True
+                   Encode(f, "Timelapse", Directory.GetFiles(dir, "*.jpg"))
+                   Assert.Equal("Encodage annulé", f.boxencode.Text)
+                   f.ListBox1.Items.Clear()
+                   Encode(f, "Timelapse", Directory.GetFiles(Path.Combine(dir, "photos")))
+                   Assert.Equal("Timelapse terminé !", f.boxencode.Text)
+               End Sub)
+        Assert.Equal("ancien", File.ReadAllText(Path.Combine(dir, "Timelapse.mp4")))
+        Assert.True(File.Exists(Path.Combine(dir, "photos", "photos", "000001.jpg")))
+        Assert.True(File.Exists(Path.Combine(dir, "photos", "Timelapse.mp4")))
+    End Sub
+
+    <Fact>
     Public Sub Loudness_shows_the_integrated_loudness_and_saves_the_analysis()
         Dim dir As String = NewFolder("loudness")
         Dim clip As String = MakeClip(dir, "clip.mp4")
