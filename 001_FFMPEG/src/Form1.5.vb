@@ -306,7 +306,7 @@ Partial Public Class Form1
                     importer.Title = "Importer les éléments"
                     importer.Filter = "Tous les fichiers|*.*"
 
-                    If importer.ShowDialog = Windows.Forms.DialogResult.OK Then
+                    If Me.Invoke(Function() importer.ShowDialog()) = Windows.Forms.DialogResult.OK Then
                         ' The dialog filter adds no extension, so .webm is appended to whatever
                         ' name is chosen.
                         final = importer.FileName & ".webm"

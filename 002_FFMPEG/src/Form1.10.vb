@@ -32,7 +32,7 @@ Partial Public Class Form1
         savefilevideo.Title = "Sauvegarde fichier"
         savefilevideo.Filter = "Tous les fichiers|*.*"
         Dim destination As String
-        If savefilevideo.ShowDialog = DialogResult.OK Then
+        If Me.Invoke(Function() savefilevideo.ShowDialog()) = DialogResult.OK Then
             ' ".mp4" is always appended to the chosen name, so the existence check below tests the
             ' name with that suffix.
             destination = savefilevideo.FileName & ".mp4"

@@ -308,7 +308,7 @@ Partial Public Class Form1
                     save.Title = "Sauvegarde fichier"
                     save.Filter = "Tous les fichiers|*.*"
 
-                    If save.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                    If Me.Invoke(Function() save.ShowDialog()) = Windows.Forms.DialogResult.OK Then
 
 
                         ' ".webm" is always appended, so a typed name of "out.webm" becomes

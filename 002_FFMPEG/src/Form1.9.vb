@@ -295,7 +295,7 @@ Partial Public Class Form1
                     Dim chemindvd As String
 
 
-                    If savedialogdvd.ShowDialog() = DialogResult.OK Then
+                    If Me.Invoke(Function() savedialogdvd.ShowDialog()) = DialogResult.OK Then
 
                         chemindvd = savedialogdvd.FileName
 
@@ -330,7 +330,7 @@ Partial Public Class Form1
 
                 ' The destination is asked for before encoding, and closing the dialog without OK
                 ' ends the whole run.
-                If savedialog.ShowDialog() = DialogResult.OK Then
+                If Me.Invoke(Function() savedialog.ShowDialog()) = DialogResult.OK Then
 
                     cheminfinal = savedialog.FileName
 
