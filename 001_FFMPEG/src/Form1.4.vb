@@ -261,7 +261,7 @@ Partial Public Class Form1
                     start()
                     ' The label text is converted to a number, decremented and stored back. This
                     ' happens only once per item, between the two passes.
-                    fencode.Text -= 1
+                    If IsNumeric(fencode.Text) Then fencode.Text -= 1
                     ' The cancel flag is checked between passes so pass 2 never starts after a
                     ' cancel.
                     If cancelled = True Then

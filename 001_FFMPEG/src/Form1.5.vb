@@ -150,7 +150,7 @@ Partial Public Class Form1
                 start()
 
                 ' fencode holds a number as text and is converted implicitly for the decrement.
-                fencode.Text -= 1
+                If IsNumeric(fencode.Text) Then fencode.Text -= 1
                 If cancelled = True Then
                     c = 0
                     fencode.Text = 0

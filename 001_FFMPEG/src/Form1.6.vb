@@ -195,7 +195,7 @@ Partial Public Class Form1
                 ' Mettre à jour les arguments
                 objProcess.StartInfo.Arguments = arguments
                 start()
-                fencode.Text -= 1
+                If IsNumeric(fencode.Text) Then fencode.Text -= 1
                 If cancelled Then
                     My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub

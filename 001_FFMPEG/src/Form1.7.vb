@@ -330,7 +330,7 @@ Partial Public Class Form1
         objProcess.Close()
 
         ' With a String and a number, + adds numerically, so the label counts finished encodes.
-        fencode.Text += 1
+        If IsNumeric(fencode.Text) Then fencode.Text += 1
         Return 0
     End Function
 
@@ -435,8 +435,8 @@ Partial Public Class Form1
         If cancelled Then
             Me.Text = nom
             ' The counter is kept from going below zero.
-            fencode.Text -= 1
-            If fencode.Text = -1 Then
+            If IsNumeric(fencode.Text) Then fencode.Text -= 1
+            If fencode.Text = "-1" Then
                 fencode.Text = 0
             End If
 
@@ -511,7 +511,7 @@ Partial Public Class Form1
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Label2.Text = ListBox1.Items.Count
 
-        If fencode.Text = 1000 Or fencode.Text > 1000 Then
+        If IsNumeric(fencode.Text) AndAlso fencode.Text >= 1000 Then
             ' Shown in whole thousands, rounded down: 2500 becomes "2k".
             fencode.Text = (fencode.Text \ 1000) & "k"
         End If

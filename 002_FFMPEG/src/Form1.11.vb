@@ -221,7 +221,7 @@ Partial Public Class Form1
         If Me.ComboBox1.Text <> "DVD" Then
             ' The text is converted to a number, incremented and stored back as text. DVD jobs
             ' are counted in burndvd instead.
-            fencode.Text += 1
+            If IsNumeric(fencode.Text) Then fencode.Text += 1
         End If
 
         Return 0
@@ -598,7 +598,7 @@ Partial Public Class Form1
         objburn.WaitForExit()
         boxencode.Text = "Gravure terminée"
         ' DVD runs are counted here, since start() skips them. The tray is then ejected.
-        fencode.Text += 1
+        If IsNumeric(fencode.Text) Then fencode.Text += 1
         open()
         Return 0
     End Function

@@ -12,11 +12,10 @@ Partial Public Class Form1
     Function termine()
         If cancelled Then
             Me.Text = nom
-            ' The cancelled file is taken off the count. This relies on the label still holding
-            ' plain digits, which late binding converts for the subtraction. A count of 0 would
-            ' fall to -1, so it is clamped back to 0.
-            fencode.Text = fencode.Text - 1
-            If fencode.Text = -1 Then
+            ' The cancelled file is taken off the count while the label holds plain digits, not
+            ' the thousands form. A count of 0 would fall to -1, so it is clamped back to 0.
+            If IsNumeric(fencode.Text) Then fencode.Text = fencode.Text - 1
+            If fencode.Text = "-1" Then
                 fencode.Text = 0
             End If
             tempsrestant.Visible = False
@@ -129,8 +128,8 @@ Partial Public Class Form1
 
         Label2.Text = ListBox1.Items.Count
         ' Once a count reaches 1000 it is shown in thousands with integer division, so 2500
-        ' becomes "2k".
-        If fencode.Text = 1000 Or fencode.Text > 1000 Then
+        ' becomes "2k"; the count then stays in that form, which no step reads as a number.
+        If IsNumeric(fencode.Text) AndAlso fencode.Text >= 1000 Then
             fencode.Text = CLng(fencode.Text) \ 1000 & "k"
         End If
         ' Same rule for the queue size: 1999 files show as "1k".

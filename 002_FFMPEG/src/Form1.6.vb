@@ -398,9 +398,8 @@ Partial Public Class Form1
                 If Form2.pass <> Nothing Then
                     objProcess.StartInfo.Arguments = t_post
                     start()
-                    ' The label text is converted to a number. Text that is not numeric throws,
-                    ' which lands in the Catch below.
-                    fencode.Text = fencode.Text - 1
+                    ' The label text is converted to a number, unless it shows the thousands form.
+                    If IsNumeric(fencode.Text) Then fencode.Text = fencode.Text - 1
                     If cancelled = True Then 'au cas où il clique sur annuler
                         My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         Exit Sub

@@ -167,7 +167,7 @@ Partial Public Class Form1
             If Form2.pass <> Nothing Then
                 objProcess.StartInfo.Arguments = commande
                 start()
-                fencode.Text = fencode.Text - 1
+                If IsNumeric(fencode.Text) Then fencode.Text = fencode.Text - 1
                 ' cancelled is checked after each pass so that a cancel stops before pass 2 and
                 ' removes the partial output.
                 If cancelled = True Then

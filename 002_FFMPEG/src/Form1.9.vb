@@ -409,7 +409,7 @@ Partial Public Class Form1
 
                 ' The label text is read as a number and incremented. Only this save branch adds
                 ' to the count.
-                fencode.Text += 1
+                If IsNumeric(fencode.Text) Then fencode.Text += 1
 
 
                 If cancelled = True Then

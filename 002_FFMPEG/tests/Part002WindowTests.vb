@@ -182,4 +182,21 @@ Public Class Part002WindowTests
                    Assert.True(f.ProgressBar1.Visible AndAlso Not f.ffmpeg.Visible)
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub The_count_shown_in_thousands_does_not_stop_the_run()
+        Dim dir As String = NewFolder("millier")
+        Dim clips() As String = {MakeClip(dir, "un.mp4"), MakeClip(dir, "deux.mp4")}
+        OnForm(Sub(f)
+                   f.ListBox1.Items.AddRange(clips)
+                   f.ComboBox1.Text = "WAV"
+                   f.demarrer.PerformClick()
+                   ' As after the 999th file of a long list.
+                   f.fencode.Text = "999"
+                   WaitFor(f, Function() f.demarrer.Enabled)
+                   WaitFor(f, Function() f.fencode.Text = "1k")
+                   Assert.Equal("Conversion en WAV terminée !", f.boxencode.Text)
+               End Sub)
+        Assert.True(File.Exists(Path.Combine(dir, "deux.wav")))
+    End Sub
 End Class
