@@ -51,10 +51,10 @@ Partial Public Class Form1
             End If
         End If
         ' Converts the start fields to a frame count at 25 frames per second: hours × 90000,
-        ' minutes × 1500, seconds × 25, milliseconds / 40. For example, 0 h 1 min 30 s 200 ms
-        ' gives 1500 + 750 + 5 = 2255.
-        Dim debut As String = CDbl(Form3.start1) * 90000 + CDbl(Form3.start2) * 1500 + CDbl(Form3.start3) * 25 + CDbl(Form3.start4) / 40
-        Dim longueur As String = CDbl(Form3.length1) * 90000 + CDbl(Form3.length2) * 1500 + CDbl(Form3.length3) * 25 + CDbl(Form3.length4) / 40
+        ' minutes × 1500, seconds × 25, milliseconds / 40 rounded up to a whole frame. For example,
+        ' 0 h 1 min 30 s 200 ms gives 1500 + 750 + 5 = 2255.
+        Dim debut As String = CDbl(Form3.start1) * 90000 + CDbl(Form3.start2) * 1500 + CDbl(Form3.start3) * 25 + Math.Ceiling(CDbl(Form3.start4) / 40)
+        Dim longueur As String = CDbl(Form3.length1) * 90000 + CDbl(Form3.length2) * 1500 + CDbl(Form3.length3) * 25 + Math.Ceiling(CDbl(Form3.length4) / 40)
         Dim trim As String
         ' A stop frame is added only when all eight fields are filled. Start fields alone give an
         ' open-ended trim, and anything less gives no trim.
@@ -74,12 +74,12 @@ Partial Public Class Form1
         Try
             ripdvd()
             If cancelled = True Then
-                ' A cancelled rip deletes the partial output file.
-                My.Computer.FileSystem.DeleteFile(destination)
+                ' A cancelled rip deletes the partial output file, when there is one.
+                If File.Exists(destination) Then My.Computer.FileSystem.DeleteFile(destination)
                 Exit Sub
             End If
         Catch
-            My.Computer.FileSystem.DeleteFile(destination)
+            If File.Exists(destination) Then My.Computer.FileSystem.DeleteFile(destination)
             cancelled = True
             MessageBox.Show("Problème de récupération", "Erreur DVD", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub

@@ -41,7 +41,7 @@ Partial Public Class Form1
                 Dim fichierfolder As String = directory2(directory2.Length - 2)
 
                 'burn
-                objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:" + fichierfolder + " -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
+                objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + fichierfolder + """ -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
                 burndvd()
 
                 'terminer
@@ -59,7 +59,7 @@ Partial Public Class Form1
                             checkdisk()
                         Loop While check
 
-                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:" + fichierfolder + " -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
+                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + fichierfolder + """ -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
                         burndvd()
 
                     End If
@@ -245,7 +245,7 @@ Partial Public Class Form1
                 cancel.Enabled = False
                 'gravure
 
-                objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:" + fichiernom2 + " -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
+                objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + fichiernom2 + """ -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
                 burndvd()
 
                 'terminer
@@ -265,7 +265,7 @@ Partial Public Class Form1
                             checkdisk()
                         Loop While check
 
-                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:" + fichiernom2 + " -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
+                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + fichiernom2 + """ -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
                         burndvd()
 
                     End If

@@ -24,7 +24,7 @@ Public Class Part002DiscTests
     <Fact>
     Public Sub DVD_is_burnt_onto_a_blank_disc_then_copied_again_and_kept()
         Dim dir As String = NewFolder("burn")
-        Dim clip As String = MakeClip(dir, "clip.mp4")
+        Dim clip As String = MakeClip(dir, "mon clip.mp4")
         ChooseInDialog(Path.Combine(dir, "copie"))
         Hold = 1000
         OnForm(Sub(f)
@@ -40,7 +40,7 @@ Public Class Part002DiscTests
                    Assert.Equal("Création DVD terminé !", f.boxencode.Text)
                End Sub)
         Assert.True(File.Exists(Path.Combine(Tray, "VIDEO_TS", "VIDEO_TS.IFO")), "la nouvelle copie est gravée puis éjectée")
-        Assert.Equal("clip", File.ReadAllText(Path.Combine(Tray, ".label")).Trim())
+        Assert.Equal("mon clip", File.ReadAllText(Path.Combine(Tray, ".label")).Trim())
         Assert.True(File.Exists(Path.Combine(dir, "copie", "VIDEO_TS", "VIDEO_TS.IFO")))
         Assert.False(Directory.Exists(Path.Combine(dir, "temp")))
     End Sub
@@ -49,10 +49,10 @@ Public Class Part002DiscTests
     Public Sub A_VIDEO_TS_folder_in_the_list_is_burnt_as_it_is()
         Dim dir As String = NewFolder("burnfolder")
         Dim disc As String = AuthorDisc(dir)
-        Directory.Move(disc, Path.Combine(dir, "Voyage"))
+        Directory.Move(disc, Path.Combine(dir, "Mon voyage"))
         Answers("Voulez-vous faire une nouvelle copie ?") = DialogResult.No
-        OnForm(Sub(f) Encode(f, "DVD", Path.Combine(dir, "Voyage", "VIDEO_TS", "VIDEO_TS.IFO")))
-        Assert.Equal("Voyage", File.ReadAllText(Path.Combine(Tray, ".label")).Trim())
+        OnForm(Sub(f) Encode(f, "DVD", Path.Combine(dir, "Mon voyage", "VIDEO_TS", "VIDEO_TS.IFO")))
+        Assert.Equal("Mon voyage", File.ReadAllText(Path.Combine(Tray, ".label")).Trim())
         Assert.True(File.Exists(Path.Combine(Tray, "VIDEO_TS", "VTS_01_1.VOB")))
     End Sub
 
