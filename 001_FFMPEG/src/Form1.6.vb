@@ -388,9 +388,8 @@ Partial Public Class Form1
         Dim i As Integer
         For i = 0 To data.Length - 1
             Dim ext As String = Path.GetExtension(data(i))
-            ' Anything without an extension is taken for a folder. Only its top-level files are
-            ' added, with no type filter and no duplicate check.
-            If ext <> Nothing Then
+            ' A folder gives only its top-level files, with no type filter and no duplicate check.
+            If Not Directory.Exists(data(i)) Then
                 ListBox1.Items.Add(data(i))
             Else
                 Dim objDir As DirectoryInfo = New DirectoryInfo(data(i))

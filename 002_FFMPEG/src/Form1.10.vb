@@ -319,9 +319,8 @@ Partial Public Class Form1
         MyFiles = e.Data.GetData("FileDrop", False)
         For i = 0 To MyFiles.Length - 1
             typefile = System.IO.Path.GetExtension(MyFiles(i))
-            ' A path with no extension is taken as a folder. Its own files are filtered here, and
-            ' FindFiles adds those of its subfolders.
-            If typefile <> Nothing Then
+            ' A folder's own files are filtered here, and FindFiles adds those of its subfolders.
+            If Not System.IO.Directory.Exists(MyFiles(i)) Then
                 ' The extension is lowercased before comparing, so ".MP4" matches ".mp4". "aucun"
                 ' accepts every file. Nothing stops the same path from being added twice.
                 If System.IO.Path.GetExtension(MyFiles(i)).ToLower = ComboBox2.Text Or ComboBox2.Text = "aucun" Then ListBox1.Items.Add(MyFiles(i))
