@@ -302,7 +302,7 @@ Partial Public Class Form1
                     Dim importer As New SaveFileDialog
                     importer.RestoreDirectory = True
                     importer.ShowHelp = True
-                    importer.InitialDirectory = "C:\Documents and settings\%username%\Bureau"
+                    importer.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
                     importer.Title = "Importer les éléments"
                     importer.Filter = "Tous les fichiers|*.*"
 

@@ -28,7 +28,7 @@ Partial Public Class Form1
         Dim savefilevideo As New SaveFileDialog
         savefilevideo.RestoreDirectory = True
         savefilevideo.ShowHelp = True
-        savefilevideo.InitialDirectory = "C:\Documents and settings\%username%\Bureau"
+        savefilevideo.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
         savefilevideo.Title = "Sauvegarde fichier"
         savefilevideo.Filter = "Tous les fichiers|*.*"
         Dim destination As String

@@ -165,7 +165,7 @@ Partial Public Class Form1
             Form2.qtjpeg.Enabled = False
             settings.Enabled = True
 
-        ElseIf ComboBox1.Text = "H.264 (très bas débit)" Or ComboBox1.Text = "H.264 (bas débit)" Or ComboBox1.Text = "H.264 (débit standard)" Or ComboBox1.Text = "H.264 (très haut débit)" Or ComboBox1.Text = "AC3 vers PCM" Or ComboBox1.Text = "Web vidéo" Then
+        ElseIf ComboBox1.Text = "H.264 (très bas débit)" Or ComboBox1.Text = "H.264 (bas débit)" Or ComboBox1.Text = "H.264 (débit standard)" Or ComboBox1.Text = "H.264 (très haut débit)" Or ComboBox1.Text = "AC3 vers PCM" Or ComboBox1.Text = "Web vidéo" Or ComboBox1.Text = "CD RIP" Then
 
             ListBox1.Sorted = False
 

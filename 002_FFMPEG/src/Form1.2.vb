@@ -36,7 +36,7 @@ Partial Public Class Form1
 
         dlg.RestoreDirectory = True
         dlg.Multiselect = True
-        dlg.InitialDirectory = "C:\Documents and settings\%username%\Bureau"
+        dlg.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
         dlg.Title = "Importer les éléments"
         dlg.Filter = "Tous les fichiers|*.*|*.mp3|*.mp3|*.wav|*.wav|*.avi|*.avi|*.mp4|*.mp4|*.mov|*.mov|*.mts|*.mts|*.mpg|*.mpg|*.jpg|*.jpg|*.png|*.png|*.tif|*.tif"
 
@@ -507,7 +507,7 @@ Partial Public Class Form1
             'Modification sur les règles de dossier racine pour bien le paramétrer sur le dossier de l'utilisateur -> windows
             dlg.RootFolder = Environment.SpecialFolder.Desktop
 
-            dlg.SelectedPath = "C:\Documents and settings\%username%\Bureau"
+            dlg.SelectedPath = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
             dlg.Description = "Choisir dossier de destination"
             If dlg.ShowDialog() = DialogResult.OK Then
 

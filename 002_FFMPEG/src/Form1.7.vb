@@ -304,7 +304,7 @@ Partial Public Class Form1
                     Dim save As New SaveFileDialog()
                     save.RestoreDirectory = True
                     save.ShowHelp = True
-                    save.InitialDirectory = "C:\Documents and settings\%username%\Bureau"
+                    save.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
                     save.Title = "Sauvegarde fichier"
                     save.Filter = "Tous les fichiers|*.*"
 

@@ -287,7 +287,7 @@ Partial Public Class Form1
 
                     savedialogdvd.RestoreDirectory = True
                     savedialogdvd.ShowHelp = True
-                    savedialogdvd.InitialDirectory = "C:\Documents and settings\%username%\Bureau"
+                    savedialogdvd.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
                     savedialogdvd.Title = "Sauvegarde fichier"
                     savedialogdvd.Filter = "Tous les fichiers|*.*"
 
@@ -320,7 +320,7 @@ Partial Public Class Form1
 
                 savedialog.RestoreDirectory = True
                 savedialog.ShowHelp = True
-                savedialog.InitialDirectory = "C:\Documents and settings\%username%\Bureau"
+                savedialog.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
                 savedialog.Title = "Sauvegarde fichier"
                 savedialog.Filter = "Tous les fichiers|*.*"
 
