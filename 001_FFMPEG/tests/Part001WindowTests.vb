@@ -129,39 +129,18 @@ Public Class Part001WindowTests
 
     <Fact>
     Public Sub Each_file_of_a_DNxHD_batch_keeps_its_own_interlacing()
-        Dim dir As String = NewFolder("entrelace001")
-        Dim interlacedClip As String = MakeClip(dir, "entrelace.mov", 1, "-s 1920x1080 -c:v mpeg2video -flags +ildct+ilme -top 1")
-        Dim progressiveClip As String = MakeClip(dir, "progressif.mov", 1, "-s 1920x1080 -pix_fmt yuv420p")
-        File.WriteAllText(Path.Combine(dir, "entrelace_DNxHD_120.mov"), "ancien")
-        OnForm(Sub(f)
-                   Encode(f, "DNxHD 120", interlacedClip, progressiveClip)
-                   Assert.Equal("Encodage en DNxHD 120 terminé !", f.boxencode.Text)
-               End Sub)
-        Assert.Equal("1", Interlaced(Path.Combine(dir, "entrelace_DNxHD_120.mov")))
-        Assert.Equal("0", Interlaced(Path.Combine(dir, "progressif_DNxHD_120.mov")))
+        Assert.Equal({"1", "0"}, InterlacingOfABatch("entrelace001"))
     End Sub
 
     <Fact>
     Public Sub QT_JPEG_timecode_moved_back_by_the_in_point_shows_as_entered_on_the_first_image_kept()
-        ' The same still picture, once whole and once cut at 1.5 s: both start on 10:00:00:00.
-        Dim firstImages As New List(Of String)
-        For Each cut As Boolean In {False, True}
-            Dim dir As String = NewFolder("decale001" & cut.ToString())
-            Dim clip As String = MakeClip(dir, "fixe.mkv", 3, "-vf drawbox=c=blue:t=fill -c:v ffv1")
-            If cut Then InAndOut(0, 0, 1, 500, 0, 0, 0, 0)
-            OnForm(Sub(f)
-                       f.ListBox1.Items.Add(clip)
-                       f.ComboBox1.Text = "QT JPEG"
-                       SetValue(f, Form2.jpixels, "Source", Form2.bjpeg)
-                       Form2.tc.Checked = True
-                       Form2.tc1.Text = "10"
-                       Form2.Button8.PerformClick()
-                       Form2.inandout.Checked = cut
-                       StartAndWait(f)
-                   End Sub)
-            firstImages.Add(Run("ffmpeg", "-v error -i """ & Path.Combine(dir, "fixe_QT_JPEG_TC.mov") & """ -frames:v 1 -an -f md5 -"))
-        Next
-        Assert.Equal(firstImages(0), firstImages(1))
+        ' Cut at 1.5 s with no length, the still picture starts on 10:00:00:00 as the whole one does.
+        Dim images() As String = FirstImagesWithTimecode("decale001", "fixe_QT_JPEG_TC.mov",
+                                                         Sub(f)
+                                                             f.ComboBox1.Text = "QT JPEG"
+                                                             SetValue(f, Form2.jpixels, "Source", Form2.bjpeg)
+                                                         End Sub, 0, 0, 1, 500, 0, 0, 0, 0)
+        Assert.Equal(images(0), images(1))
     End Sub
 
     <Fact>

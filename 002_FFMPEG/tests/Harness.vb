@@ -213,9 +213,42 @@ Public Module Harness
         Return Double.Parse(Run("ffprobe", "-v error -show_entries format=duration -of csv=p=0 """ & file & """").Trim(), Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    ''' <summary>"1" when the first frame of the file's video is interlaced, "0" when not.</summary>
-    Public Function Interlaced(ByVal file As String) As String
-        Return Run("ffprobe", "-v error -select_streams v -show_entries frame=interlaced_frame -read_intervals %+#1 -of csv=p=0 """ & file & """").Trim()
+    ''' <summary>DNxHD 120 of an interlaced then a progressive clip, the first one's output there
+    ''' before (replaced, as Yes answers): "1" for each output whose first frame is interlaced,
+    ''' "0" for one that is not.</summary>
+    Public Function InterlacingOfABatch(ByVal folder As String) As String()
+        Dim dir As String = NewFolder(folder)
+        Dim interlacedClip As String = MakeClip(dir, "entrelace.mov", 1, "-s 1920x1080 -c:v mpeg2video -flags +ildct+ilme -top 1")
+        Dim progressiveClip As String = MakeClip(dir, "progressif.mov", 1, "-s 1920x1080 -pix_fmt yuv420p")
+        File.WriteAllText(Path.Combine(dir, "entrelace_DNxHD_120.mov"), "ancien")
+        OnForm(Sub(f)
+                   Encode(f, "DNxHD 120", interlacedClip, progressiveClip)
+                   Assert.Equal("Encodage en DNxHD 120 terminé !", f.boxencode.Text)
+               End Sub)
+        Return {"entrelace", "progressif"}.Select(Function(name) Run("ffprobe", "-v error -select_streams v -show_entries frame=interlaced_frame -read_intervals %+#1 -of csv=p=0 """ & Path.Combine(dir, name & "_DNxHD_120.mov") & """").Trim()).ToArray()
+    End Function
+
+    ''' <summary>The first image of what a mode writes (output) from a still clip with 10:00:00:00
+    ''' burnt in, once from the whole clip and once cut at the in and out points given (h, min, s,
+    ''' ms each); choose picks the mode and opens its settings.</summary>
+    Public Function FirstImagesWithTimecode(ByVal folder As String, ByVal output As String, ByVal choose As Action(Of Form1), ByVal ParamArray points() As Integer) As String()
+        Dim images As New List(Of String)
+        For Each cut As Boolean In {False, True}
+            Dim dir As String = NewFolder(folder & cut.ToString())
+            Dim clip As String = MakeClip(dir, "fixe.mkv", 3, "-vf drawbox=c=blue:t=fill -c:v ffv1")
+            If cut Then InAndOut(points)
+            OnForm(Sub(f)
+                       f.ListBox1.Items.Add(clip)
+                       choose(f)
+                       Form2.tc.Checked = True
+                       Form2.tc1.Text = "10"
+                       Form2.Button8.PerformClick()
+                       Form2.inandout.Checked = cut
+                       StartAndWait(f)
+                   End Sub)
+            images.Add(Run("ffmpeg", "-v error -i """ & Path.Combine(dir, output) & """ -frames:v 1 -an -f md5 -"))
+        Next
+        Return images.ToArray()
     End Function
 
     ''' <summary>Runs the action with tests/bureau/xdg-open first on the PATH, which only notes the

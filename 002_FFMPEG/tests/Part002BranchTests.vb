@@ -81,16 +81,7 @@ Public Class Part002BranchTests
 
     <Fact>
     Public Sub Each_file_of_a_DNxHD_batch_keeps_its_own_interlacing()
-        Dim dir As String = NewFolder("entrelace")
-        Dim interlacedClip As String = MakeClip(dir, "entrelace.mov", 1, "-s 1920x1080 -c:v mpeg2video -flags +ildct+ilme -top 1")
-        Dim progressiveClip As String = MakeClip(dir, "progressif.mov", 1, "-s 1920x1080 -pix_fmt yuv420p")
-        File.WriteAllText(Path.Combine(dir, "entrelace_DNxHD_120.mov"), "ancien")
-        OnForm(Sub(f)
-                   Encode(f, "DNxHD 120", interlacedClip, progressiveClip)
-                   Assert.Equal("Encodage en DNxHD 120 terminé !", f.boxencode.Text)
-               End Sub)
-        Assert.Equal("1", Interlaced(Path.Combine(dir, "entrelace_DNxHD_120.mov")))
-        Assert.Equal("0", Interlaced(Path.Combine(dir, "progressif_DNxHD_120.mov")))
+        Assert.Equal({"1", "0"}, InterlacingOfABatch("entrelace"))
     End Sub
 
     <Fact>
@@ -109,27 +100,15 @@ Public Class Part002BranchTests
 
     <Fact>
     Public Sub Timecode_moved_back_by_the_in_point_shows_as_entered_on_the_first_image_kept()
-        ' The same still picture, once whole and once cut at 1.5 s (more seconds than the timecode
-        ' has): the first image of each shows 10:00:00:00.
-        Dim firstImages As New List(Of String)
-        For Each cut As Boolean In {False, True}
-            Dim dir As String = NewFolder("decale" & cut.ToString())
-            Dim clip As String = MakeClip(dir, "fixe.mkv", 3, "-vf drawbox=c=blue:t=fill -c:v ffv1")
-            If cut Then InAndOut(0, 0, 1, 500, 0, 0, 1, 0)
-            OnForm(Sub(f)
-                       f.ListBox1.Items.Add(clip)
-                       f.ComboBox1.Text = "DV PAL"
-                       f.settings.PerformClick()
-                       WaitFor(f, Function() Form2.timecode.Enabled AndAlso Not Form2.h264.Enabled)
-                       Form2.tc.Checked = True
-                       Form2.tc1.Text = "10"
-                       Form2.Button8.PerformClick()
-                       Form2.inandout.Checked = cut
-                       StartAndWait(f)
-                   End Sub)
-            firstImages.Add(Run("ffmpeg", "-v error -i """ & Path.Combine(dir, "fixe_DV_TC.mov") & """ -frames:v 1 -an -f md5 -"))
-        Next
-        Assert.Equal(firstImages(0), firstImages(1))
+        ' The still picture cut at 1.5 s (more seconds than the timecode has, between two images)
+        ' starts on 10:00:00:00, as the whole one does.
+        Dim images() As String = FirstImagesWithTimecode("decale", "fixe_DV_TC.mov",
+                                                         Sub(f)
+                                                             f.ComboBox1.Text = "DV PAL"
+                                                             f.settings.PerformClick()
+                                                             WaitFor(f, Function() Form2.timecode.Enabled AndAlso Not Form2.h264.Enabled)
+                                                         End Sub, 0, 0, 1, 500, 0, 0, 1, 0)
+        Assert.Equal(images(0), images(1))
     End Sub
 
     <Fact>
