@@ -387,7 +387,6 @@ Partial Public Class Form1
         Dim data As String() = e.Data.GetData("FileDrop", False)
         Dim i As Integer
         For i = 0 To data.Length - 1
-            Dim ext As String = Path.GetExtension(data(i))
             ' A folder gives only its top-level files, with no type filter and no duplicate check.
             If Not Directory.Exists(data(i)) Then
                 ListBox1.Items.Add(data(i))

@@ -50,11 +50,9 @@ Partial Public Class Form1
                 cancelled = False
             End If
         End If
-        ' Converts the start fields to a frame count at 25 frames per second: hours × 90000,
-        ' minutes × 1500, seconds × 25, milliseconds / 40 rounded up to a whole frame. For example,
-        ' 0 h 1 min 30 s 200 ms gives 1500 + 750 + 5 = 2255.
-        Dim debut As String = CDbl(Form3.start1) * 90000 + CDbl(Form3.start2) * 1500 + CDbl(Form3.start3) * 25 + Math.Ceiling(CDbl(Form3.start4) / 40)
-        Dim longueur As String = CDbl(Form3.length1) * 90000 + CDbl(Form3.length2) * 1500 + CDbl(Form3.length3) * 25 + Math.Ceiling(CDbl(Form3.length4) / 40)
+        ' Converts the start and length fields to frame counts at 25 frames per second.
+        Dim debut As String = Form3.nbimages(Form3.start1, Form3.start2, Form3.start3, Form3.start4)
+        Dim longueur As String = Form3.nbimages(Form3.length1, Form3.length2, Form3.length3, Form3.length4)
         Dim trim As String
         ' A stop frame is added only when all eight fields are filled. Start fields alone give an
         ' open-ended trim, and anything less gives no trim.
@@ -314,11 +312,9 @@ Partial Public Class Form1
     End Sub
     Private Sub ListBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles ListBox1.DragDrop
         Dim MyFiles() As String
-        Dim typefile As String
         Dim i As Int32
         MyFiles = e.Data.GetData("FileDrop", False)
         For i = 0 To MyFiles.Length - 1
-            typefile = System.IO.Path.GetExtension(MyFiles(i))
             ' A folder's own files are filtered here, and FindFiles adds those of its subfolders.
             If Not System.IO.Directory.Exists(MyFiles(i)) Then
                 ' The extension is lowercased before comparing, so ".MP4" matches ".mp4". "aucun"

@@ -48,13 +48,21 @@ Public Class Form3
     ''' </summary>
     Public Shared Sub decale(ByRef heures As String, ByRef minutes As String, ByRef secondes As String, ByRef images As String)
         Dim total As Long = ((CLng(heures) * 60 + CLng(minutes)) * 60 + CLng(secondes)) * 25 + CLng(images)
-        total -= ((CLng(start1) * 60 + CLng(start2)) * 60 + CLng(start3)) * 25 + CLng(Math.Ceiling(CLng(start4) / 40))
+        total -= nbimages(start1, start2, start3, start4)
         total = (total Mod 2160000 + 2160000) Mod 2160000
         heures = total \ 90000
         minutes = total \ 1500 Mod 60
         secondes = total \ 25 Mod 60
         images = total Mod 25
     End Sub
+
+    ''' <summary>
+    ''' The number of images (25 a second) in hours, minutes, seconds and milliseconds, a part of
+    ''' an image counting whole: 0 h 1 min 30 s 200 ms gives 1500 + 750 + 5 = 2255.
+    ''' </summary>
+    Public Shared Function nbimages(ByVal heures As String, ByVal minutes As String, ByVal secondes As String, ByVal millisecondes As String) As Long
+        Return ((CLng(heures) * 60 + CLng(minutes)) * 60 + CLng(secondes)) * 25 + CLng(Math.Ceiling(CLng(millisecondes) / 40))
+    End Function
 
     Public Shared Sub clear()
         start1 = Nothing
