@@ -21,7 +21,7 @@ Namespace DevComponents.DotNetBar.Rendering
 End Namespace
 
 Namespace DevComponents.Editors
-    ''' <summary>Imported as a type by Form1.5.vb, no member used.</summary>
+    ''' <summary>Imported as a type by Form1.DV_H264.vb, no member used.</summary>
     Public Class ComboItem
     End Class
 End Namespace
