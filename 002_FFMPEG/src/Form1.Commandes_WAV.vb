@@ -528,9 +528,9 @@ Partial Public Class Form1
         Dim args As String
         Dim temp As String
         Dim desti As String
-        Dim fileuse As String
+        Dim dossierdest As String
         Dim echec As Boolean
-        For Each fichiers As String In Me.ListBox1.Items
+        For Each fichier As String In Me.ListBox1.Items
 
             ' The worker thread writes to form controls such as dest and boxencode, and this
             ' shared setting lets it do so without an exception.
@@ -539,21 +539,21 @@ Partial Public Class Form1
             ' With no custom folder, each file goes to its own source folder, and dest shows the
             ' folder of the file being processed.
             If CheckBox3.Checked = True Then
-                fileuse = (dest.Text)
+                dossierdest = (dest.Text)
             Else
-                fileuse = System.IO.Path.GetDirectoryName(fichiers)
-                Me.dest.Text = fileuse
+                dossierdest = System.IO.Path.GetDirectoryName(fichier)
+                Me.dest.Text = dossierdest
             End If
 
-            Dim name As String = System.IO.Path.GetFileName(fichiers) 'Nom fichier avec extension
-            Dim pardefaut As New DirectoryInfo(fileuse)
+            Dim name As String = System.IO.Path.GetFileName(fichier) 'Nom fichier avec extension
+            Dim infodest As New DirectoryInfo(dossierdest)
             ' The working folder takes a name that no folder holds yet, so a user's own temp
             ' folder is neither used nor deleted.
-            Dim nomtravail As String = Explorateur.nomtemp(fileuse)
-            pardefaut.CreateSubdirectory(nomtravail)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+            infodest.CreateSubdirectory(nomtravail)
 
 
-            Dim repertoireTempo As String = fileuse & "\" & nomtravail & "\"
+            Dim repertoireTempo As String = dossierdest & "\" & nomtravail & "\"
             Dim filetemp As New DirectoryInfo(repertoireTempo)
             filetemp.Attributes = FileAttributes.Hidden
             ' The temp name keeps the source extension, for example "clip.mov" becomes
@@ -563,8 +563,8 @@ Partial Public Class Form1
 
             Dim namesansext As String = System.IO.Path.GetFileNameWithoutExtension(name)
 
-            desti = (fileuse & "\" & namesansext & ".wav")
-            Dim sansexts As String = (fileuse & "\" & nomtravail & "\" & name)
+            desti = (dossierdest & "\" & namesansext & ".wav")
+            Dim basetemp As String = (dossierdest & "\" & nomtravail & "\" & name)
             Dim dureepoint As String
 
             ' Trim options come from Form3. With start and length set, "00","01","30","5" and
@@ -580,7 +580,7 @@ Partial Public Class Form1
 
             ' Only the final .wav is checked. Answering No deletes temp, flags the run as
             ' cancelled and leaves the loop, so the remaining files are not encoded.
-            If System.IO.File.Exists((fileuse & "\" & namesansext & ".wav")) Then
+            If System.IO.File.Exists((dossierdest & "\" & namesansext & ".wav")) Then
                 Dim result As DialogResult
                 result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & namesansext & ".wav existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If result = DialogResult.No Then
@@ -596,7 +596,7 @@ Partial Public Class Form1
 
             ' -vn drops any video stream. The trim sits after the input, and the output lands in
             ' temp under the name from temp.
-            args = " -threads 8 -i """ & fichiers & """" & dureepoint & " -vn """ & sansexts & """" & ".wav"
+            args = " -threads 8 -i """ & fichier & """" & dureepoint & " -vn """ & basetemp & """" & ".wav"
 
             Try
                 Me.point()
@@ -617,7 +617,7 @@ Partial Public Class Form1
                 ' This opens the source folder, not the output folder, and it happens before the
                 ' move.
                 If Me.CheckBox2.Checked = True Then
-                    Dim fi As FileInfo = My.Computer.FileSystem.GetFileInfo(fichiers)
+                    Dim fi As FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
                     Dim dire As String = fi.DirectoryName
                     Explorateur.ouvrir(dire)
                 End If

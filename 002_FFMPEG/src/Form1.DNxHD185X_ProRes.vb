@@ -15,17 +15,16 @@ Partial Public Class Form1
 
         Dim echec As Boolean
         For Each fichier As String In ListBox1.Items
-            Dim destination As String
-            Dim framex As String
+            Dim commande As String
+            Dim commandframe As String
             Dim repertoirefinal As String
             Dim nomfichier As String
             Dim destination_fichier As String
             Dim nomsanssuffixe As String
-            Dim fichierfinal As String
+            Dim basetemp As String
             Dim destination_fichiertemp As String
-            Dim temp As String
-            Dim debut As String
-            Dim decodage As String
+            Dim decoupe As String
+            Dim entrelacement As String
             Dim rate As String
 
 
@@ -33,8 +32,8 @@ Partial Public Class Form1
             Form1.CheckForIllegalCrossThreadCalls = False
 
             'On récupère les images du clip sélectionné
-            framex = "-i " + Chr(34) + fichier + Chr(34) + " -show_frames"
-            objframe.StartInfo.Arguments = framex
+            commandframe = "-i " + Chr(34) + fichier + Chr(34) + " -show_frames"
+            objframe.StartInfo.Arguments = commandframe
             ' RunWorkerAsync throws if framedata is still busy, so the wait below lets the probe
             ' of one file finish before the next loop pass.
             entrelace = Nothing
@@ -59,36 +58,36 @@ Partial Public Class Form1
             End If
             nomfichier = Path.GetFileName(fichier)
 
-            Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
+            Dim inforepertoire As New IO.DirectoryInfo(repertoirefinal)
             ' The working folder takes a name that no folder holds yet.
             Dim nomtravail As String = Explorateur.nomtemp(repertoirefinal)
-            repertoiretemp.CreateSubdirectory(nomtravail)
+            inforepertoire.CreateSubdirectory(nomtravail)
 
-            Dim temp2 As String = repertoirefinal + "\" + nomtravail + "\"
+            Dim dossiertemp As String = repertoirefinal + "\" + nomtravail + "\"
 
-            Dim myDir As New DirectoryInfo(temp2)
+            Dim myDir As New DirectoryInfo(dossiertemp)
             ' Assigning Attributes replaces the folder's attributes rather than adding Hidden to
             ' them.
             myDir.Attributes = FileAttributes.Hidden
 
-            ' This must equal fichierfinal + ".mov" from the encoder arguments, or MoveFile finds
+            ' This must equal basetemp + ".mov" from the encoder arguments, or MoveFile finds
             ' nothing. For C:\clips\a.mxf the temp output is C:\clips\temp\a.mxf.mov.
-            destination_fichiertemp = temp2 + nomfichier + ".mov"
+            destination_fichiertemp = dossiertemp + nomfichier + ".mov"
             nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
             destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_DNxHD_185_X.mov"
-            fichierfinal = repertoirefinal + "\" + nomtravail + "\" + nomfichier
+            basetemp = repertoirefinal + "\" + nomtravail + "\" + nomfichier
 
             ' Length is used only when all four start parts are also set. A length without a start
             ' is ignored.
             If (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) And (Not Form3.length1 = Nothing) And (Not Form3.length2 = Nothing) And (Not Form3.length3 = Nothing) And (Not Form3.length4 = Nothing) Then
                 ' With start parts 00, 01, 30, 500 this gives " -ss 00:01:30.500 ". It must end in
                 ' a space because rate or "-acodec" follows it directly.
-                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + " "
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + " "
             ElseIf (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) Then
-                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " "
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " "
             Else
                 ' A single space, not Nothing, so the input path and the next option stay apart.
-                temp = " "
+                decoupe = " "
             End If
 
             If Form2.rate <> Nothing Then
@@ -101,9 +100,9 @@ Partial Public Class Form1
             ' entrelace is a String, so VB converts it to compare it with 1. Only then are
             ' interlaced DCT and the field order from tff passed.
             If entrelace = 1 Then
-                decodage = "-flags +ildct -top " + tff + ""
+                entrelacement = "-flags +ildct -top " + tff + ""
             Else
-                decodage = Nothing
+                entrelacement = Nothing
             End If
 
             point()
@@ -115,7 +114,7 @@ Partial Public Class Form1
                 If result = DialogResult.No Then
                     ' Return ends the whole DoWork, so the rest of the list is skipped, not just
                     ' this file.
-                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Return
                 ElseIf result = DialogResult.Yes Then
@@ -127,20 +126,20 @@ Partial Public Class Form1
 
             ' Options placed after the input act on the output, so -ss and -t trim what is
             ' written.
-            destination = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + temp + rate + "-acodec pcm_s16le -vcodec dnxhd -b:v 185M " + decodage + " -pix_fmt yuv422p10 -y " + Chr(34) + fichierfinal + Chr(34) + ".mov"
+            commande = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + decoupe + rate + "-acodec pcm_s16le -vcodec dnxhd -b:v 185M " + entrelacement + " -pix_fmt yuv422p10 -y " + Chr(34) + basetemp + Chr(34) + ".mov"
 
 
             Try
                 'On lance l'encodage
                 boxencode.Text = "Fichier en cours : " & nomfichier
 
-                objProcess.StartInfo.Arguments = destination
+                objProcess.StartInfo.Arguments = commande
                 start()
 
                 ' Checked after start() returns. If True, the partial temp output is removed and
                 ' the remaining files are skipped.
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Return
                 End If
 
@@ -154,12 +153,12 @@ Partial Public Class Form1
 
                 ' Overwrite is True because an existing file was already confirmed at the prompt.
                 My.Computer.FileSystem.MoveFile(destination_fichiertemp, destination_fichier, True)
-                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
                 ' Any failure removes the temp folder and marks the run as failed, so the completion
                 ' handler shows no success. The loop then goes on to the next file.
-                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try
@@ -186,14 +185,14 @@ Partial Public Class Form1
 
         Dim echec As Boolean
         For Each fichier As String In ListBox1.Items
-            Dim destination As String
+            Dim commande As String
             Dim repertoirefinal As String
             Dim nomfichier As String
             Dim destination_fichier As String
             Dim nomsanssuffixe As String
-            Dim fichierfinal As String
+            Dim basetemp As String
             Dim destination_fichiertemp As String
-            Dim temp As String
+            Dim decoupe As String
 
             Form1.CheckForIllegalCrossThreadCalls = False
 
@@ -206,35 +205,35 @@ Partial Public Class Form1
 
             nomfichier = Path.GetFileName(fichier)
 
-            Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
+            Dim inforepertoire As New IO.DirectoryInfo(repertoirefinal)
             Dim nomtravail As String = Explorateur.nomtemp(repertoirefinal)
-            repertoiretemp.CreateSubdirectory(nomtravail)
+            inforepertoire.CreateSubdirectory(nomtravail)
 
-            Dim temp2 As String = repertoirefinal + "\" + nomtravail + "\"
+            Dim dossiertemp As String = repertoirefinal + "\" + nomtravail + "\"
 
-            Dim myDir As New DirectoryInfo(temp2)
+            Dim myDir As New DirectoryInfo(dossiertemp)
             myDir.Attributes = FileAttributes.Hidden
 
-            destination_fichiertemp = temp2 + nomfichier + ".mov"
+            destination_fichiertemp = dossiertemp + nomfichier + ".mov"
             nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
             destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_ProRes_422_HQ.mov"
-            fichierfinal = repertoirefinal + "\" + nomtravail + "\" + nomfichier
+            basetemp = repertoirefinal + "\" + nomtravail + "\" + nomfichier
 
 
             If (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) And (Not Form3.length1 = Nothing) And (Not Form3.length2 = Nothing) And (Not Form3.length3 = Nothing) And (Not Form3.length4 = Nothing) Then
                 ' No trailing space here because the fixed options below begin with a space.
-                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
             ElseIf (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) Then
-                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
             Else
                 ' Nothing adds no text, so the arguments read "...file" -vcodec with one space.
-                temp = Nothing
+                decoupe = Nothing
             End If
 
             If IO.File.Exists(destination_fichier) Then
                 Dim result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomsanssuffixe + "_ProRes_422_HQ.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Return
                 ElseIf result = DialogResult.Yes Then
@@ -243,7 +242,7 @@ Partial Public Class Form1
             End If
 
             ' Profile 3 goes with the _ProRes_422_HQ name. prores_DoWork uses 2 with _ProRes_422.
-            destination = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + temp + " -vcodec prores -profile:v 3 -acodec pcm_s24le -y " + Chr(34) + fichierfinal + Chr(34) + ".mov"
+            commande = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + decoupe + " -vcodec prores -profile:v 3 -acodec pcm_s24le -y " + Chr(34) + basetemp + Chr(34) + ".mov"
 
             Try
 
@@ -252,11 +251,11 @@ Partial Public Class Form1
                 'On lance l'encodage
                 boxencode.Text = "Fichier en cours : " & nomfichier
 
-                objProcess.StartInfo.Arguments = destination
+                objProcess.StartInfo.Arguments = commande
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Return
                 End If
 
@@ -267,10 +266,10 @@ Partial Public Class Form1
                 End If
 
                 My.Computer.FileSystem.MoveFile(destination_fichiertemp, destination_fichier, True)
-                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try
@@ -294,14 +293,14 @@ Partial Public Class Form1
 
         Dim echec As Boolean
         For Each fichier As String In ListBox1.Items
-            Dim destination As String
+            Dim commande As String
             Dim repertoirefinal As String
             Dim nomfichier As String
             Dim destination_fichier As String
             Dim nomsanssuffixe As String
-            Dim fichierfinal As String
+            Dim basetemp As String
             Dim destination_fichiertemp As String
-            Dim temp As String
+            Dim decoupe As String
 
             Form1.CheckForIllegalCrossThreadCalls = False
 
@@ -314,32 +313,32 @@ Partial Public Class Form1
 
             nomfichier = Path.GetFileName(fichier)
 
-            Dim repertoiretemp As New IO.DirectoryInfo(repertoirefinal)
+            Dim inforepertoire As New IO.DirectoryInfo(repertoirefinal)
             Dim nomtravail As String = Explorateur.nomtemp(repertoirefinal)
-            repertoiretemp.CreateSubdirectory(nomtravail)
+            inforepertoire.CreateSubdirectory(nomtravail)
 
-            Dim temp2 As String = repertoirefinal + "\" + nomtravail + "\"
+            Dim dossiertemp As String = repertoirefinal + "\" + nomtravail + "\"
 
-            Dim myDir As New DirectoryInfo(temp2)
+            Dim myDir As New DirectoryInfo(dossiertemp)
             myDir.Attributes = FileAttributes.Hidden
 
-            destination_fichiertemp = temp2 + nomfichier + ".mov"
+            destination_fichiertemp = dossiertemp + nomfichier + ".mov"
             nomsanssuffixe = Path.GetFileNameWithoutExtension(nomfichier)
             destination_fichier = repertoirefinal + "\" + nomsanssuffixe + "_ProRes_422.mov"
-            fichierfinal = repertoirefinal + "\" + nomtravail + "\" + nomfichier
+            basetemp = repertoirefinal + "\" + nomtravail + "\" + nomfichier
 
             If (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) And (Not Form3.length1 = Nothing) And (Not Form3.length2 = Nothing) And (Not Form3.length3 = Nothing) And (Not Form3.length4 = Nothing) Then
-                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
             ElseIf (Not Form3.start1 = Nothing) And (Not Form3.start2 = Nothing) And (Not Form3.start3 = Nothing) And (Not Form3.start4 = Nothing) Then
-                temp = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
             Else
-                temp = Nothing
+                decoupe = Nothing
             End If
 
             If IO.File.Exists(destination_fichier) Then
                 Dim result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomsanssuffixe + "_ProRes_422.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Return
                 ElseIf result = DialogResult.Yes Then
@@ -347,7 +346,7 @@ Partial Public Class Form1
                 End If
             End If
 
-            destination = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + temp + " -vcodec prores -profile:v 2 -acodec pcm_s24le -y " + Chr(34) + fichierfinal + Chr(34) + ".mov"
+            commande = " -threads 8 -i " + Chr(34) + fichier + Chr(34) + decoupe + " -vcodec prores -profile:v 2 -acodec pcm_s24le -y " + Chr(34) + basetemp + Chr(34) + ".mov"
 
             Try
 
@@ -356,11 +355,11 @@ Partial Public Class Form1
                 'On lance l'encodage
                 boxencode.Text = "Fichier en cours : " & nomfichier
 
-                objProcess.StartInfo.Arguments = destination
+                objProcess.StartInfo.Arguments = commande
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Return
                 End If
 
@@ -371,10 +370,10 @@ Partial Public Class Form1
                 End If
 
                 My.Computer.FileSystem.MoveFile(destination_fichiertemp, destination_fichier, True)
-                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(temp2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try

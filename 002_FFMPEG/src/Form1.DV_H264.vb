@@ -31,14 +31,14 @@ Partial Public Class Form1
         Dim tcode2 As String
         Dim tcode3 As String
         Dim tcode4 As String
-        Dim cmdtrim2 As String
-        Dim sourcedir As String
+        Dim decoupe As String
+        Dim dossierdest As String
         Dim fichier_sans_extension As String
         Dim arguments As String
-        Dim arguamee As String
-        Dim fichierfinal As String
+        Dim destfinale As String
+        Dim basetemp As String
         Dim echec As Boolean
-        For Each fileName As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
             ' Lets this worker thread write dest.Text and boxencode.Text directly.
             Control.CheckForIllegalCrossThreadCalls = False
 
@@ -46,8 +46,8 @@ Partial Public Class Form1
             ' arguments hold only the input file.
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
 
-                Dim datte As String = "-i " & """" & fileName & """"
-                objdata.StartInfo.Arguments = datte
+                Dim commandedata As String = "-i " & """" & fichier & """"
+                objdata.StartInfo.Arguments = commandedata
                 data()
 
 
@@ -56,30 +56,30 @@ Partial Public Class Form1
             ' With CheckBox3 checked the output goes to dest.Text. Otherwise it goes next to the
             ' source, and that folder is written back into dest.
             If CheckBox3.Checked = True Then
-                sourcedir = dest.Text
+                dossierdest = dest.Text
             Else
-                sourcedir = Path.GetDirectoryName(fileName)
-                dest.Text = sourcedir
+                dossierdest = Path.GetDirectoryName(fichier)
+                dest.Text = dossierdest
             End If
 
-            Dim remdiraudiolimpid As String = Path.GetFileName(fileName)
+            Dim nomfichier As String = Path.GetFileName(fichier)
 
-            Dim mainDir As New DirectoryInfo(sourcedir)
+            Dim mainDir As New DirectoryInfo(dossierdest)
             ' The working folder takes a name that no folder holds yet.
-            Dim nomtravail As String = Explorateur.nomtemp(sourcedir)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
             mainDir.CreateSubdirectory(nomtravail)
 
-            Dim tempdir As String = sourcedir & "\" & nomtravail & "\"
+            Dim tempdir As String = dossierdest & "\" & nomtravail & "\"
             Dim reptemp As New DirectoryInfo(tempdir)
             ' This assignment replaces the whole attribute set rather than adding Hidden to it.
             reptemp.Attributes = IO.FileAttributes.Hidden
 
-            ' Must match the encoder's output path, fichierfinal & ".mov", or the move below
+            ' Must match the encoder's output path, basetemp & ".mov", or the move below
             ' fails.
-            Dim remdiraudio As String = tempdir & remdiraudiolimpid & ".mov"
+            Dim sortietemp As String = tempdir & nomfichier & ".mov"
 
-            fichier_sans_extension = Path.GetFileNameWithoutExtension(remdiraudiolimpid)
-            fichierfinal = sourcedir & "\" & nomtravail & "\" & remdiraudiolimpid
+            fichier_sans_extension = Path.GetFileNameWithoutExtension(nomfichier)
+            basetemp = dossierdest & "\" & nomtravail & "\" & nomfichier
 
             tcode1 = Form2.timecode1
             tcode2 = Form2.timecode2
@@ -97,20 +97,20 @@ Partial Public Class Form1
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
                 ' Placed after -i, so ffmpeg seeks on the output side, decoding up to the start
                 ' point.
-                cmdtrim2 = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
             ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-                cmdtrim2 = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
             Else
-                cmdtrim2 = Nothing
+                decoupe = Nothing
             End If
 
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
 
-                arguamee = sourcedir & "\" & fichier_sans_extension & "_DV_TC.mov"
+                destfinale = dossierdest & "\" & fichier_sans_extension & "_DV_TC.mov"
 
                 ' No deletes temp and ends the whole batch, not just this file. Yes lets the
                 ' forced move below replace the file.
-                If File.Exists(arguamee) = True Then
+                If File.Exists(destfinale) = True Then
 
                     Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichier_sans_extension & "_DV_TC.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
 
@@ -131,12 +131,12 @@ Partial Public Class Form1
                 ' Colons inside the timecode are escaped as \: because a bare colon separates
                 ' drawtext options. The text is centred horizontally two line heights above the
                 ' bottom edge, on a half-opaque black box.
-                arguments = " -threads 8 -i " & """" & fileName & """" & cmdtrim2 & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & tcode1 & "\:" & tcode2 & "\:" & tcode3 & "\:" & tcode4 & "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & """" & " -y " & """" & fichierfinal & """" & ".mov"
+                arguments = " -threads 8 -i " & """" & fichier & """" & decoupe & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & tcode1 & "\:" & tcode2 & "\:" & tcode3 & "\:" & tcode4 & "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & """" & " -y " & """" & basetemp & """" & ".mov"
             Else
 
-                arguamee = sourcedir & "\" & fichier_sans_extension & "_DV.mov"
+                destfinale = dossierdest & "\" & fichier_sans_extension & "_DV.mov"
 
-                If File.Exists(arguamee) = True Then
+                If File.Exists(destfinale) = True Then
 
                     Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fichier_sans_extension & "_DV.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
 
@@ -155,14 +155,14 @@ Partial Public Class Form1
                 End If
 
                 ' Same DV settings as the timecode branch, without the drawtext filter.
-                arguments = " -threads 8 -i " & """" & fileName & """" & cmdtrim2 & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -y " & """" & fichierfinal & """" & ".mov"
+                arguments = " -threads 8 -i " & """" & fichier & """" & decoupe & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -y " & """" & basetemp & """" & ".mov"
             End If
 
 
             Try
 
                 point()
-                boxencode.Text = "Fichier en cours : " & remdiraudiolimpid
+                boxencode.Text = "Fichier en cours : " & nomfichier
                 objProcess.StartInfo.Arguments = arguments
                 ' The lines below read cancelled and move the temp output, so they rely on start()
                 ' returning only after the encoder has exited.
@@ -177,13 +177,13 @@ Partial Public Class Form1
                 ' Opens the source file's folder, which differs from the output folder when
                 ' CheckBox3 is checked. This happens once per file, before the move.
                 If CheckBox2.Checked = True Then
-                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
-                    fileName = value.DirectoryName
-                    Explorateur.ouvrir(fileName)
+                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = value.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
 
                 ' The overwrite flag True is where a Yes to the prompt takes effect.
-                My.Computer.FileSystem.MoveFile(remdiraudio, arguamee, True)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
 
                 My.Computer.FileSystem.DeleteDirectory(tempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
@@ -227,18 +227,18 @@ Partial Public Class Form1
 
 
         Dim Params As String
-        Dim ComSourcedir As String
-        Dim ComfichierSans_Extension As String
-        Dim remarg As String
-        Dim remineter As String
-        Dim fichierwithex As String
-        Dim Comfichierfinal As String
+        Dim dossierdest As String
+        Dim nomsansext As String
+        Dim entrelacement As String
+        Dim formatpixel As String
+        Dim destfinale As String
+        Dim basetemp As String
         Dim echec As Boolean
-        For Each fileName As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
 
             Control.CheckForIllegalCrossThreadCalls = False
 
-            Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
+            Dim fileframe As String = "-i " & """" & fichier & """" & " -show_frames"
             objframe.StartInfo.Arguments = fileframe
             ' RunWorkerAsync throws if framedata is still busy; the wait below lets it finish.
             entrelace = Nothing
@@ -255,46 +255,46 @@ Partial Public Class Form1
 
 
             If CheckBox3.Checked = True Then
-                ComSourcedir = dest.Text
+                dossierdest = dest.Text
             Else
-                ComSourcedir = Path.GetDirectoryName(fileName)
-                dest.Text = ComSourcedir
+                dossierdest = Path.GetDirectoryName(fichier)
+                dest.Text = dossierdest
             End If
-            Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
+            Dim nomfichier As String = Path.GetFileName(fichier)
 
-            Dim Commain As New DirectoryInfo(ComSourcedir)
-            Dim nomtravail As String = Explorateur.nomtemp(ComSourcedir)
-            Commain.CreateSubdirectory(nomtravail)
+            Dim infodest As New DirectoryInfo(dossierdest)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+            infodest.CreateSubdirectory(nomtravail)
 
-            Dim Comtemp As String = ComSourcedir & "\" & nomtravail & "\"
-            Dim ComCom As New DirectoryInfo(Comtemp)
-            ComCom.Attributes = IO.FileAttributes.Hidden
+            Dim dossiertemp As String = dossierdest & "\" & nomtravail & "\"
+            Dim infotemp As New DirectoryInfo(dossiertemp)
+            infotemp.Attributes = IO.FileAttributes.Hidden
 
             ' ComboBox2.Text is appended as the output extension. If it is ".mp4", clip.avi is
             ' encoded to temp\clip.avi.mp4 and moved to clip_H.264.mp4.
-            Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
-            ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
-            fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
-            Comfichierfinal = ComSourcedir & "\" & nomtravail & "\" & ComRemdiraudiolimpid
+            Dim sortietemp As String = dossiertemp & nomfichier & ComboBox2.Text
+            nomsansext = Path.GetFileNameWithoutExtension(nomfichier)
+            destfinale = dossierdest & "\" & nomsansext & "_H.264" & ComboBox2.Text
+            basetemp = dossierdest & "\" & nomtravail & "\" & nomfichier
             ' Forces 4:2:0 chroma, so sources in other pixel formats still give an output common
             ' H.264 players decode.
-            remineter = "-pix_fmt yuv420p"
+            formatpixel = "-pix_fmt yuv420p"
             ' The string entrelace is converted to a number for this comparison.
             If entrelace = 1 Then
                 ' yadif mode 0 outputs one frame per input frame. The field parity comes from tff,
                 ' and the final 0 deinterlaces every frame.
-                remarg = " -filter:v yadif=0:" & tff & ":0"
+                entrelacement = " -filter:v yadif=0:" & tff & ":0"
             Else
-                remarg = Nothing
+                entrelacement = Nothing
             End If
 
-            If File.Exists(fichierwithex) = True Then
+            If File.Exists(destfinale) = True Then
 
-                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & ComfichierSans_Extension & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
 
                 ' As in the DV worker, No deletes temp and stops the rest of the batch.
                 If (answer = DialogResult.No) Then
-                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
                     cancelled = True
                     Exit Sub
@@ -309,34 +309,34 @@ Partial Public Class Form1
 
             ' The deinterlace filter, when present, comes right after the input, and the output
             ' path is the temp name plus the extension.
-            Params = " -threads 8 -i " & """" & fileName & """" & remarg & " -acodec mp3 -b:a 192k -vcodec libx264 -b:v 1400k " & remineter & " -y " & """" & Comfichierfinal & """" & ComboBox2.Text
+            Params = " -threads 8 -i " & """" & fichier & """" & entrelacement & " -acodec mp3 -b:a 192k -vcodec libx264 -b:v 1400k " & formatpixel & " -y " & """" & basetemp & """" & ComboBox2.Text
 
             Try
 
-                boxencode.Text = "Fichier en cours : " & ComRemdiraudiolimpid
+                boxencode.Text = "Fichier en cours : " & nomfichier
 
                 objProcess.StartInfo.Arguments = Params
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
                     Exit Sub
                 End If
 
                 If CheckBox2.Checked = True Then
-                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
-                    fileName = value.DirectoryName
-                    Explorateur.ouvrir(fileName)
+                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = value.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
 
-                My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)
-                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
 
                 ' A failure here also lets the loop continue; cancelled is set once it has ended.
-                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
 
@@ -362,18 +362,18 @@ Partial Public Class Form1
     Private Sub h264_BD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_BD.DoWork
 
         Dim Params As String
-        Dim ComSourcedir As String
-        Dim ComfichierSans_Extension As String
-        Dim remarg As String
-        Dim remineter As String
-        Dim fichierwithex As String
-        Dim Comfichierfinal As String
+        Dim dossierdest As String
+        Dim nomsansext As String
+        Dim entrelacement As String
+        Dim formatpixel As String
+        Dim destfinale As String
+        Dim basetemp As String
         Dim echec As Boolean
-        For Each fileName As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
 
             Control.CheckForIllegalCrossThreadCalls = False
 
-            Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
+            Dim fileframe As String = "-i " & """" & fichier & """" & " -show_frames"
             objframe.StartInfo.Arguments = fileframe
             entrelace = Nothing
             tff = Nothing
@@ -387,39 +387,39 @@ Partial Public Class Form1
 
 
             If CheckBox3.Checked = True Then
-                ComSourcedir = dest.Text
+                dossierdest = dest.Text
             Else
-                ComSourcedir = Path.GetDirectoryName(fileName)
-                dest.Text = ComSourcedir
+                dossierdest = Path.GetDirectoryName(fichier)
+                dest.Text = dossierdest
             End If
-            Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
+            Dim nomfichier As String = Path.GetFileName(fichier)
 
-            Dim Commain As New DirectoryInfo(ComSourcedir)
-            Dim nomtravail As String = Explorateur.nomtemp(ComSourcedir)
-            Commain.CreateSubdirectory(nomtravail)
+            Dim infodest As New DirectoryInfo(dossierdest)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+            infodest.CreateSubdirectory(nomtravail)
 
-            Dim Comtemp As String = ComSourcedir & "\" & nomtravail & "\"
-            Dim ComCom As New DirectoryInfo(Comtemp)
-            ComCom.Attributes = IO.FileAttributes.Hidden
+            Dim dossiertemp As String = dossierdest & "\" & nomtravail & "\"
+            Dim infotemp As New DirectoryInfo(dossiertemp)
+            infotemp.Attributes = IO.FileAttributes.Hidden
 
-            Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
-            ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
-            fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
-            Comfichierfinal = ComSourcedir & "\" & nomtravail & "\" & ComRemdiraudiolimpid
-            remineter = "-pix_fmt yuv420p"
+            Dim sortietemp As String = dossiertemp & nomfichier & ComboBox2.Text
+            nomsansext = Path.GetFileNameWithoutExtension(nomfichier)
+            destfinale = dossierdest & "\" & nomsansext & "_H.264" & ComboBox2.Text
+            basetemp = dossierdest & "\" & nomtravail & "\" & nomfichier
+            formatpixel = "-pix_fmt yuv420p"
             ' The string entrelace is converted to a number for this comparison.
             If entrelace = 1 Then
-                remarg = " -filter:v yadif=0:" & tff & ":0"
+                entrelacement = " -filter:v yadif=0:" & tff & ":0"
             Else
-                remarg = Nothing
+                entrelacement = Nothing
             End If
 
-            If File.Exists(fichierwithex) = True Then
+            If File.Exists(destfinale) = True Then
 
-                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & ComfichierSans_Extension & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
 
                 If (answer = DialogResult.No) Then
-                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
                     cancelled = True
                     Exit Sub
@@ -433,33 +433,33 @@ Partial Public Class Form1
             End If
 
             ' Only the bitrates differ from the TBD command.
-            Params = " -threads 8 -i " & """" & fileName & """" & remarg & " -acodec mp3 -b:a 256k -vcodec libx264 -b:v 8000k " & remineter & " -y " & """" & Comfichierfinal & """" & ComboBox2.Text
+            Params = " -threads 8 -i " & """" & fichier & """" & entrelacement & " -acodec mp3 -b:a 256k -vcodec libx264 -b:v 8000k " & formatpixel & " -y " & """" & basetemp & """" & ComboBox2.Text
 
             Try
 
-                boxencode.Text = "Fichier en cours : " & ComRemdiraudiolimpid
+                boxencode.Text = "Fichier en cours : " & nomfichier
 
                 objProcess.StartInfo.Arguments = Params
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
                     Exit Sub
                 End If
 
                 If CheckBox2.Checked = True Then
-                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
-                    fileName = value.DirectoryName
-                    Explorateur.ouvrir(fileName)
+                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = value.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
 
-                My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)
-                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
 
-                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
 
@@ -486,18 +486,18 @@ Partial Public Class Form1
     Private Sub h264_DS_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_DS.DoWork
 
         Dim Params As String
-        Dim ComSourcedir As String
-        Dim ComfichierSans_Extension As String
-        Dim remarg As String
-        Dim remineter As String
-        Dim fichierwithex As String
-        Dim Comfichierfinal As String
+        Dim dossierdest As String
+        Dim nomsansext As String
+        Dim entrelacement As String
+        Dim formatpixel As String
+        Dim destfinale As String
+        Dim basetemp As String
         Dim echec As Boolean
-        For Each fileName As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
 
             Control.CheckForIllegalCrossThreadCalls = False
 
-            Dim fileframe As String = "-i " & """" & fileName & """" & " -show_frames"
+            Dim fileframe As String = "-i " & """" & fichier & """" & " -show_frames"
             objframe.StartInfo.Arguments = fileframe
             entrelace = Nothing
             tff = Nothing
@@ -511,39 +511,39 @@ Partial Public Class Form1
 
 
             If CheckBox3.Checked = True Then
-                ComSourcedir = dest.Text
+                dossierdest = dest.Text
             Else
-                ComSourcedir = Path.GetDirectoryName(fileName)
-                dest.Text = ComSourcedir
+                dossierdest = Path.GetDirectoryName(fichier)
+                dest.Text = dossierdest
             End If
-            Dim ComRemdiraudiolimpid As String = Path.GetFileName(fileName)
+            Dim nomfichier As String = Path.GetFileName(fichier)
 
-            Dim Commain As New DirectoryInfo(ComSourcedir)
-            Dim nomtravail As String = Explorateur.nomtemp(ComSourcedir)
-            Commain.CreateSubdirectory(nomtravail)
+            Dim infodest As New DirectoryInfo(dossierdest)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+            infodest.CreateSubdirectory(nomtravail)
 
-            Dim Comtemp As String = ComSourcedir & "\" & nomtravail & "\"
-            Dim ComCom As New DirectoryInfo(Comtemp)
-            ComCom.Attributes = IO.FileAttributes.Hidden
+            Dim dossiertemp As String = dossierdest & "\" & nomtravail & "\"
+            Dim infotemp As New DirectoryInfo(dossiertemp)
+            infotemp.Attributes = IO.FileAttributes.Hidden
 
-            Dim ComRemdiraudio As String = Comtemp & ComRemdiraudiolimpid & ComboBox2.Text
-            ComfichierSans_Extension = Path.GetFileNameWithoutExtension(ComRemdiraudiolimpid)
-            fichierwithex = ComSourcedir & "\" & ComfichierSans_Extension & "_H.264" & ComboBox2.Text
-            Comfichierfinal = ComSourcedir & "\" & nomtravail & "\" & ComRemdiraudiolimpid
-            remineter = "-pix_fmt yuv420p"
+            Dim sortietemp As String = dossiertemp & nomfichier & ComboBox2.Text
+            nomsansext = Path.GetFileNameWithoutExtension(nomfichier)
+            destfinale = dossierdest & "\" & nomsansext & "_H.264" & ComboBox2.Text
+            basetemp = dossierdest & "\" & nomtravail & "\" & nomfichier
+            formatpixel = "-pix_fmt yuv420p"
             ' The string entrelace is converted to a number for this comparison.
             If entrelace = 1 Then
-                remarg = " -filter:v yadif=0:" & tff & ":0"
+                entrelacement = " -filter:v yadif=0:" & tff & ":0"
             Else
-                remarg = Nothing
+                entrelacement = Nothing
             End If
 
-            If File.Exists(fichierwithex) = True Then
+            If File.Exists(destfinale) = True Then
 
-                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & ComfichierSans_Extension & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                Dim answer As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
 
                 If (answer = DialogResult.No) Then
-                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
                     cancelled = True
                     Exit Sub
@@ -557,33 +557,33 @@ Partial Public Class Form1
             End If
 
             ' Only the bitrates differ from the TBD command.
-            Params = " -threads 8 -i " & """" & fileName & """" & remarg & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 20000k " & remineter & " -y " & """" & Comfichierfinal & """" & ComboBox2.Text
+            Params = " -threads 8 -i " & """" & fichier & """" & entrelacement & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 20000k " & formatpixel & " -y " & """" & basetemp & """" & ComboBox2.Text
 
             Try
 
-                boxencode.Text = "Fichier en cours : " & ComRemdiraudiolimpid
+                boxencode.Text = "Fichier en cours : " & nomfichier
 
                 objProcess.StartInfo.Arguments = Params
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
                     Exit Sub
                 End If
 
                 If CheckBox2.Checked = True Then
-                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fileName)
-                    fileName = value.DirectoryName
-                    Explorateur.ouvrir(fileName)
+                    Dim value As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = value.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
 
-                My.Computer.FileSystem.MoveFile(ComRemdiraudio, fichierwithex, True)
-                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
 
-                My.Computer.FileSystem.DeleteDirectory(Comtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
 

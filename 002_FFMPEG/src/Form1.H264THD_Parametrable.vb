@@ -21,13 +21,13 @@ Partial Public Class Form1
     Private Sub h264_THD_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_THD.DoWork
 
         Dim echec As Boolean
-        For Each row As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
 
             '########Verifie le scan entrelacé########
             Control.CheckForIllegalCrossThreadCalls = False
-            Dim selectentrelace As String
-            selectentrelace = "-i """ & row & """ -show_frames"
-            objframe.StartInfo.Arguments = selectentrelace
+            Dim commandframe As String
+            commandframe = "-i """ & fichier & """ -show_frames"
+            objframe.StartInfo.Arguments = commandframe
             entrelace = Nothing
             tff = Nothing
             framedata.RunWorkerAsync()
@@ -40,41 +40,41 @@ Partial Public Class Form1
             End If
 
             '########Definie la destination ########
-            Dim dest As String
+            Dim dossierdest As String
             Dim filename As String
             If CheckBox3.Checked = True Then
-                dest = Me.dest.Text
+                dossierdest = Me.dest.Text
             Else
-                dest = Path.GetDirectoryName(row)
+                dossierdest = Path.GetDirectoryName(fichier)
                 ' The textbox follows the folder of each source file when CheckBox3 is unchecked.
-                Me.dest.Text = dest
+                Me.dest.Text = dossierdest
             End If
-            filename = Path.GetFileName(row)
+            filename = Path.GetFileName(fichier)
 
-            Dim WorkFolder As New DirectoryInfo(dest) 'creation du dossier temps
+            Dim WorkFolder As New DirectoryInfo(dossierdest) 'creation du dossier temps
             ' The working folder takes a name that no folder holds yet.
-            Dim nomtravail As String = Explorateur.nomtemp(dest)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
             WorkFolder.CreateSubdirectory(nomtravail)
-            Dim temp As String
-            temp = dest & "\" & nomtravail & "\"
-            Dim TempFolder As New DirectoryInfo(temp) 'caché
+            Dim dossiertemp As String
+            dossiertemp = dossierdest & "\" & nomtravail & "\"
+            Dim TempFolder As New DirectoryInfo(dossiertemp) 'caché
             ' Assigning the attributes replaces the folder's other attributes; it does not add
             ' Hidden to them.
             TempFolder.Attributes = FileAttributes.Hidden
-            Dim T_target As String
-            ' Must match the encoder output path, which is tempSource followed by the ComboBox2
+            Dim sortietemp As String
+            ' Must match the encoder output path, which is basetemp followed by the ComboBox2
             ' text. With C:\v\clip.mov and ".mp4" this gives C:\v\temp\clip.mov.mp4, and the final
             ' file is C:\v\clip_H.264.mp4.
-            T_target = temp & filename & ComboBox2.Text
+            sortietemp = dossiertemp & filename & ComboBox2.Text
 
             '########Definie le fichier de destination ########
             Dim target As String
             Dim name As String
             name = Path.GetFileNameWithoutExtension(filename)
-            target = dest & "\" & name & "_H.264" & ComboBox2.Text
+            target = dossierdest & "\" & name & "_H.264" & ComboBox2.Text
 
-            Dim tempSource As String
-            tempSource = dest & "\" & nomtravail & "\" & filename
+            Dim basetemp As String
+            basetemp = dossierdest & "\" & nomtravail & "\" & filename
 
             '########Definie la couleur ########
             Dim P_color As String
@@ -98,7 +98,7 @@ Partial Public Class Form1
                 ' Answering No removes temp and leaves the whole Sub, so the remaining files in
                 ' the list are not encoded.
                 If dlg = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Exit Sub
                 ElseIf dlg = DialogResult.Yes Then
@@ -108,33 +108,33 @@ Partial Public Class Form1
 
             '########Definie le mode d'encodage########
 
-            Dim t_pre As String
-            t_pre = " -threads 8 -i " & """" & row & """" & lace & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 50000k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+            Dim commande As String
+            commande = " -threads 8 -i " & """" & fichier & """" & lace & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 50000k " & P_color & " -y """ & basetemp & """" & ComboBox2.Text
 
             '########Lance l'encodage########
 
             Try
                 boxencode.Text = "Fichier en cours : " & filename
-                objProcess.StartInfo.Arguments = t_pre
+                objProcess.StartInfo.Arguments = commande
                 ' The move below expects the encoder output to be complete when start() returns.
                 start()
 
                 If cancelled = True Then 'au cas où il clique sur annuler
-                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 ElseIf CheckBox2.Checked = True Then 'ouvre le dossier de l'ecrit si oui
                     Dim info As IO.FileInfo
-                    info = My.Computer.FileSystem.GetFileInfo(row)
-                    row = info.DirectoryName
-                    Explorateur.ouvrir(row)
+                    info = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = info.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
 
                 ' Overwrite is True because an existing target was already confirmed above.
-                My.Computer.FileSystem.MoveFile(T_target, target, True)
-                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, target, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try
@@ -163,13 +163,13 @@ Partial Public Class Form1
     Private Sub h264_parametrable_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_parametrable.DoWork
 
         Dim echec As Boolean
-        For Each row As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
 
             '########Verifie le scan entrelacé########
             Control.CheckForIllegalCrossThreadCalls = False
-            Dim selectentrelace As String
-            selectentrelace = "-i """ & row & """ -show_frames"
-            objframe.StartInfo.Arguments = selectentrelace
+            Dim commandframe As String
+            commandframe = "-i """ & fichier & """ -show_frames"
+            objframe.StartInfo.Arguments = commandframe
             entrelace = Nothing
             tff = Nothing
             framedata.RunWorkerAsync()
@@ -180,12 +180,12 @@ Partial Public Class Form1
             End If
 
             '########Verifie les TimeCode########
-            Dim getdata As String
+            Dim commandedata As String
             ' And binds tighter than Or, so this runs when all four timecode parts are set, or
             ' when croped is set.
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Or Form2.croped <> Nothing Then
-                getdata = "-i """ & row & """"
-                objdata.StartInfo.Arguments = getdata
+                commandedata = "-i """ & fichier & """"
+                objdata.StartInfo.Arguments = commandedata
                 data()
             End If
 
@@ -202,34 +202,34 @@ Partial Public Class Form1
             audiobit = Form2.audio
 
             '########Definie la destination########
-            Dim dest As String
+            Dim dossierdest As String
             Dim filename As String
 
             If CheckBox3.Checked = True Then
-                dest = Me.dest.Text
+                dossierdest = Me.dest.Text
             Else
-                dest = Path.GetDirectoryName(row)
-                Me.dest.Text = dest
+                dossierdest = Path.GetDirectoryName(fichier)
+                Me.dest.Text = dossierdest
             End If
-            filename = Path.GetFileName(row)
+            filename = Path.GetFileName(fichier)
 
-            Dim WorkFolder As New DirectoryInfo(dest) 'creation du dossier temps
-            Dim nomtravail As String = Explorateur.nomtemp(dest)
+            Dim WorkFolder As New DirectoryInfo(dossierdest) 'creation du dossier temps
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
             WorkFolder.CreateSubdirectory(nomtravail)
-            Dim temp As String
-            temp = dest & "\" & nomtravail & "\"
-            Dim TempFolder As New DirectoryInfo(temp) 'caché
+            Dim dossiertemp As String
+            dossiertemp = dossierdest & "\" & nomtravail & "\"
+            Dim TempFolder As New DirectoryInfo(dossiertemp) 'caché
             TempFolder.Attributes = FileAttributes.Hidden
-            Dim T_target As String
-            T_target = temp & filename & ComboBox2.Text
+            Dim sortietemp As String
+            sortietemp = dossiertemp & filename & ComboBox2.Text
 
             '########Definie le fichier de destination ########
             Dim target As String
             Dim name As String
             name = Path.GetFileNameWithoutExtension(filename)
 
-            Dim tempSource As String
-            tempSource = dest & "\" & nomtravail & "\" & filename
+            Dim basetemp As String
+            basetemp = dossierdest & "\" & nomtravail & "\" & filename
 
             '########Definie la couleur SI elle existe########
             Dim P_color As String
@@ -264,14 +264,14 @@ Partial Public Class Form1
             End If
 
             '########Definie le ratio########
-            Dim ratio As String
-            Dim resize As String
+            Dim optiontaille As String
+            Dim recadrage As String
             ' Source size keeps the original resolution, so both "-s" and its value are dropped.
             If Form2.source = 1 Then
-                ratio = Nothing
+                optiontaille = Nothing
                 resol = Nothing
             Else
-                ratio = " -s "
+                optiontaille = " -s "
             End If
 
             '########Definie les timecodes########
@@ -294,13 +294,13 @@ Partial Public Class Form1
             '########Definie le crop########
 
             If Form2.croped <> Nothing And Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing And entrelace = 1 Then
-                resize = ",crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
+                recadrage = ",crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
             ElseIf Form2.croped <> Nothing And Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing And entrelace = 0 Then
-                resize = " -vf crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
+                recadrage = " -vf crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
             ElseIf Form2.croped <> Nothing And Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
-                resize = ", crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
+                recadrage = ", crop=" & cropheight & ":" & cropwidth & ":0:" & croppixels
             Else
-                resize = Nothing
+                recadrage = Nothing
             End If
 
             '########Definie l'espace entre le timecode et le bas########
@@ -314,18 +314,18 @@ Partial Public Class Form1
             End If
 
             '########Lance l'encodage avec ou sans timecodes########
-            Dim t_post, t_post2 As String
+            Dim commande, commande2 As String
 
             ' A timecode needs all four parts set. Partial entries fall through to the branches
             ' without a timecode.
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing And Form2.pass = Nothing Then
                 '#######ecrase si le fichier existe deja#######
-                target = dest & "\" & name & "_H.264_TC" & ComboBox2.Text
+                target = dossierdest & "\" & name & "_H.264_TC" & ComboBox2.Text
                 Dim dlg As DialogResult
                 If File.Exists(target) Then
                     dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264_TC" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                     If dlg = DialogResult.No Then
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancelled = True
                         Exit Sub
                     ElseIf dlg = DialogResult.Yes Then
@@ -334,16 +334,16 @@ Partial Public Class Form1
                 End If
                 ' The colons in the timecode are escaped as \: because ':' separates drawtext
                 ' options. boxcolor 0x00000099 is black with alpha 0x99.
-                t_post = " -threads 8 -i " & """" & row & """" & startpos & ratio & resol & " -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & resize & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
-                t_post2 = Nothing
+                commande = " -threads 8 -i " & """" & fichier & """" & startpos & optiontaille & resol & " -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & recadrage & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & basetemp & """" & ComboBox2.Text
+                commande2 = Nothing
             ElseIf Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing And Form2.pass <> Nothing Then
                 '#######ecrase si le fichier existe deja#######
-                target = dest & "\" & name & "_H.264_TC_2pass" & ComboBox2.Text
+                target = dossierdest & "\" & name & "_H.264_TC_2pass" & ComboBox2.Text
                 Dim dlg As DialogResult
                 If File.Exists(target) Then
                     dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264_TC_2pass" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                     If dlg = DialogResult.No Then
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancelled = True
                         Exit Sub
                     ElseIf dlg = DialogResult.Yes Then
@@ -353,79 +353,79 @@ Partial Public Class Form1
                 ' Both passes write to the same output, and -y lets pass 2 overwrite what pass 1
                 ' produced. Pass 2 reads the stats that pass 1 wrote, so the two commands must
                 ' keep the same settings.
-                t_post = " -threads 8 -i " & """" & row & """" & startpos & ratio & resol & " -pass 1 -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & resize & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
-                t_post2 = " -threads 8 -i " & """" & row & """" & startpos & ratio & resol & " -pass 2 -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & resize & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+                commande = " -threads 8 -i " & """" & fichier & """" & startpos & optiontaille & resol & " -pass 1 -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & recadrage & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & basetemp & """" & ComboBox2.Text
+                commande2 = " -threads 8 -i " & """" & fichier & """" & startpos & optiontaille & resol & " -pass 2 -acodec mp3 -b:a " & audiobit & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=" & Y & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & recadrage & lace & """ -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & basetemp & """" & ComboBox2.Text
             ElseIf Form2.pass <> Nothing Then
                 '#######ecrase si le fichier existe deja#######
-                target = dest & "\" & name & "_H.264_2pass" & ComboBox2.Text
+                target = dossierdest & "\" & name & "_H.264_2pass" & ComboBox2.Text
                 Dim dlg As DialogResult
                 If File.Exists(target) Then
                     dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264_2pass" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                     If dlg = DialogResult.No Then
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancelled = True
                         Exit Sub
                     ElseIf dlg = DialogResult.Yes Then
                         cancelled = False
                     End If
                 End If
-                ' In this chain lace comes before resize, so a " -vf yadif" and a ",crop" join
+                ' In this chain lace comes before recadrage, so a " -vf yadif" and a ",crop" join
                 ' into one chain, with yadif applied first.
-                t_post = " -threads 8 -i " & """" & row & """" & startpos & " -pass 1" & ratio & resol & lace & resize & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
-                t_post2 = " -threads 8 -i " & """" & row & """" & startpos & " -pass 2" & ratio & resol & lace & resize & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
+                commande = " -threads 8 -i " & """" & fichier & """" & startpos & " -pass 1" & optiontaille & resol & lace & recadrage & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & basetemp & """" & ComboBox2.Text
+                commande2 = " -threads 8 -i " & """" & fichier & """" & startpos & " -pass 2" & optiontaille & resol & lace & recadrage & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & basetemp & """" & ComboBox2.Text
             Else
                 '#######ecrase si le fichier existe deja#######
-                target = dest & "\" & name & "_H.264" & ComboBox2.Text
+                target = dossierdest & "\" & name & "_H.264" & ComboBox2.Text
                 Dim dlg As DialogResult
                 If File.Exists(target) Then
                     dlg = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & name & "_H.264" & ComboBox2.Text & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                     If dlg = DialogResult.No Then
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancelled = True
                         Exit Sub
                     ElseIf dlg = DialogResult.Yes Then
                         cancelled = False
                     End If
                 End If
-                t_post = " -threads 8 -i " & """" & row & """" & startpos & ratio & resol & lace & resize & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & tempSource & """" & ComboBox2.Text
-                t_post2 = Nothing
+                commande = " -threads 8 -i " & """" & fichier & """" & startpos & optiontaille & resol & lace & recadrage & " -acodec mp3 -b:a " & audiobit & "k -vcodec libx264 -b:v " & debit & "k " & P_color & " -y """ & basetemp & """" & ComboBox2.Text
+                commande2 = Nothing
             End If
             Try
                 point()
                 boxencode.Text = "Fichier en cours : " & filename
-                ' Uses the same test as the branch selection above, so t_post2 is set whenever
+                ' Uses the same test as the branch selection above, so commande2 is set whenever
                 ' this path runs.
                 If Form2.pass <> Nothing Then
-                    objProcess.StartInfo.Arguments = t_post
+                    objProcess.StartInfo.Arguments = commande
                     start()
                     ' The label text is converted to a number, unless it shows the thousands form.
                     If IsNumeric(fencode.Text) Then fencode.Text = fencode.Text - 1
                     If cancelled = True Then 'au cas où il clique sur annuler
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         Exit Sub
                     End If
-                    objProcess.StartInfo.Arguments = t_post2
+                    objProcess.StartInfo.Arguments = commande2
                     start()
                 Else
-                    objProcess.StartInfo.Arguments = t_post
+                    objProcess.StartInfo.Arguments = commande
                     start()
                 End If
 
                 If cancelled = True Then 'au cas où il clique sur annuler
-                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 ElseIf CheckBox2.Checked = True Then 'ouvre le dossier de l'ecrit si oui
                     Dim info As IO.FileInfo
-                    info = My.Computer.FileSystem.GetFileInfo(row)
-                    row = info.DirectoryName
-                    Explorateur.ouvrir(row)
+                    info = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = info.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
 
-                My.Computer.FileSystem.MoveFile(T_target, target, True)
-                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, target, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try

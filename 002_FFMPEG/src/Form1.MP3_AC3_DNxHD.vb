@@ -3,13 +3,13 @@ Imports System.Threading
 Partial Public Class Form1
     Inherits DevComponents.DotNetBar.Office2007Form
 
-    Private b As Integer
+    Private numerophoto As Integer
 
 
     Private Sub mp3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mp3.DoWork
 
         Dim echec As Boolean
-        For Each foo As String In ListBox1.items
+        For Each fichier As String In ListBox1.items
 
             ' Disabled so this worker thread can read and write the form's controls directly
             ' without raising the cross-thread exception.
@@ -22,25 +22,25 @@ Partial Public Class Form1
             If CheckBox3.Checked Then
                 dest_path = dest.Text
             Else
-                dest_path = IO.Path.GetDirectoryName(foo)
+                dest_path = IO.Path.GetDirectoryName(fichier)
                 dest.Text = dest_path
             End If
 
-            Dim fileName As String = IO.Path.GetFileName(foo)
+            Dim fileName As String = IO.Path.GetFileName(fichier)
             Dim destdir As IO.DirectoryInfo = New IO.DirectoryInfo(dest_path)
             ' The encode goes into a hidden temp subfolder of the destination, and only a finished
             ' file is moved to its final name. This keeps a partial output from replacing an
             ' existing file.
             Dim nomtravail As String = Explorateur.nomtemp(dest_path)
             destdir.CreateSubdirectory(nomtravail)
-            Dim destdir2 As String = dest_path & "\" & nomtravail & "\"
-            Dim dInfo As New IO.DirectoryInfo(destdir2)
+            Dim dossiertemp As String = dest_path & "\" & nomtravail & "\"
+            Dim dInfo As New IO.DirectoryInfo(dossiertemp)
             dInfo.Attributes = IO.FileAttributes.Hidden
-            Dim filefin As String = destdir2 & fileName & ".mp3"
-            Dim nom30 As String = IO.Path.GetFileNameWithoutExtension(fileName)
+            Dim sortietemp As String = dossiertemp & fileName & ".mp3"
+            Dim nomsansext As String = IO.Path.GetFileNameWithoutExtension(fileName)
             ' Final name is the source name with its extension swapped, e.g. "C:\v\clip.avi" gives
             ' "C:\v\clip.mp3".
-            Dim Exists As String = dest_path & "\" & nom30 & ".mp3"
+            Dim destfinale As String = dest_path & "\" & nomsansext & ".mp3"
             Dim fileout As String = dest_path & "\" & nomtravail & "\" & fileName
 
             'récupération de la translation
@@ -63,39 +63,39 @@ Partial Public Class Form1
                 position = Nothing
             End If
 
-            If IO.File.Exists(Exists) Then
-                Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom30 & ".mp3 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+            If IO.File.Exists(destfinale) Then
+                Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & ".mp3 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If Result = DialogResult.Yes Then
                     cancelled = False
                 ElseIf Result = DialogResult.No Then
                     ' Answering No removes temp and leaves the whole worker, so the files still in
                     ' the list are not encoded.
-                    My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Exit Sub
                 End If
             End If
 
-            Dim command30 As String
+            Dim commande As String
 
             ' fileout already holds the source extension and ".mp3" is added after the closing
             ' quote, so the encoder writes e.g. "C:\v\temp\clip.avi.mp3". This is the same path as
-            ' filefin, which MoveFile relies on.
-            command30 = " -threads 8 -i " & """" & foo & """" & position & " -vn -acodec mp3 -b:a 320k " & """" & fileout & """" & ".mp3"
+            ' sortietemp, which MoveFile relies on.
+            commande = " -threads 8 -i " & """" & fichier & """" & position & " -vn -acodec mp3 -b:a 320k " & """" & fileout & """" & ".mp3"
 
             Try
 
                 point()
                 boxencode.Text = "En cours d'encodage : " & fileName
 
-                objProcess.StartInfo.Arguments = command30
+                objProcess.StartInfo.Arguments = commande
                 start()
 
 
                 ' cancelled may have changed while start() ran. The partial output in temp is then
                 ' discarded and the rest of the list is skipped.
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
 
@@ -104,26 +104,26 @@ Partial Public Class Form1
                 ' is unchecked. This runs before the move, so the new file may not be there yet.
                 If CheckBox2.Checked Then
                     Dim info As IO.FileInfo = _
-                    My.Computer.FileSystem.GetFileInfo(foo)
+                    My.Computer.FileSystem.GetFileInfo(fichier)
 
 
-                    foo = info.DirectoryName
+                    fichier = info.DirectoryName
 
 
-                    Explorateur.ouvrir(foo)
+                    Explorateur.ouvrir(fichier)
 
                 End If
 
                 ' Overwrite is True because the user already agreed to replace an existing target.
                 ' With the overwrite prompt answered No, execution never reaches this line.
-                My.Computer.FileSystem.MoveFile(filefin, Exists, True)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
 
                 ' temp is removed after every file and on every exit path, so each iteration
                 ' starts by recreating it.
-                My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try
@@ -150,7 +150,7 @@ Partial Public Class Form1
     Sub AC3_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles AC3.DoWork
 
         Dim echec As Boolean
-        For Each foo As String In ListBox1.items
+        For Each fichier As String In ListBox1.items
 
             Control.CheckForIllegalCrossThreadCalls = False
 
@@ -159,38 +159,38 @@ Partial Public Class Form1
             If CheckBox3.Checked Then
                 dest_path = dest.Text
             Else
-                dest_path = IO.Path.GetDirectoryName(foo)
+                dest_path = IO.Path.GetDirectoryName(fichier)
                 dest.Text = dest_path
             End If
 
-            Dim fileName As String = IO.Path.GetFileName(foo)
+            Dim fileName As String = IO.Path.GetFileName(fichier)
             Dim destdir As IO.DirectoryInfo = New IO.DirectoryInfo(dest_path)
             Dim nomtravail As String = Explorateur.nomtemp(dest_path)
             destdir.CreateSubdirectory(nomtravail)
-            Dim destdir2 As String = dest_path & "\" & nomtravail & "\"
-            Dim dInfo As New IO.DirectoryInfo(destdir2)
+            Dim dossiertemp As String = dest_path & "\" & nomtravail & "\"
+            Dim dInfo As New IO.DirectoryInfo(dossiertemp)
             dInfo.Attributes = IO.FileAttributes.Hidden
-            Dim filefin As String = destdir2 & fileName & ".mp4"
-            Dim nom30 As String = IO.Path.GetFileNameWithoutExtension(fileName)
-            Dim Exists As String = dest_path & "\" & nom30 & ".mp4"
+            Dim sortietemp As String = dossiertemp & fileName & ".mp4"
+            Dim nomsansext As String = IO.Path.GetFileNameWithoutExtension(fileName)
+            Dim destfinale As String = dest_path & "\" & nomsansext & ".mp4"
             Dim fileout As String = dest_path & "\" & nomtravail & "\" & fileName
 
-            If IO.File.Exists(Exists) Then
-                Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom30 & ".mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+            If IO.File.Exists(destfinale) Then
+                Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & ".mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If Result = DialogResult.Yes Then
                     cancelled = False
                 ElseIf Result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Exit Sub
                 End If
             End If
 
-            Dim command30 As String
+            Dim commande As String
 
             ' Video is copied unchanged and only the audio is re-encoded to AAC. "-strict -2"
             ' allows the encoder's experimental AAC, and -y overwrites inside temp without asking.
-            command30 = " -threads 8 -i " & """" & foo & """" & " -acodec aac -strict -2 -vcodec copy -y " & """" & fileout & """" & ".mp4"
+            commande = " -threads 8 -i " & """" & fichier & """" & " -acodec aac -strict -2 -vcodec copy -y " & """" & fileout & """" & ".mp4"
 
 
             Try
@@ -199,32 +199,32 @@ Partial Public Class Form1
 
                 boxencode.Text = "En cours d'encodage : " & fileName
 
-                objProcess.StartInfo.Arguments = command30
+                objProcess.StartInfo.Arguments = commande
                 start()
 
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
 
 
                 If CheckBox2.Checked Then
                     Dim info As IO.FileInfo = _
-                    My.Computer.FileSystem.GetFileInfo(foo)
+                    My.Computer.FileSystem.GetFileInfo(fichier)
 
-                    foo = info.DirectoryName
+                    fichier = info.DirectoryName
 
-                    Explorateur.ouvrir(foo)
+                    Explorateur.ouvrir(fichier)
 
                 End If
 
-                My.Computer.FileSystem.MoveFile(filefin, Exists, True)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
 
-                My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try
@@ -249,7 +249,7 @@ Partial Public Class Form1
     Private Sub DNxHD36_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD36.DoWork
 
         Dim echec As Boolean
-        For Each foo As String In ListBox1.items
+        For Each fichier As String In ListBox1.items
 
             Control.CheckForIllegalCrossThreadCalls = False
 
@@ -258,7 +258,7 @@ Partial Public Class Form1
             Dim commandframe As String
             ' The frame probe for this file supplies entrelace and tff, which choose the field
             ' options below.
-            commandframe = "-i " & """" & foo & """" & " -show_frames"
+            commandframe = "-i " & """" & fichier & """" & " -show_frames"
             objframe.StartInfo.Arguments = commandframe
             entrelace = Nothing
             tff = Nothing
@@ -277,24 +277,24 @@ Partial Public Class Form1
             If CheckBox3.Checked Then
                 dest_path = dest.Text
             Else
-                dest_path = IO.Path.GetDirectoryName(foo)
+                dest_path = IO.Path.GetDirectoryName(fichier)
                 dest.Text = dest_path
             End If
 
 
-            Dim fileName As String = IO.Path.GetFileName(foo)
+            Dim fileName As String = IO.Path.GetFileName(fichier)
             Dim destdir As IO.DirectoryInfo = New IO.DirectoryInfo(dest_path)
             Dim nomtravail As String = Explorateur.nomtemp(dest_path)
             destdir.CreateSubdirectory(nomtravail)
-            Dim destdir2 As String = dest_path & "\" & nomtravail & "\"
-            Dim dInfo As New IO.DirectoryInfo(destdir2)
+            Dim dossiertemp As String = dest_path & "\" & nomtravail & "\"
+            Dim dInfo As New IO.DirectoryInfo(dossiertemp)
             dInfo.Attributes = IO.FileAttributes.Hidden
-            Dim filefin As String = destdir2 & fileName & ".mov"
-            Dim nom30 As String = IO.Path.GetFileNameWithoutExtension(fileName)
+            Dim sortietemp As String = dossiertemp & fileName & ".mov"
+            Dim nomsansext As String = IO.Path.GetFileNameWithoutExtension(fileName)
             ' The "_DNxHD_36" suffix keeps a .mov source in the same folder from being the target.
             ' For example, "C:\v\clip.mxf" goes through "C:\v\temp\clip.mxf.mov" to
             ' "C:\v\clip_DNxHD_36.mov".
-            Dim Exists As String = dest_path & "\" & nom30 & "_DNxHD_36" & ".mov"
+            Dim destfinale As String = dest_path & "\" & nomsansext & "_DNxHD_36" & ".mov"
             Dim fileout As String = dest_path & "\" & nomtravail & "\" & fileName
 
             'récupération de la translation
@@ -335,22 +335,22 @@ Partial Public Class Form1
 
             End If
 
-            If IO.File.Exists(Exists) Then
-                Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom30 & "_DNxHD_36" & ".mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+            If IO.File.Exists(destfinale) Then
+                Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_DNxHD_36" & ".mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If Result = DialogResult.Yes Then
                     cancelled = False
                 ElseIf Result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Exit Sub
                 End If
             End If
 
-            Dim command30 As String
+            Dim commande As String
 
             ' Order is input, cut, deinterlace filter, frame rate, then codecs. Field and
             ' framerate may be Nothing and then add nothing.
-            command30 = " -threads 8 -i " & """" & foo & """" & position & Field & framerate & "-acodec pcm_s16le -vcodec dnxhd -b:v 36M -y " & """" & fileout & """" & ".mov"
+            commande = " -threads 8 -i " & """" & fichier & """" & position & Field & framerate & "-acodec pcm_s16le -vcodec dnxhd -b:v 36M -y " & """" & fileout & """" & ".mov"
 
             Try
 
@@ -358,32 +358,32 @@ Partial Public Class Form1
                 'encodage
                 boxencode.Text = "Fichier en cours : " & fileName
 
-                objProcess.StartInfo.Arguments = command30
+                objProcess.StartInfo.Arguments = commande
                 start()
 
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
 
 
                 If CheckBox2.Checked Then
                     Dim info As IO.FileInfo = _
-                    My.Computer.FileSystem.GetFileInfo(foo)
+                    My.Computer.FileSystem.GetFileInfo(fichier)
 
-                    foo = info.DirectoryName
+                    fichier = info.DirectoryName
 
-                    Explorateur.ouvrir(foo)
+                    Explorateur.ouvrir(fichier)
 
                 End If
                 ' Encodage copie du nom 
-                My.Computer.FileSystem.MoveFile(filefin, Exists, True)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
 
-                My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try
@@ -408,14 +408,14 @@ Partial Public Class Form1
     Private Sub DNxHD120_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD120.DoWork
 
         Dim echec As Boolean
-        For Each foo As String In ListBox1.items
+        For Each fichier As String In ListBox1.items
 
             Control.CheckForIllegalCrossThreadCalls = False
 
             'on récupère les frames
 
             Dim commandframe As String
-            commandframe = "-i " & """" & foo & """" & " -show_frames"
+            commandframe = "-i " & """" & fichier & """" & " -show_frames"
             objframe.StartInfo.Arguments = commandframe
             entrelace = Nothing
             tff = Nothing
@@ -432,22 +432,22 @@ Partial Public Class Form1
             If CheckBox3.Checked Then
                 dest_path = dest.Text
             Else
-                dest_path = IO.Path.GetDirectoryName(foo)
+                dest_path = IO.Path.GetDirectoryName(fichier)
                 dest.Text = dest_path
             End If
 
 
-            Dim fileName As String = IO.Path.GetFileName(foo)
+            Dim fileName As String = IO.Path.GetFileName(fichier)
             Dim destdir As IO.DirectoryInfo = New IO.DirectoryInfo(dest_path)
             Dim nomtravail As String = Explorateur.nomtemp(dest_path)
             destdir.CreateSubdirectory(nomtravail)
-            Dim destdir2 As String = dest_path & "\" & nomtravail & "\"
-            Dim dInfo As New IO.DirectoryInfo(destdir2)
+            Dim dossiertemp As String = dest_path & "\" & nomtravail & "\"
+            Dim dInfo As New IO.DirectoryInfo(dossiertemp)
             dInfo.Attributes = IO.FileAttributes.Hidden
-            Dim filefin As String = destdir2 & fileName & ".mov"
-            Dim nom30 As String = IO.Path.GetFileNameWithoutExtension(fileName)
+            Dim sortietemp As String = dossiertemp & fileName & ".mov"
+            Dim nomsansext As String = IO.Path.GetFileNameWithoutExtension(fileName)
             ' The 120 suffix lets both DNxHD variants of one source sit side by side.
-            Dim Exists As String = dest_path & "\" & nom30 & "_DNxHD_120" & ".mov"
+            Dim destfinale As String = dest_path & "\" & nomsansext & "_DNxHD_120" & ".mov"
             Dim fileout As String = dest_path & "\" & nomtravail & "\" & fileName
 
             'récupération de la translation
@@ -483,22 +483,22 @@ Partial Public Class Form1
 
             End If
 
-            If IO.File.Exists(Exists) Then
-                Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom30 & "_DNxHD_120" & ".mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+            If IO.File.Exists(destfinale) Then
+                Dim Result As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_DNxHD_120" & ".mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If Result = DialogResult.Yes Then
                     cancelled = False
                 ElseIf Result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Exit Sub
                 End If
             End If
 
-            Dim command30 As String
+            Dim commande As String
 
             ' Here Field follows the codec options because it sets encoder flags, not a filter.
             ' framerate still precedes "-acodec".
-            command30 = " -threads 8 -i " & """" & foo & """" & position & framerate & "-acodec pcm_s16le -vcodec dnxhd -b:v 120M " & Field & " -y " & """" & fileout & """" & ".mov"
+            commande = " -threads 8 -i " & """" & fichier & """" & position & framerate & "-acodec pcm_s16le -vcodec dnxhd -b:v 120M " & Field & " -y " & """" & fileout & """" & ".mov"
 
             Try
 
@@ -506,32 +506,32 @@ Partial Public Class Form1
                 'encodage
                 boxencode.Text = "Fichier en cours : " & fileName
 
-                objProcess.StartInfo.Arguments = command30
+                objProcess.StartInfo.Arguments = commande
                 start()
 
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
 
 
                 If CheckBox2.Checked Then
                     Dim info As IO.FileInfo = _
-                    My.Computer.FileSystem.GetFileInfo(foo)
+                    My.Computer.FileSystem.GetFileInfo(fichier)
 
-                    foo = info.DirectoryName
+                    fichier = info.DirectoryName
 
-                    Explorateur.ouvrir(foo)
+                    Explorateur.ouvrir(fichier)
 
                 End If
                 ' Encodage copie du nom 
-                My.Computer.FileSystem.MoveFile(filefin, Exists, True)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
 
-                My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(destdir2, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 echec = True
             End Try

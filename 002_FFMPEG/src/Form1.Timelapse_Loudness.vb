@@ -41,8 +41,8 @@ Partial Public Class Form1
             src = Path.GetDirectoryName(Str1)
             extension = Path.GetExtension(Str1)
             Dim filename As String = Path.GetFileName(Str1)
-            b = b + 1
-            Dim ln As String = Format(b, "000000")
+            numerophoto = numerophoto + 1
+            Dim ln As String = Format(numerophoto, "000000")
             ' Replacing the whole name with itself means this always yields just the counter plus
             ' the original extension.
             Dim dstfilename As String = filename.Replace(filename, ln & extension)
@@ -66,9 +66,10 @@ Partial Public Class Form1
         Dim dirsrc As String = Path.GetDirectoryName(premier)
         Dim extsrc As String = Path.GetExtension(premier)
         Dim sourcephotos As String = dirsrc & "\photos\"
-        ' The %06d pattern must match the Format(b, "000000") names given above, so numbering has
-        ' to start at 000001 for ffmpeg to find the first image. Only the first file's extension
-        ' is used, so every photo must share it. For example, the third photo becomes 000003.jpg.
+        ' The %06d pattern must match the Format(numerophoto, "000000") names given above, so
+        ' numbering has to start at 000001 for ffmpeg to find the first image. Only the first file's
+        ' extension is used, so every photo must share it. For example, the third photo becomes
+        ' 000003.jpg.
         Dim srcphoto As String = sourcephotos & "%06d" & extsrc
 
         ' When no colour setting is given, the output falls back to yuv420p.
@@ -120,7 +121,7 @@ Partial Public Class Form1
                     Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse_2pass.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                     If msgbox = DialogResult.No Then
                         cancelled = True
-                        b = 0
+                        numerophoto = 0
                         Exit Sub
                     ElseIf msgbox = DialogResult.Yes Then
                         cancelled = False
@@ -135,7 +136,7 @@ Partial Public Class Form1
                     Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                     If msgbox = DialogResult.No Then
                         cancelled = True
-                        b = 0
+                        numerophoto = 0
                         Exit Sub
                     ElseIf msgbox = DialogResult.Yes Then
                         cancelled = False
@@ -149,7 +150,7 @@ Partial Public Class Form1
                 Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse.avi existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If msgbox = DialogResult.No Then
                     cancelled = True
-                    b = 0
+                    numerophoto = 0
                     Exit Sub
                 ElseIf msgbox = DialogResult.Yes Then
                     cancelled = False
@@ -171,7 +172,7 @@ Partial Public Class Form1
                 ' cancelled is checked after each pass so that a cancel stops before pass 2 and
                 ' removes the partial output.
                 If cancelled = True Then
-                    b = 0
+                    numerophoto = 0
                     fencode.Text = 0
                     If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
                     Exit Sub
@@ -179,7 +180,7 @@ Partial Public Class Form1
                 objProcess.StartInfo.Arguments = commande1
                 start()
                 If cancelled = True Then
-                    b = 0
+                    numerophoto = 0
                     fencode.Text = 0
                     If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
                     Exit Sub
@@ -188,7 +189,7 @@ Partial Public Class Form1
                 objProcess.StartInfo.Arguments = commande
                 start()
                 If cancelled = True Then
-                    b = 0
+                    numerophoto = 0
                     fencode.Text = 0
                     If Form2.compression = 1 Then
                         If File.Exists(des & "\" & "Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.mp4")
@@ -221,9 +222,9 @@ Partial Public Class Form1
             cancelled = True
         End Try
 
-        ' b is a field shared across runs, so it is reset here so that the next batch numbers from
-        ' 000001 again.
-        b = 0
+        ' numerophoto is a field shared across runs, so it is reset here so that the next batch
+        ' numbers from 000001 again.
+        numerophoto = 0
     End Sub
     Private Sub Timelapse_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Timelapse.RunWorkerCompleted
         If e.Error IsNot Nothing Then cancelled = True

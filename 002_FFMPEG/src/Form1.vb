@@ -116,7 +116,7 @@ Partial Public Class Form1
     ''' buffer, that buffer's length in characters, and a window handle for notifications. It
     ''' returns 0 on success and an MCI error code otherwise.
     ''' </summary>
-    Public Declare Function s Lib "winmm.dll" Alias "mciSendStringA" (ByVal ab As String, ByVal ass As String, ByVal ss As Integer, ByVal aas As Integer) As Integer
+    Public Declare Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal commande As String, ByVal retour As String, ByVal tailleretour As Integer, ByVal fenetre As Integer) As Integer
     Public Shared tc As String
     Public Shared check As Boolean
     Dim disk As String
