@@ -502,7 +502,7 @@ Partial Public Class Form1
         End If
 
         travaux()(ComboBox1.Text).RunWorkerAsync()
-        comboxbox()
+        verrouille()
     End Sub
 
     ''' <summary>
@@ -538,7 +538,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Locks the controls during a batch and resets the counter to 0. The return value is always 0.
     ''' </summary>
-    Function comboxbox()
+    Function verrouille()
         slash.Visible = True
         fencode.Visible = True
         fencode.Text = 0

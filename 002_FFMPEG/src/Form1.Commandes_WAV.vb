@@ -24,7 +24,7 @@ Partial Public Class Form1
     'Ouverture : nom du logiciel et liste des filtres, "aucun" choisi
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Text = nom
-        comboxbox2()
+        remplitfiltre()
         ComboBox2.Text = "aucun"
     End Sub
 
@@ -43,7 +43,7 @@ Partial Public Class Form1
         If dlg.ShowDialog() = DialogResult.OK Then
             ' AddRange keeps duplicates, so a file picked twice is encoded twice.
             Me.ListBox1.Items.AddRange(dlg.FileNames)
-            comboxbox2()
+            remplitfiltre()
         End If
     End Sub
 
@@ -100,7 +100,7 @@ Partial Public Class Form1
         End If
         ' The extension list is rebuilt only when there are files to filter.
         If ListBox1.Items.Count > 0 Then
-            comboxbox2()
+            remplitfiltre()
         End If
 
     End Sub
@@ -134,16 +134,16 @@ Partial Public Class Form1
 
         If ComboBox1.Text = "WAV" Then
             wave.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
 
         ElseIf ComboBox1.Text = "MP3" Then
             mp3.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "AC3 vers PCM" Then
             AC3.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
 
             'DNxHD mov  : environ 1,42 MO par IMAGE
@@ -153,28 +153,28 @@ Partial Public Class Form1
 
         ElseIf ComboBox1.Text = "DNxHD 36" Then
             DNxHD36.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "DNxHD 120" Then
             DNxHD120.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "DNxHD 185 X" Then
             DNxHD185X.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
 
         ElseIf ComboBox1.Text = "Apple ProRes 422" Then
             prores.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "Apple ProRes 422 HQ" Then
             proreshq.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "DV PAL" Then
             DV.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
             'H264 (très basse densité)
             'H264 1080p 25fps 1,6Mb/s
@@ -186,7 +186,7 @@ Partial Public Class Form1
 
         ElseIf ComboBox1.Text = "H.264 (très bas débit)" Then
             h264_TBD.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
 
             'H264 basse densité
@@ -198,7 +198,7 @@ Partial Public Class Form1
 
         ElseIf ComboBox1.Text = "H.264 (bas débit)" Then
             h264_BD.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
             'H264 time lapse
             'H264 UDH vimeo
@@ -209,7 +209,7 @@ Partial Public Class Form1
 
         ElseIf ComboBox1.Text = "H.264 (débit standard)" Then
             h264_DS.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
 
             'H264 7900 votte 4:2:2
@@ -218,7 +218,7 @@ Partial Public Class Form1
 
         ElseIf ComboBox1.Text = "H.264 (très haut débit)" Then
             h264_THD.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
             'H264 personnalisable
         ElseIf ComboBox1.Text = "H.264 (paramétrable)" Then
@@ -244,7 +244,7 @@ Partial Public Class Form1
                 Exit Sub
             End If
             h264_parametrable.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "Timelapse" Then
             ' Frame rate is required unless auto is set; resolution and bitrate are required only
@@ -270,11 +270,11 @@ Partial Public Class Form1
             End If
 
             Timelapse.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "Loudness" Then
             Loudness.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "QT JPEG" Then
             If Form2.jpgpixels = Nothing Then
@@ -285,7 +285,7 @@ Partial Public Class Form1
                 Exit Sub
             Else
                 jpeg.RunWorkerAsync()
-                comboxbox()
+                verrouille()
             End If
 
         ElseIf ComboBox1.Text = "Image vidéo" Then
@@ -298,25 +298,25 @@ Partial Public Class Form1
             End If
 
             Vignettes.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "DVD" Then
             dvd.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         ElseIf ComboBox1.Text = "DVD RIP" Then
-            ' For both rip modes comboxbox() runs before the worker starts; every other mode
+            ' For both rip modes verrouille() runs before the worker starts; every other mode
             ' starts the worker first.
-            comboxbox()
+            verrouille()
             rip.RunWorkerAsync()
 
         ElseIf ComboBox1.Text = "CD RIP" Then
-            comboxbox()
+            verrouille()
             ripcd.RunWorkerAsync()
 
         ElseIf ComboBox1.Text = "Web vidéo" Then
             youtube.RunWorkerAsync()
-            comboxbox()
+            verrouille()
 
         End If
     End Sub

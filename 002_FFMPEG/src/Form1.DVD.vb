@@ -35,18 +35,18 @@ Partial Public Class Form1
                 Loop While check
 
                 Dim directory As String = Path.GetDirectoryName(fichier)
-                Dim directory2() As String = directory.Split(Path.DirectorySeparatorChar)
+                Dim parties() As String = directory.Split(Path.DirectorySeparatorChar)
                 ' The disc name is the folder that holds VIDEO_TS, so
                 ' D:\Films\Voyage\VIDEO_TS\VIDEO_TS.IFO gives Voyage.
-                Dim fichierfolder As String = directory2(directory2.Length - 2)
+                Dim nomdisque As String = parties(parties.Length - 2)
 
                 'burn
-                objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + fichierfolder + """ -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
+                objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + nomdisque + """ -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
                 burndvd()
 
                 'terminer
 
-                Dim reponse As String
+                Dim reponse As DialogResult
                 Do
                     reponse = MessageBox.Show("Voulez-vous faire une nouvelle copie ?", "DVD terminé", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                     If reponse = DialogResult.Yes Then
@@ -59,7 +59,7 @@ Partial Public Class Form1
                             checkdisk()
                         Loop While check
 
-                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + fichierfolder + """ -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
+                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + nomdisque + """ -folder[\]:""" + Path.GetDirectoryName(fichier) + """"
                         burndvd()
 
                     End If
@@ -76,8 +76,8 @@ Partial Public Class Form1
             ' And binds tighter than Or, so this runs when all four timecodes are set, or when a
             ' crop is set on its own.
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Or Form2.croped <> Nothing Then
-                Dim datas As String = "-i """ + fichier + """"
-                objdata.StartInfo.Arguments = datas
+                Dim commandedata As String = "-i """ + fichier + """"
+                objdata.StartInfo.Arguments = commandedata
                 ' This runs objdata on the input alone, and only when a timecode burn-in or crop
                 ' is set.
                 data()
@@ -86,7 +86,7 @@ Partial Public Class Form1
 
             Dim fichierdossier As String = Path.GetDirectoryName(fichier)
             Dim fichiernom As String = Path.GetFileName(fichier)
-            Dim fichiernom2 As String = Path.GetFileNameWithoutExtension(fichier)
+            Dim nomsansext As String = Path.GetFileNameWithoutExtension(fichier)
             Dim chemin As New DirectoryInfo(fichierdossier)
 
             ' The temp folder sits beside the source and is hidden. The steps below delete it when
@@ -97,13 +97,11 @@ Partial Public Class Form1
             Dim cheminhidden As New DirectoryInfo(dossiertemp)
             cheminhidden.Attributes = FileAttributes.Hidden
 
-            ' This must equal cmdfilesource plus ".mpg", the file both passes write. For example,
+            ' This must equal basetemp plus ".mpg", the file both passes write. For example,
             ' C:\v\clip.avi gives C:\v\temp\clip.avi.mpg. The dvd.xml template receives this path.
             Dim dvdoutput As String = dossiertemp + fichiernom + ".mpg"
 
-            Dim fichiernom3 As String = Path.GetFileNameWithoutExtension(fichiernom)
-
-            Dim cmdfilesource As String = fichierdossier + "\" + nomtravail + "\" + fichiernom
+            Dim basetemp As String = fichierdossier + "\" + nomtravail + "\" + fichiernom
             Dim time1 As String = Form2.timecode1
             Dim time2 As String = Form2.timecode2
             Dim time3 As String = Form2.timecode3
@@ -115,7 +113,7 @@ Partial Public Class Form1
             End If
 
 
-            Dim decouper, decouper2, decouperstr, decouperlength As String
+            Dim decouper, positiony As String
 
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
                 decouper = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
@@ -129,15 +127,15 @@ Partial Public Class Form1
             End If
             ' This drawtext y expression puts the text two line heights above the bottom. With a
             ' 576-pixel frame and 30-pixel lines, y is 516.
-            decouperlength = "h-(2*lh)"
+            positiony = "h-(2*lh)"
 
-            Dim obfuscateid As DialogResult
+            Dim graver As DialogResult
                 ' This is asked for each file: Yes burns a disc, No saves the DVD folder.
-                obfuscateid = MessageBox.Show("Voulez-vous graver sur DVD ?", "Encodage DVD", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
+                graver = MessageBox.Show("Voulez-vous graver sur DVD ?", "Encodage DVD", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
 
 
 
-            If obfuscateid = DialogResult.Yes Then
+            If graver = DialogResult.Yes Then
 
                 'système arrêt
 
@@ -165,26 +163,21 @@ Partial Public Class Form1
                 If Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing Then
 
                     'encodage framerate
-                    decouper2 = " -threads 8 -i """ + fichier + """" + decouper + " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y """ + cmdfilesource + """.mpg"
-                    DVDcommand = decouper2
+                    DVDcommand = " -threads 8 -i """ + fichier + """" + decouper + " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y """ + basetemp + """.mpg"
                     ' The two passes must differ only in -pass, since the second reads the first
                     ' one's statistics and overwrites the same output with -y.
-                    decouperstr = " -threads 8 -i """ + fichier + """" + decouper + " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y """ + cmdfilesource + """.mpg"
-                    DVDcommand2 = decouperstr
+                    DVDcommand2 = " -threads 8 -i """ + fichier + """" + decouper + " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y """ + basetemp + """.mpg"
                 Else
                     'encodage framerate
-                    decouper2 = " -threads 8 -i """ + fichier + """" + decouper + " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 " + "-vf ""drawtext=fontfile=arial.ttf: timecode='" + time1 + "\:" + time2 + "\:" + time3 + "\:" + time4 + _
-                        "': r=25: x=(w-tw)/2: y=" + decouperlength + ": fontcolor=white: fontsize=" + tc + ": box=1: boxcolor=0x00000099" + """" + _
-                        " -y """ + cmdfilesource + """.mpg"
-
-                    DVDcommand = decouper2
+                    DVDcommand = " -threads 8 -i """ + fichier + """" + decouper + " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 " + "-vf ""drawtext=fontfile=arial.ttf: timecode='" + time1 + "\:" + time2 + "\:" + time3 + "\:" + time4 + _
+                        "': r=25: x=(w-tw)/2: y=" + positiony + ": fontcolor=white: fontsize=" + tc + ": box=1: boxcolor=0x00000099" + """" + _
+                        " -y """ + basetemp + """.mpg"
                     ' Colons inside the timecode are escaped as \: so the filter does not split on
                     ' them. r=25 matches the 25 fps that pal-dvd produces.
-                    decouperstr = " -threads 8 -i """ + fichier + """" + decouper + " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 " + "-vf ""drawtext=fontfile=arial.ttf:" +
-                            " timecode='" + time1 + "\:" + time2 + "\:" + time3 + "\:" + time4 + "': r=25: x=(w-tw)/2: y=" + decouperlength + ": fontcolor=white: fontsize=" + tc + _
+                    DVDcommand2 = " -threads 8 -i """ + fichier + """" + decouper + " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 " + "-vf ""drawtext=fontfile=arial.ttf:" +
+                            " timecode='" + time1 + "\:" + time2 + "\:" + time3 + "\:" + time4 + "': r=25: x=(w-tw)/2: y=" + positiony + ": fontcolor=white: fontsize=" + tc + _
                             ": box=1: boxcolor=0x00000099" + """" + _
-                        " -y """ + cmdfilesource + """.mpg"
-                    DVDcommand2 = decouperstr
+                        " -y """ + basetemp + """.mpg"
 
                 End If
 
@@ -219,16 +212,16 @@ Partial Public Class Form1
                 tempsrestant.Visible = False
                 boxencode.Text = "Préparation des fichiers pour la gravure"
 
-                Dim appui As New IO.StreamWriter(dossiertemp + "dvd.xml")
+                Dim projetxml As New IO.StreamWriter(dossiertemp + "dvd.xml")
                 Using sr As New IO.StreamReader("dvdauthor/dvd.xml")
                     Dim text As String
                     text = sr.ReadToEnd
                     ' Every occurrence of the word "path" in the template is replaced, so the
                     ' template must hold it only where the MPEG path goes. The template is read
                     ' relative to the current directory.
-                    appui.WriteLine(text.Replace("path", dvdoutput))
+                    projetxml.WriteLine(text.Replace("path", dvdoutput))
                     sr.Close()
-                    appui.Close()
+                    projetxml.Close()
                 End Using
 
                 ' dvdauthor builds temp\dvd, and the burn below takes its VIDEO_TS subfolder.
@@ -245,12 +238,12 @@ Partial Public Class Form1
                 cancel.Enabled = False
                 'gravure
 
-                objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + fichiernom2 + """ -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
+                objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + nomsansext + """ -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
                 burndvd()
 
                 'terminer
 
-                Dim reponse2 As String
+                Dim reponse2 As DialogResult
                 ' Copies repeat until the user answers No, and each copy waits for a fresh disc
                 ' first.
                 Do
@@ -265,7 +258,7 @@ Partial Public Class Form1
                             checkdisk()
                         Loop While check
 
-                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + fichiernom2 + """ -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
+                        objburn.StartInfo.Arguments = "--burn-video -speed:4 -device:" + disk + " -name:""" + nomsansext + """ -folder[\]:""" + dossiertemp + "dvd\VIDEO_TS"""
                         burndvd()
 
                     End If
@@ -314,7 +307,7 @@ Partial Public Class Form1
                 End If
 
 
-            ElseIf obfuscateid = DialogResult.No Then
+            ElseIf graver = DialogResult.No Then
 
                 Dim savedialog As New SaveFileDialog()
 
@@ -347,21 +340,17 @@ Partial Public Class Form1
                 If Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing Then
 
                     'encodage framerate
-                    decouper2 = " -threads 8 -i """ + fichier + """" + decouper + " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y """ + cmdfilesource + """.mpg"
-                    DVDcommand = decouper2
-                    decouperstr = " -threads 8 -i """ + fichier + """" + decouper + " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y """ + cmdfilesource + """.mpg"
-                    DVDcommand2 = decouperstr
+                    DVDcommand = " -threads 8 -i """ + fichier + """" + decouper + " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y """ + basetemp + """.mpg"
+                    DVDcommand2 = " -threads 8 -i """ + fichier + """" + decouper + " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y """ + basetemp + """.mpg"
                 Else
                     'encodage framerate
-                    decouper2 = " -threads 8 -i """ + fichier + """" + decouper + " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 " + "-vf ""drawtext=fontfile=arial.ttf: timecode='" + time1 + "\:" + time2 + "\:" + time3 + "\:" + time4 + _
-                        "': r=25: x=(w-tw)/2: y=" + decouperlength + ": fontcolor=white: fontsize=" + tc + ": box=1: boxcolor=0x00000099" + """" + _
-                        " -y """ + cmdfilesource + """.mpg"
-                    DVDcommand = decouper2
-                    decouperstr = " -threads 8 -i """ + fichier + """" + decouper + " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 " + "-vf ""drawtext=fontfile=arial.ttf:" +
-                            " timecode='" + time1 + "\:" + time2 + "\:" + time3 + "\:" + time4 + "': r=25: x=(w-tw)/2: y=" + decouperlength + ": fontcolor=white: fontsize=" + tc + _
+                    DVDcommand = " -threads 8 -i """ + fichier + """" + decouper + " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 " + "-vf ""drawtext=fontfile=arial.ttf: timecode='" + time1 + "\:" + time2 + "\:" + time3 + "\:" + time4 + _
+                        "': r=25: x=(w-tw)/2: y=" + positiony + ": fontcolor=white: fontsize=" + tc + ": box=1: boxcolor=0x00000099" + """" + _
+                        " -y """ + basetemp + """.mpg"
+                    DVDcommand2 = " -threads 8 -i """ + fichier + """" + decouper + " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 " + "-vf ""drawtext=fontfile=arial.ttf:" +
+                            " timecode='" + time1 + "\:" + time2 + "\:" + time3 + "\:" + time4 + "': r=25: x=(w-tw)/2: y=" + positiony + ": fontcolor=white: fontsize=" + tc + _
                             ": box=1: boxcolor=0x00000099" + """" + _
-                        " -y """ + cmdfilesource + """.mpg"
-                    DVDcommand2 = decouperstr
+                        " -y """ + basetemp + """.mpg"
 
                 End If
 
@@ -394,13 +383,13 @@ Partial Public Class Form1
                 'encodagedvd
                 boxencode.Text = "Création des fichiers au format DVD"
 
-                Dim appui As New IO.StreamWriter(dossiertemp + "dvd.xml")
+                Dim projetxml As New IO.StreamWriter(dossiertemp + "dvd.xml")
                 Using sr As New IO.StreamReader("dvdauthor/dvd.xml")
                     Dim text As String
                     text = sr.ReadToEnd
-                    appui.WriteLine(text.Replace("path", dvdoutput))
+                    projetxml.WriteLine(text.Replace("path", dvdoutput))
                     sr.Close()
-                    appui.Close()
+                    projetxml.Close()
                 End Using
 
                 objdvd.StartInfo.Arguments = "-x """ + dossiertemp + "dvd.xml"" -o """ + dossiertemp + "dvd/"""

@@ -30,14 +30,14 @@ Partial Public Class Form1
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
 
             '---------------- [DESTINATION] ----------------
-            Dim Destination As String
-            Dim lpath As String
+            Dim dossierdest As String
+            Dim sortietemp As String
 
             If CheckBox3.Checked Then
-                Destination = Me.dest.Text
+                dossierdest = Me.dest.Text
             Else
-                Destination = System.IO.Path.GetDirectoryName(item)
-                dest.Text = Destination
+                dossierdest = System.IO.Path.GetDirectoryName(item)
+                dest.Text = dossierdest
             End If
 
             '---------------- [TIMECODE] ---------------
@@ -46,40 +46,40 @@ Partial Public Class Form1
 
             ' And binds tighter than Or, so the metadata read runs either when all four timecode
             ' fields are set or when croped alone is set.
-            Dim metadata As String
-            metadata = "-i """ + item + """"
+            Dim commandedata As String
+            commandedata = "-i """ + item + """"
 
-            objdata.StartInfo.Arguments = metadata
+            objdata.StartInfo.Arguments = commandedata
             data()
 
             End If
 
             '---------------- [NOM DU FICHIER ET EXTENSION] ----------------
-            Dim nom As String
-            nom = System.IO.Path.GetFileName(item)
+            Dim nomfichier As String
+            nomfichier = System.IO.Path.GetFileName(item)
 
             '---------------- [CREATION DOSSIER TEMP] ----------------
-            Dim dir As New System.IO.DirectoryInfo(Destination)
+            Dim dir As New System.IO.DirectoryInfo(dossierdest)
             ' The working folder takes a name that no folder holds yet.
-            Dim nomtravail As String = Explorateur.nomtemp(Destination)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
             dir.CreateSubdirectory(nomtravail)
 
 
             Dim temPath As String
-            Dim tp As String
-            temPath = Destination + "\" + nomtravail + "\"
-            Dim dir3 As New System.IO.DirectoryInfo(temPath)
+            Dim basetemp As String
+            temPath = dossierdest + "\" + nomtravail + "\"
+            Dim infotemp As New System.IO.DirectoryInfo(temPath)
             ' Assigning Attributes replaces every attribute of the folder with Hidden alone.
-            dir3.Attributes = System.IO.FileAttributes.Hidden
+            infotemp.Attributes = System.IO.FileAttributes.Hidden
 
             ' This path must match where the command writes (tp + ".mov"). For example, "clip.avi"
             ' is written as "temp\clip.avi.mov" and later moved to "clip_QT_JPEG.mov".
-            lpath = temPath + nom + ".mov"
+            sortietemp = temPath + nomfichier + ".mov"
 
             '------ [NETTOYAGE NOM] ------'
-            Dim nomnom As String
-            nomnom = System.IO.Path.GetFileNameWithoutExtension(nom)
-            tp = Destination + "\" + nomtravail + "\" + nom
+            Dim nomsansext As String
+            nomsansext = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
+            basetemp = dossierdest + "\" + nomtravail + "\" + nomfichier
 
             Dim decoupe As String
 
@@ -93,17 +93,17 @@ Partial Public Class Form1
             End If
 
 
-            Dim x As String
-            Dim y As String
-            Dim z As String
-            Dim sd As String
-            x = Form2.timecode1
-            y = Form2.timecode2
-            z = Form2.timecode3
-            sd = Form2.timecode4
+            Dim timecode1 As String
+            Dim timecode2 As String
+            Dim timecode3 As String
+            Dim timecode4 As String
+            timecode1 = Form2.timecode1
+            timecode2 = Form2.timecode2
+            timecode3 = Form2.timecode3
+            timecode4 = Form2.timecode4
 
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-                Form3.decale(x, y, z, sd)
+                Form3.decale(timecode1, timecode2, timecode3, timecode4)
             End If
 
             Dim yadif As String
@@ -118,27 +118,27 @@ Partial Public Class Form1
             End If
 
             Dim taille As String
-            Dim qtjpegtaille As String
+            Dim optiontaille As String
             taille = Form2.jpgpixels
 
 
             ' When jpgsource is 1, the source size is kept by dropping both " -s " and the pixel
             ' value.
             If Form2.jpgsource = 1 Then
-                qtjpegtaille = Nothing
+                optiontaille = Nothing
                 taille = Nothing
-            Else : qtjpegtaille = " -s "
+            Else : optiontaille = " -s "
             End If
 
 
-            Dim out As String
+            Dim destfinale As String
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
 
-                out = Destination + "\" + nomnom + "_QT_JPEG_TC.mov"
-                If System.IO.File.Exists(out) Then
+                destfinale = dossierdest + "\" + nomsansext + "_QT_JPEG_TC.mov"
+                If System.IO.File.Exists(destfinale) Then
                     Dim result As DialogResult
 
-                    result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomnom + "_QT_JPEG_TC.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                    result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomsansext + "_QT_JPEG_TC.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
 
                     ' Answering No removes the temp folder and returns from DoWork, so the
                     ' remaining queued items are skipped as well.
@@ -154,15 +154,15 @@ Partial Public Class Form1
                 ' Colons in the timecode are escaped as "\:" because drawtext uses ":" to separate
                 ' its options. x centres the text, and y places it two line heights above the
                 ' bottom.
-                commandline = " -threads 8 -i """ + item + """" + decoupe + qtjpegtaille + taille + " -vcodec mjpeg -vf ""drawtext=fontfile=arial.ttf: timecode='" + x + "\:" + y + "\:" + z + "\:" + sd + "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" + tc + ": box=1: boxcolor=0x00000099" + yadif + """ -y """ + tp + """.mov"
+                commandline = " -threads 8 -i """ + item + """" + decoupe + optiontaille + taille + " -vcodec mjpeg -vf ""drawtext=fontfile=arial.ttf: timecode='" + timecode1 + "\:" + timecode2 + "\:" + timecode3 + "\:" + timecode4 + "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" + tc + ": box=1: boxcolor=0x00000099" + yadif + """ -y """ + basetemp + """.mov"
 
             Else
 
-                out = Destination + "\" + nomnom + "_QT_JPEG.mov"
-                If System.IO.File.Exists(out) Then
+                destfinale = dossierdest + "\" + nomsansext + "_QT_JPEG.mov"
+                If System.IO.File.Exists(destfinale) Then
                     Dim result As DialogResult
 
-                    result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomnom + "_QT_JPEG.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                    result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomsansext + "_QT_JPEG.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
 
                     If result = DialogResult.No Then
                         My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -173,13 +173,13 @@ Partial Public Class Form1
                     End If
                 End If
 
-                commandline = " -threads 8 -i """ + item + """" + decoupe + qtjpegtaille + taille + yadif + " -vcodec mjpeg -y """ + tp + """.mov"
+                commandline = " -threads 8 -i """ + item + """" + decoupe + optiontaille + taille + yadif + " -vcodec mjpeg -y """ + basetemp + """.mov"
 
             End If
 
             Try : point()
 
-                boxencode.Text = "En cours d'encodage : " + nom
+                boxencode.Text = "En cours d'encodage : " + nomfichier
 
                 objProcess.StartInfo.Arguments = commandline
                 start()
@@ -191,7 +191,7 @@ Partial Public Class Form1
                 End If
 
                 ' Explorateur.ouvrir opens that folder. This is the source folder, not
-                ' Destination.
+                ' dossierdest.
                 If CheckBox2.Checked Then
                     Dim Files As FileInfo = My.Computer.FileSystem.GetFileInfo(item)
 
@@ -200,9 +200,9 @@ Partial Public Class Form1
                     Explorateur.ouvrir(item)
                 End If
 
-                ' Overwrite is True because any existing out was already approved for replacement
-                ' at the prompt.
-                My.Computer.FileSystem.MoveFile(lpath, out, True)
+                ' Overwrite is True because any existing destfinale was already approved for
+                ' replacement at the prompt.
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
 
                 My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
@@ -236,7 +236,7 @@ Partial Public Class Form1
 
     Sub Vignettes_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Vignettes.DoWork
         '---------------- [DECLARATIONS] ---------------
-        Dim line As String
+        Dim commande As String
         Dim echec As Boolean
         For Each item As String In ListBox1.Items
 
@@ -246,47 +246,47 @@ Partial Public Class Form1
             taille = Form2.taille
 
             '---------------- [DESTINATION] ----------------
-            Dim Destination As String
+            Dim dossierdest As String
 
 
             If CheckBox3.Checked Then
-                Destination = Me.dest.Text
+                dossierdest = Me.dest.Text
             Else
-                Destination = System.IO.Path.GetDirectoryName(item)
-                dest.Text = Destination
+                dossierdest = System.IO.Path.GetDirectoryName(item)
+                dest.Text = dossierdest
             End If
             '---------------- [NOM DU FICHIER ET EXTENSION] ----------------
-            Dim nom As String
-            nom = System.IO.Path.GetFileName(item)
+            Dim nomfichier As String
+            nomfichier = System.IO.Path.GetFileName(item)
 
             '---------------- [CREATION DOSSIER TEMP] ----------------
-            Dim dir As New System.IO.DirectoryInfo(Destination)
-            Dim nomtravail As String = Explorateur.nomtemp(Destination)
+            Dim dir As New System.IO.DirectoryInfo(dossierdest)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
             dir.CreateSubdirectory(nomtravail)
 
             Dim temPath As String
-            Dim tp As String
-            temPath = Destination + "\" + nomtravail + "\"
-            Dim dir3 As New System.IO.DirectoryInfo(temPath)
-            dir3.Attributes = System.IO.FileAttributes.Hidden
+            Dim basetemp As String
+            temPath = dossierdest + "\" + nomtravail + "\"
+            Dim infotemp As New System.IO.DirectoryInfo(temPath)
+            infotemp.Attributes = System.IO.FileAttributes.Hidden
 
-            Dim lpath As String
+            Dim sortietemp As String
             ' Naming follows the movie branch. "clip.avi" is written as "temp\clip.avi.jpg" and
             ' moved to "clip.jpg".
-            lpath = temPath + nom + ".jpg"
+            sortietemp = temPath + nomfichier + ".jpg"
 
             '------ [NETTOYAGE NOM] ------'
 
-            Dim nomnom As String
-            nomnom = System.IO.Path.GetFileNameWithoutExtension(nom)
+            Dim nomsansext As String
+            nomsansext = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
 
             '------ [DESTINATION FICHIER PAR NOM] ------'
 
-            Dim out As String
+            Dim destfinale As String
 
-            out = Destination + "\" + nomnom + ".jpg"
+            destfinale = dossierdest + "\" + nomsansext + ".jpg"
 
-            tp = Destination + "\" + nomtravail + "\" + nom
+            basetemp = dossierdest + "\" + nomtravail + "\" + nomfichier
 
             '------ [DECOUPE/LONGUEUR] ------'
 
@@ -299,10 +299,10 @@ Partial Public Class Form1
             Else : decoupe = Nothing
             End If
 
-            If System.IO.File.Exists(out) Then
+            If System.IO.File.Exists(destfinale) Then
                 Dim result As DialogResult
 
-                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomnom + ".jpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " + nomsansext + ".jpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
 
                 If result = DialogResult.No Then
                     My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -315,16 +315,16 @@ Partial Public Class Form1
 
             '------ [LIGNE DE COMMANDE] ------'
 
-            line = " -threads 8 -i """ + item + """" + decoupe + " -vcodec mjpeg -vframes 1 -an -f rawvideo -s " + taille + " -y """ + tp + """.jpg"
+            commande = " -threads 8 -i """ + item + """" + decoupe + " -vcodec mjpeg -vframes 1 -an -f rawvideo -s " + taille + " -y """ + basetemp + """.jpg"
 
             Try : point()
 
-                boxencode.Text = "Fichier en cours : " + nom
+                boxencode.Text = "Fichier en cours : " + nomfichier
 
                 ' -vframes 1 keeps a single frame and -an drops audio. -f rawvideo writes the bare
                 ' MJPEG frame, so the file is a JPEG picture. There is no source-size choice here,
                 ' and taille always follows -s.
-                objProcess.StartInfo.Arguments = line
+                objProcess.StartInfo.Arguments = commande
                 start()
                 If cancelled Then
                     My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -340,7 +340,7 @@ Partial Public Class Form1
 
                 End If
 
-                My.Computer.FileSystem.MoveFile(lpath, out, True)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
 
                 My.Computer.FileSystem.DeleteDirectory(temPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
 

@@ -20,7 +20,7 @@ Partial Public Class Form1
 
     'DETECTION DUREE ET TIMECODE
     Function [data]()
-        Dim debutdata As String
+        Dim ligne As String
         'DETECTER LA DUREE DU FICHIER
         If Form2.calc <> Nothing And ListBox1.Items.Count <> 0 Then
             Dim argdata As String = ("-i """ & ListBox1.Items(0) & """")
@@ -45,19 +45,19 @@ Partial Public Class Form1
         objdata.Start()
 
         Do
-            Dim sortierdata As StreamReader = objdata.StandardError
-            debutdata = sortierdata.ReadLine()
-            ffmpeg.Text = debutdata
+            Dim lecteur As StreamReader = objdata.StandardError
+            ligne = lecteur.ReadLine()
+            ffmpeg.Text = ligne
 
             ' VB compares Nothing and "" as equal here, so the function returns at the end of
             ' output and also at the first blank line.
-            If debutdata = Nothing Then
+            If ligne = Nothing Then
                 Return 0
             End If
 
             'DETECTION W * H
-            If debutdata.Contains("Video:") Then
-                Dim dataCmd = debutdata
+            If ligne.Contains("Video:") Then
+                Dim dataCmd = ligne
                 ' Fields are counted from "Video:". The size field, e.g. " 1920x1080 [SAR 1:1
                 ' DAR 16:9]", is put in the third place, since a pixel format such as
                 ' "yuvj420p(pc, bt470bg/unknown/unknown)" holds commas too. splittedAR(0) is
@@ -68,13 +68,13 @@ Partial Public Class Form1
 
                 Dim splittedAR() As String = splitted(2).Substring(splitted(2).IndexOf("x") + 1).Split("[")
 
-                Dim result1 As String
-                Dim fch As String
+                Dim taillepolice As String
+                Dim facteur As String
                 ' The factor is a comma-decimal string, converted with the current culture
                 ' when multiplied. Int truncates the product.
-                fch = "0,075"
-                result1 = splittedAR(0) * fch
-                tc = Int(result1)
+                facteur = "0,075"
+                taillepolice = splittedAR(0) * facteur
+                tc = Int(taillepolice)
 
                 'DIVISION WIDTH / HEIGHT
                 Dim separate() As String = splitted(2).Split("x")
@@ -99,25 +99,25 @@ Partial Public Class Form1
             End If
 
             'DUREE TOTALE
-            If debutdata.Contains("Duration:") Then
+            If ligne.Contains("Duration:") Then
                 ' The line starts with "Duration:", so the first colon is the label's.
                 ' "00:01:23.45, start: ..." is cut at the comma and parses to 83.45 seconds.
-                Dim Lendata As String = debutdata.Substring(debutdata.IndexOf(":") + 2)
+                Dim textduree As String = ligne.Substring(ligne.IndexOf(":") + 2)
 
                 'DUREE TOTALE
-                Dim Final As String
+                Dim dureetotale As String
                 ' Manual in and out lengths are weighted as hours, minutes, seconds and
                 ' milliseconds, so 0, 1, 30, 500 gives 90.5. They are used only when
                 ' manuelinout is not set.
                 If Form2.inout <> Nothing And Form3.manuelinout = Nothing Then
-                    Final = Form3.length1 * 3600 + Form3.length2 * 60 + Form3.length3 + Form3.length4 / 1000
+                    dureetotale = Form3.length1 * 3600 + Form3.length2 * 60 + Form3.length3 + Form3.length4 / 1000
                 Else
-                    Final = TimeSpan.Parse(Lendata.Remove(Lendata.IndexOf(","))).TotalSeconds
+                    dureetotale = TimeSpan.Parse(textduree.Remove(textduree.IndexOf(","))).TotalSeconds
                 End If
-                duree = Final
+                duree = dureetotale
 
             End If
-        Loop Until debutdata = ""
+        Loop Until ligne = ""
         objdata.Close()
         Return 0
     End Function
@@ -148,25 +148,25 @@ Partial Public Class Form1
         Do
             ' The frame keys come on standard output, unlike the stream summary that data()
             ' reads from standard error.
-            Dim sortierframe As StreamReader = objframe.StandardOutput
-            Dim debutframe As String = sortierframe.ReadLine()
-            ffmpeg.Text = debutframe
+            Dim lecteur As StreamReader = objframe.StandardOutput
+            Dim ligne As String = lecteur.ReadLine()
+            ffmpeg.Text = ligne
 
-            If debutframe = Nothing Then
+            If ligne = Nothing Then
                 Return
             End If
 
-            If debutframe.Contains("interlaced_frame") Then
+            If ligne.Contains("interlaced_frame") Then
                 ' The offsets skip the key and its "=". "interlaced_frame" is 16 characters,
                 ' so "interlaced_frame=1" gives "1". "top_field_first" is 15 characters, hence
                 ' 16.
-                Dim lenframe As String = debutframe.Substring(debutframe.IndexOf("interlaced_frame") + 17)
-                entrelace = lenframe
+                Dim valeurentrelace As String = ligne.Substring(ligne.IndexOf("interlaced_frame") + 17)
+                entrelace = valeurentrelace
             End If
 
-            If debutframe.Contains("top_field_first") Then
-                Dim lentff As String = debutframe.Substring(debutframe.IndexOf("top_field_first") + 16)
-                tff = lentff
+            If ligne.Contains("top_field_first") Then
+                Dim valeurtff As String = ligne.Substring(ligne.IndexOf("top_field_first") + 16)
+                tff = valeurtff
             End If
         Loop Until entrelace <> Nothing And tff <> Nothing
         objframe.Kill()
@@ -206,12 +206,12 @@ Partial Public Class Form1
         'LECTEUR
         Do
             Dim sortie As StreamReader = objProcess.StandardError
-            Dim debut As String = sortie.ReadLine()
-            ffmpeg.Text = debut
+            Dim ligne As String = sortie.ReadLine()
+            ffmpeg.Text = ligne
             ' ffmpeg writes its progress to standard error. Each line goes to
             ' progress_ProgressChanged on the UI thread. The progress worker must have
             ' WorkerReportsProgress set, or ReportProgress throws.
-            progress.ReportProgress(0, debut)
+            progress.ReportProgress(0, ligne)
 
         Loop Until objProcess.StandardError.EndOfStream
 
@@ -238,9 +238,9 @@ Partial Public Class Form1
         Try
 
             'DETECTION DU DEBUT
-            Dim begin As String = e.UserState.ToString
-            If begin.Contains("Duration:") Then
-                Dim Bar As String = begin.Substring(begin.IndexOf(":") + 2)
+            Dim ligne As String = e.UserState.ToString
+            If ligne.Contains("Duration:") Then
+                Dim textduree As String = ligne.Substring(ligne.IndexOf(":") + 2)
 
 
                 'DUREE TOTALE
@@ -249,59 +249,59 @@ Partial Public Class Form1
                     ' without looking at manuelinout.
                     duree = Form3.length1 * 3600 + Form3.length2 * 60 + Form3.length3 + Form3.length4 / 1000
                 Else
-                    duree = TimeSpan.Parse(Bar.Remove(Bar.IndexOf(","))).TotalSeconds
+                    duree = TimeSpan.Parse(textduree.Remove(textduree.IndexOf(","))).TotalSeconds
                 End If
 
             End If
 
             'ANALYSE LOUDNESS
             If Me.ComboBox1.Text = "Loudness" Then
-                If begin.Contains("I:") Then
+                If ligne.Contains("I:") Then
                     ' "I:   -23.0 LUFS" becomes "-23.0LUFS" here and is shown as "-23.0
                     ' dBLUFS".
-                    Dim result_loudness As String = begin.Substring(begin.IndexOf("I:") + 2).Replace(" ", "")
+                    Dim result_loudness As String = ligne.Substring(ligne.IndexOf("I:") + 2).Replace(" ", "")
                     MessageBox.Show("Loudness : " & result_loudness.Replace("LUFS", "") & " dBLUFS", "Analyse Loudness", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End If
 
             If Me.ComboBox1.Text = "Timelapse" Then
-                If begin.Contains("frame=") And Me.ComboBox1.Text = "Timelapse" Then 'TEMPS ENCODAGE TIMELAPSE
+                If ligne.Contains("frame=") And Me.ComboBox1.Text = "Timelapse" Then 'TEMPS ENCODAGE TIMELAPSE
                     ' Splitting on "f" leaves "rame=  120 " in the second piece. 120 frames
                     ' out of 480 listed images gives 25.
-                    Dim time1() As String = begin.Split("f")
+                    Dim time1() As String = ligne.Split("f")
                     Dim time2 As String = time1(1).Replace("rame=", "")
                     Me.ProgressBar1.Value = Int((time2 * 100) / ListBox1.Items.Count)
                 End If
             Else
                 'TEMPS ENCODAGE
-                If begin.Contains("time=") Then
+                If ligne.Contains("time=") Then
                     ' The first colon on a progress line is the hour colon of "time=", so this
                     ' starts at "00:00:41.20 bitrate=...". The Remove cuts from the space
                     ' before "bitrate". With duree 82.4 this gives 50.
-                    Dim time1 As String = begin.Substring(begin.IndexOf(":") - 2)
+                    Dim time1 As String = ligne.Substring(ligne.IndexOf(":") - 2)
                     'DEFINITION VARIABLE DU TEMPS
                     Me.ProgressBar1.Value = Convert.ToInt32(TimeSpan.Parse(time1.Remove(time1.IndexOf("b") - 1)).TotalSeconds / duree * 100)
                 End If
             End If
 
             'TEMPS ENCODAGE RESTANT
-            If begin.Contains("fps") Then
-                Dim timeleft As String = begin.Substring(begin.IndexOf("frame") + 6)
-                Dim result_left() As String = timeleft.Split("f")
-                Dim frameleft As String = begin.Substring(begin.IndexOf("fps") + 4)
-                Dim result_fps() As String = frameleft.Split("q")
+            If ligne.Contains("fps") Then
+                Dim textframe As String = ligne.Substring(ligne.IndexOf("frame") + 6)
+                Dim champsframe() As String = textframe.Split("f")
+                Dim textfps As String = ligne.Substring(ligne.IndexOf("fps") + 4)
+                Dim champsfps() As String = textfps.Split("q")
                 ' Decimal text is converted with the current culture, which the code expects
                 ' to use a comma as separator.
-                Dim fpsf As String = result_fps(0).Replace(".", ",")
+                Dim fpsf As String = champsfps(0).Replace(".", ",")
                 ' The total frame count assumes 25 frames per second, whatever the source
                 ' rate.
-                Dim fpsd As Double = duree * 25
+                Dim imagestotales As Double = duree * 25
                 ' Frames left divided by the current rate give the seconds left. With duree
                 ' 120, frame 1030 and 25 fps: (3000 - 1030) / 25 = 78.8 s, shown as "1min
                 ' 18s".
-                Dim totaltime As Double = (((fpsd) - (result_left(0))) / (fpsf))
-                Dim Hour2 As String = Int(totaltime \ 3600) Mod 60
-                Dim Minute2 As String = Int(totaltime \ 60) Mod 60
+                Dim secondesrestantes As Double = (((imagestotales) - (champsframe(0))) / (fpsf))
+                Dim Hour2 As String = Int(secondesrestantes \ 3600) Mod 60
+                Dim Minute2 As String = Int(secondesrestantes \ 60) Mod 60
 
                 ' Hours and minutes are shown only from 1 upward. The hour figure wraps at 60.
                 If (Hour2) > 1 Or (Hour2) = 1 Then
@@ -316,7 +316,7 @@ Partial Public Class Form1
                     Minute2 = Nothing
                 End If
 
-                Dim Second2 As String = Int(totaltime) Mod 60
+                Dim Second2 As String = Int(secondesrestantes) Mod 60
 
                 ' Seconds go negative once the frame count passes the 25 fps estimate, and are
                 ' then left blank.
@@ -358,18 +358,18 @@ Partial Public Class Form1
 
         Do
             Dim sortie As StreamReader = objburn.StandardOutput
-            Dim avance As String = sortie.ReadLine()
-            ffmpeg.Text = avance
-            If avance = Nothing Then
+            Dim ligne As String = sortie.ReadLine()
+            ffmpeg.Text = ligne
+            If ligne = Nothing Then
                 Return 0
             End If
 
             ' The first line naming a DVD drive wins. For a line of the form "1: ... DVD ...
             ' (E:)", disk is "1" and drive is "E:".
-            If avance.Contains("DVD") Or avance.Contains("dvd") Then
-                Dim lecteur1() As String = avance.Split(":")
+            If ligne.Contains("DVD") Or ligne.Contains("dvd") Then
+                Dim lecteur1() As String = ligne.Split(":")
                 disk = lecteur1(0)
-                Dim lecteur2() As String = avance.Split("(")
+                Dim lecteur2() As String = ligne.Split("(")
                 drive = lecteur2(1).Replace(")", "")
             End If
 
@@ -424,52 +424,52 @@ Partial Public Class Form1
         Me.cancel.Enabled = True
 
         Do
-            Dim sappement As StreamReader = objrip.StandardOutput
-            Dim keh As String = sappement.ReadLine()
-            ffmpeg.Text = keh
-            If keh = Nothing Then Continue Do
+            Dim lecteur As StreamReader = objrip.StandardOutput
+            Dim ligne As String = lecteur.ReadLine()
+            ffmpeg.Text = ligne
+            If ligne = Nothing Then Continue Do
 
             ' Reaching the muxing line sets 100 % and returns at once, without waiting for
             ' HandBrake to exit.
-            If keh.Contains("Muxing: this may take awhile...") Then
+            If ligne.Contains("Muxing: this may take awhile...") Then
                 Me.ProgressBar1.Value = 100
                 Me.Text = CStr(Me.ProgressBar1.Value) & "% - " & nom
                 Return 0
             End If
 
             ' Lines containing "Searching" are skipped for both the percentage and the ETA.
-            If Not keh.Contains("Searching") Then
-                If keh.Contains("Encoding:") Then
+            If Not ligne.Contains("Searching") Then
+                If ligne.Contains("Encoding:") Then
                     ' "Encoding: task 1 of 1, 45.67 %" gives " 45.67 ", then " 45" before the
                     ' dot. Only a numeric whole part updates the bar.
-                    Dim Percent1 As String = keh.Split(",")(1).Replace("%", "")
+                    Dim Percent1 As String = ligne.Split(",")(1).Replace("%", "")
                     Dim percent2() As String = Percent1.Split(".")
                     If IsNumeric(percent2(0)) Then
                         Me.ProgressBar1.Value = percent2(0)
                         Me.Text = CStr(Me.ProgressBar1.Value) & "% - " & nom
                     End If
                 End If
-                If keh.Contains("ETA") Then
+                If ligne.Contains("ETA") Then
                     ' Splitting on "E" also breaks at the "E" of "Encoding", so index 2 holds
                     ' the ETA part. For "... avg 11.90 fps, ETA 00h12m34s)" the pieces below
                     ' are " 00", "12" and "34s", shown as "12min 34s".
-                    Dim fh1() As String = keh.Split("E")
-                    Dim gh As String = fh1(2).Replace("TA", "").Replace(")", "").Replace("h", ":").Replace("m", ":")
-                    Dim fh2() As String = gh.Split(":")
+                    Dim morceaux() As String = ligne.Split("E")
+                    Dim eta As String = morceaux(2).Replace("TA", "").Replace(")", "").Replace("h", ":").Replace("m", ":")
+                    Dim champseta() As String = eta.Split(":")
                     Dim Hour As String
                     Dim Minute As String
-                    If fh2(0).Contains("00") Then
+                    If champseta(0).Contains("00") Then
                         Hour = Nothing
                     Else
-                        Hour = fh2(0) & "h "
+                        Hour = champseta(0) & "h "
                     End If
-                    If fh2(1).Contains("00") And fh2(0).Contains("00") Then
+                    If champseta(1).Contains("00") And champseta(0).Contains("00") Then
                         Minute = Nothing
                     Else
-                        Minute = fh2(1) & "min "
+                        Minute = champseta(1) & "min "
                     End If
                     tempsrestant.Visible = True
-                    tempsrestant.Text = ("Temps restant : " & Hour & Minute & fh2(2))
+                    tempsrestant.Text = ("Temps restant : " & Hour & Minute & champseta(2))
                 End If
             End If
         Loop Until objrip.HasExited = True
@@ -490,20 +490,20 @@ Partial Public Class Form1
         Me.cancel.Enabled = True
 
         Do
-            Dim sordu As StreamReader = objripcd.StandardError
-            Dim kehlr As String = sordu.ReadLine()
-            ffmpeg.Text = kehlr
-            If kehlr = Nothing Then Continue Do
+            Dim lecteur As StreamReader = objripcd.StandardError
+            Dim ligne As String = lecteur.ReadLine()
+            ffmpeg.Text = ligne
+            If ligne = Nothing Then Continue Do
 
-            If kehlr.Contains("tracks:") Then
-                Dim TRbase() As String = kehlr.Split(",")
-                MsgBox(TRbase(0).IndexOf("tracks"))
+            If ligne.Contains("tracks:") Then
+                Dim champspistes() As String = ligne.Split(",")
+                MsgBox(champspistes(0).IndexOf("tracks"))
 
             End If
-            If kehlr.Contains("%") Then
+            If ligne.Contains("%") Then
                 ' The text before "%" must be a whole number, so " 45%" sets 45.
-                Dim RipBase() As String = kehlr.Split("%")
-                Me.ProgressBar1.Value = RipBase(0)
+                Dim champspourcent() As String = ligne.Split("%")
+                Me.ProgressBar1.Value = champspourcent(0)
                 Me.Text = CStr(Me.ProgressBar1.Value) & "% - " & nom
             End If
 
@@ -579,14 +579,14 @@ Partial Public Class Form1
 
         Do
             Dim sortie As StreamReader = objburn.StandardOutput
-            Dim bu As String = sortie.ReadLine()
-            ffmpeg.Text = bu
-            If bu = Nothing Then
+            Dim ligne As String = sortie.ReadLine()
+            ffmpeg.Text = ligne
+            If ligne = Nothing Then
                 Exit Do
             End If
 
-            If bu.Contains("%") Then
-                Dim Percent1() As String = bu.Split("%")
+            If ligne.Contains("%") Then
+                Dim Percent1() As String = ligne.Split("%")
                 Me.ProgressBar1.Value = Percent1(0)
                 Me.Text = Percent1(0) & "% - " & nom
                 ' At 100 % the disc is still being finalised until the process exits.
@@ -631,8 +631,8 @@ Partial Public Class Form1
                 End If
                 If infosdl.Contains("bad username or password") Then
                     ' Only "No" cancels. "Yes" keeps reading the log.
-                    Dim theRes As String = MessageBox.Show("Voulez-vous continuer ?", "Compte non valide", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
-                    If theRes = Windows.Forms.DialogResult.No Then
+                    Dim reponse As DialogResult = MessageBox.Show("Voulez-vous continuer ?", "Compte non valide", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                    If reponse = Windows.Forms.DialogResult.No Then
                         cancelled = True
                         Exit Do
                     End If
@@ -710,17 +710,17 @@ Partial Public Class Form1
                         Me.Text = Percent & "% - " & nom
                         ' For "ETA 01:12" the splits give "TA 01" and "12", shown as " 01min
                         ' 12s". A "00" minute is left out.
-                        Dim fh1() As String = infosdl.Split("E")
-                        Dim fh As String = fh1(1)
-                        Dim fh2() As String = fh.Split(":")
+                        Dim morceaux() As String = infosdl.Split("E")
+                        Dim eta As String = morceaux(1)
+                        Dim champseta() As String = eta.Split(":")
                         Me.tempsrestant.Visible = True
                         Dim Minute As String
-                        If fh2(0).Contains("00") Then
+                        If champseta(0).Contains("00") Then
                             Minute = Nothing
                         Else
-                            Minute = fh2(0).Replace("TA", "") & "min "
+                            Minute = champseta(0).Replace("TA", "") & "min "
                         End If
-                        tempsrestant.Text = ("Temps restant : " & Minute & fh2(1) & "s")
+                        tempsrestant.Text = ("Temps restant : " & Minute & champseta(1) & "s")
                     End If
                 End If
 

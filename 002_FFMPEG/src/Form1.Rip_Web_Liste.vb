@@ -31,18 +31,17 @@ Partial Public Class Form1
         savefilevideo.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
         savefilevideo.Title = "Sauvegarde fichier"
         savefilevideo.Filter = "Tous les fichiers|*.*"
-        Dim destination As String
+        Dim destfinale As String
         If Me.Invoke(Function() savefilevideo.ShowDialog()) = DialogResult.OK Then
             ' ".mp4" is always appended to the chosen name, so the existence check below tests the
             ' name with that suffix.
-            destination = savefilevideo.FileName & ".mp4"
+            destfinale = savefilevideo.FileName & ".mp4"
         Else
             cancelled = True
             Exit Sub
         End If
-        Dim destinationname As String = destination
-        If File.Exists(destination) Then
-            Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & destinationname & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+        If File.Exists(destfinale) Then
+            Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & destfinale & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
             If reponse = DialogResult.No Then
                 cancelled = True
                 Exit Sub
@@ -65,7 +64,7 @@ Partial Public Class Form1
         End If
         ' When trim is Nothing, the concatenation adds an empty string, so the command line simply
         ' ends after the output path.
-        Dim arguments As String = "-i """ & sourcereadvideo & """ --deinterlace=0:-1:0 -t 1 -e x264 -b 20000 -f mp4 -E copy:aac -o """ & destination & """" & trim & ""
+        Dim arguments As String = "-i """ & sourcereadvideo & """ --deinterlace=0:-1:0 -t 1 -e x264 -b 20000 -f mp4 -E copy:aac -o """ & destfinale & """" & trim & ""
         point()
         objrip.StartInfo.Arguments = arguments
         boxencode.Text = "DVD en cours : " & source
@@ -73,11 +72,11 @@ Partial Public Class Form1
             ripdvd()
             If cancelled = True Then
                 ' A cancelled rip deletes the partial output file, when there is one.
-                If File.Exists(destination) Then My.Computer.FileSystem.DeleteFile(destination)
+                If File.Exists(destfinale) Then My.Computer.FileSystem.DeleteFile(destfinale)
                 Exit Sub
             End If
         Catch
-            If File.Exists(destination) Then My.Computer.FileSystem.DeleteFile(destination)
+            If File.Exists(destfinale) Then My.Computer.FileSystem.DeleteFile(destfinale)
             cancelled = True
             MessageBox.Show("Problème de récupération", "Erreur DVD", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
@@ -99,12 +98,12 @@ Partial Public Class Form1
         Loop Until check = True
         If cancelled = True Then Exit Sub
         Dim destdir As String = dest.Text
-        Dim subtemp As New DirectoryInfo(destdir)
+        Dim infodest As New DirectoryInfo(destdir)
         Dim nomtravail As String = Explorateur.nomtemp(destdir)
-        subtemp.CreateSubdirectory(nomtravail)
-        Dim subtemp2 As New DirectoryInfo(destdir & "\" & nomtravail & "\")
+        infodest.CreateSubdirectory(nomtravail)
+        Dim infotemp As New DirectoryInfo(destdir & "\" & nomtravail & "\")
         ' This assignment replaces any other attributes of the folder with Hidden alone.
-        subtemp2.Attributes = FileAttributes.Hidden
+        infotemp.Attributes = FileAttributes.Hidden
         boxencode.Text = "CD en cours : " & drive
         Try
             ' This runs in two passes with the same process object. The first runs with -J, and
@@ -120,9 +119,9 @@ Partial Public Class Form1
             End If
             ' Tracks reach the destination only after the whole rip has finished. MoveFile throws
             ' if a file of the same name is already there, which sends control to the Catch.
-            For Each s As String In Directory.GetFiles(destdir & "\" & nomtravail & "\")
-                Dim source As String = System.IO.Path.GetFileName(s)
-                My.Computer.FileSystem.MoveFile(s, destdir & "\" & source)
+            For Each piste As String In Directory.GetFiles(destdir & "\" & nomtravail & "\")
+                Dim nompiste As String = System.IO.Path.GetFileName(piste)
+                My.Computer.FileSystem.MoveFile(piste, destdir & "\" & nompiste)
             Next
         Catch : My.Computer.FileSystem.DeleteDirectory(destdir & "\" & nomtravail & "\", FileIO.DeleteDirectoryOption.DeleteAllContents)
             cancelled = True
@@ -153,19 +152,19 @@ Partial Public Class Form1
             Dim webnamefinal As String = destdir & "\" & webname.Replace("""", "")
             Dim webnameshort As String = webname.Replace("""", "")
             ''* Création dossier temporaire
-            Dim subtemp2 As New DirectoryInfo(destdir)
+            Dim infodest As New DirectoryInfo(destdir)
             Dim nomtravail As String = Explorateur.nomtemp(destdir)
-            subtemp2.CreateSubdirectory(nomtravail)
-            Dim subtempdir As String = destdir & "\" & nomtravail & "\"
-            Dim subtemp As New DirectoryInfo(subtempdir)
-            subtemp.Attributes = FileAttributes.Hidden
+            infodest.CreateSubdirectory(nomtravail)
+            Dim dossiertemp As String = destdir & "\" & nomtravail & "\"
+            Dim infotemp As New DirectoryInfo(dossiertemp)
+            infotemp.Attributes = FileAttributes.Hidden
             ' The download goes into the hidden temp folder and is moved out only once it
             ' succeeds. Cancelling or failing removes temp, so destdir is left untouched.
             Dim destinationtemp As String = destdir & "\" & nomtravail & "\" & webnameshort
             If File.Exists(webnamefinal) Then
                 Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & System.IO.Path.GetFileName(webnamefinal) & " existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If reponse = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(subtempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancelled = True
                     Exit Sub
                 ElseIf reponse = DialogResult.Yes Then
@@ -179,13 +178,13 @@ Partial Public Class Form1
                 Thread.Sleep(200)
                 tempsrestant.Visible = False
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(subtempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
             Catch
                 MessageBox.Show("Problème de téléchargement", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 cancelled = True
-                My.Computer.FileSystem.DeleteDirectory(subtempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 Exit Sub
             End Try
             ' Only the last extension is removed, e.g. "clip.webm" becomes "clip".
@@ -198,13 +197,13 @@ Partial Public Class Form1
                 boxencode.Text = "Conversion en mp3 en cours"
                 start()
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(subtempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
                 My.Computer.FileSystem.MoveFile(destinationtemp & ".mp3", destinationfinal)
                 ' Removing temp after the move also deletes the downloaded source file that was
                 ' converted.
-                My.Computer.FileSystem.DeleteDirectory(subtempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 ''*** Wav
             ElseIf Form6.wav = 1 Then
                 Dim destinationfinal As String = destdir & "\" & webnamefilename & ".wav"
@@ -213,15 +212,15 @@ Partial Public Class Form1
                 boxencode.Text = "Conversion en wav en cours"
                 start()
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(subtempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
                 My.Computer.FileSystem.MoveFile(destinationtemp & ".wav", destinationfinal)
-                My.Computer.FileSystem.DeleteDirectory(subtempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Else
                 Dim destinationfinal As String = destdir & "\" & webnameshort
                 My.Computer.FileSystem.MoveFile(destinationtemp, destinationfinal)
-                My.Computer.FileSystem.DeleteDirectory(subtempdir, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
             End If
         Else : cancelled = True
             Exit Sub
@@ -331,7 +330,7 @@ Partial Public Class Form1
         Next i
         ' Rebuilds the extension list from the current preset and list contents, which resets the
         ' filter for the next drop.
-        comboxbox2()
+        remplitfiltre()
     End Sub
     Private Sub dest_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dest.DragEnter
         If (e.Data.GetDataPresent(DataFormats.FileDrop) = True) Then
@@ -339,10 +338,10 @@ Partial Public Class Form1
         End If
     End Sub
     Private Sub dest_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dest.DragDrop
-        Dim s As String() = DirectCast(e.Data.GetData("FileDrop", True), String())
+        Dim chemins As String() = DirectCast(e.Data.GetData("FileDrop", True), String())
         ' Only the last dropped path stays in dest.
-        For Each ss As String In s
-            dest.Text = ss
+        For Each chemin As String In chemins
+            dest.Text = chemin
             CheckBox3.Checked = True
             CheckBox2.Checked = False
         Next
@@ -372,7 +371,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Locks the inputs during a job and resets the progress counter to 0.
     ''' </summary>
-    Function comboxbox()
+    Function verrouille()
         slash.Visible = True
         fencode.Visible = True
         fencode.Text = 0
@@ -386,7 +385,7 @@ Partial Public Class Form1
         dest.Enabled = False
         Return 0
     End Function
-    Function comboxbox2()
+    Function remplitfiltre()
         ' And binds tighter than Or, so each H.264 preset counts only when the list is not empty.
         ' Only then is the filter limited to .mp4 and .mov.
         If ComboBox1.Text = "H.264 (très bas débit)" And ListBox1.Items.Count > 0 Or ComboBox1.Text = "H.264 (bas débit)" And ListBox1.Items.Count > 0 Or ComboBox1.Text = "H.264 (débit standard)" And ListBox1.Items.Count > 0 Or ComboBox1.Text = "H.264 (très haut débit)" And ListBox1.Items.Count > 0 Or ComboBox1.Text = "H.264 (paramétrable)" And ListBox1.Items.Count > 0 Then
@@ -418,9 +417,9 @@ Partial Public Class Form1
             ' Set on every pass, but the value is always the number of selected items.
             Form5.ProgressBar1.Maximum = ListBox1.SelectedItems.Count
             Dim videoname As String = System.IO.Path.GetFileName(video)
-            Dim vd As String = "mediainfo """ & video & """"
-            Dim debug As String = "mediainfo """ & video & """ --Output=HTML"
-            objinfo.StartInfo.Arguments = vd
+            Dim commandeinfo As String = "mediainfo """ & video & """"
+            Dim commandehtml As String = "mediainfo """ & video & """ --Output=HTML"
+            objinfo.StartInfo.Arguments = commandeinfo
             ' A relative path, resolved against the process working directory.
             objinfo.StartInfo.FileName = "mediainfo\MediaInfo.exe"
             objinfo.StartInfo.UseShellExecute = False
@@ -430,8 +429,7 @@ Partial Public Class Form1
             objinfo.Start()
             Dim objstream As System.IO.StreamReader = objinfo.StandardOutput
             ' The whole output is read before the next process starts.
-            Dim strinfo As String = objstream.ReadToEnd()
-            Dim inforeturn As String = strinfo
+            Dim inforeturn As String = objstream.ReadToEnd()
             ' Text before the first occurrence of the file name is dropped. If the name is absent,
             ' IndexOf returns -1 and Substring throws.
             inforeturn = inforeturn.Substring(inforeturn.IndexOf(videoname))
@@ -448,7 +446,7 @@ Partial Public Class Form1
             Textbox1.Location = New Point(0, 0)
             Textbox1.Text = inforeturn
             mytabpage.Controls.Add(Textbox1)
-            objinfo2.StartInfo.Arguments = debug
+            objinfo2.StartInfo.Arguments = commandehtml
             objinfo2.StartInfo.FileName = "mediainfo\MediaInfo.exe"
             objinfo2.StartInfo.UseShellExecute = False
             objinfo2.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -456,15 +454,15 @@ Partial Public Class Form1
             objinfo2.StartInfo.CreateNoWindow = True
             objinfo2.Start()
             Dim objstream2 As System.IO.StreamReader = objinfo2.StandardOutput
-            Dim strinfodev As String = objstream2.ReadToEnd()
-            Dim debugstart As Integer = strinfodev.IndexOf("<head>")
-            Dim debugend As Integer = strinfodev.IndexOf("<head>", debugstart + 1)
-            debugend = strinfodev.IndexOf("<head>", debugend + 1)
-            Dim debugreturn As String = strinfodev.Substring(strinfodev.IndexOf("<head>") + (debugend - 10))
+            Dim sortiehtml As String = objstream2.ReadToEnd()
+            Dim premierhead As Integer = sortiehtml.IndexOf("<head>")
+            Dim suivanthead As Integer = sortiehtml.IndexOf("<head>", premierhead + 1)
+            suivanthead = sortiehtml.IndexOf("<head>", suivanthead + 1)
+            Dim pagehtml As String = sortiehtml.Substring(sortiehtml.IndexOf("<head>") + (suivanthead - 10))
             Dim mywebbrowser As New WebBrowser
-            mywebbrowser.Size = New Point(404, 303)
+            mywebbrowser.Size = New Size(404, 303)
             mywebbrowser.Location = New Point(0, 0)
-            mywebbrowser.DocumentText = debugreturn
+            mywebbrowser.DocumentText = pagehtml
             mytabpage.Controls.Add(mywebbrowser)
             Form5.ProgressBar1.Value += 1
             ' Show on an already visible form has no further effect, so calling it on each pass

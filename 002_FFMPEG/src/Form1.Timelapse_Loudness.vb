@@ -19,17 +19,16 @@ Partial Public Class Form1
         ' exception.
         Control.CheckForIllegalCrossThreadCalls = False
         Dim commande As String
-        Dim commande1 As String
+        Dim commande2 As String
         Dim filtercrop As String
         Dim framerate As String
         Dim pixels As String
         Dim debit As String
-        Dim reso As String
         Dim src As String
-        Dim dst As String
+        Dim dossierphotos As String
         Dim extension As String
-        Dim des As String
-        Dim pre As String
+        Dim dossierdest As String
+        Dim formatpixel As String
 
         objdata.StartInfo.Arguments = "-i " & Chr(34) & ListBox1.Items.Item(0) & Chr(34)
         data()
@@ -37,32 +36,29 @@ Partial Public Class Form1
         ' The photos are moved, not copied, into a "photos" subfolder and renamed in list order.
         ' This happens before any overwrite prompt, so declining a prompt still leaves them
         ' renamed there.
-        For Each Str1 As String In ListBox1.Items
-            src = Path.GetDirectoryName(Str1)
-            extension = Path.GetExtension(Str1)
-            Dim filename As String = Path.GetFileName(Str1)
+        For Each photo As String In ListBox1.Items
+            src = Path.GetDirectoryName(photo)
+            extension = Path.GetExtension(photo)
+            Dim filename As String = Path.GetFileName(photo)
             numerophoto = numerophoto + 1
-            Dim ln As String = Format(numerophoto, "000000")
-            ' Replacing the whole name with itself means this always yields just the counter plus
-            ' the original extension.
-            Dim dstfilename As String = filename.Replace(filename, ln & extension)
+            Dim numero As String = Format(numerophoto, "000000")
+            Dim dstfilename As String = numero & extension
             Dim di As New IO.DirectoryInfo(src)
             di.CreateSubdirectory("photos")
-            dst = src & "\photos\"
+            dossierphotos = src & "\photos\"
             Dim srcfilename As String = src & "\" & filename
-            Dim dstfile As String = dst & dstfilename
+            Dim dstfile As String = dossierphotos & dstfilename
             My.Computer.FileSystem.MoveFile(srcfilename, dstfile, True)
         Next
 
         Dim premier As String = ListBox1.Items.Item(0)
         If CheckBox3.Checked = True Then
-            des = dest.Text
+            dossierdest = dest.Text
         Else
-            des = Path.GetDirectoryName(premier)
-            dest.Text = des
+            dossierdest = Path.GetDirectoryName(premier)
+            dest.Text = dossierdest
         End If
 
-        Dim fnamesrc As String = Path.GetFileName(premier)
         Dim dirsrc As String = Path.GetDirectoryName(premier)
         Dim extsrc As String = Path.GetExtension(premier)
         Dim sourcephotos As String = dirsrc & "\photos\"
@@ -74,9 +70,9 @@ Partial Public Class Form1
 
         ' When no colour setting is given, the output falls back to yuv420p.
         If Form2.color = Nothing Then
-            pre = "-pix_fmt yuv420p"
+            formatpixel = "-pix_fmt yuv420p"
         Else
-            pre = Form2.color
+            formatpixel = Form2.color
         End If
 
         ' Auto mode ignores the settings form and uses fixed values: 1920x1080, 30000 kbit/s and
@@ -105,8 +101,6 @@ Partial Public Class Form1
             End If
         End If
 
-        reso = Form2.pixels
-
         If Form2.croped <> Nothing Or Form2.widescreen <> Nothing Then
             ' ffmpeg reads these four fields as width, height, x and y. Since x is always 0, the
             ' crop keeps the left edge and croppixels sets the vertical offset.
@@ -117,49 +111,49 @@ Partial Public Class Form1
 
         If Form2.compression = 1 Then
             If Form2.pass <> Nothing Then
-                If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then
-                    Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse_2pass.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
-                    If msgbox = DialogResult.No Then
+                If File.Exists(dossierdest & "\" & "Timelapse_2pass.mp4") Then
+                    Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse_2pass.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                    If reponse = DialogResult.No Then
                         cancelled = True
                         numerophoto = 0
                         Exit Sub
-                    ElseIf msgbox = DialogResult.Yes Then
+                    ElseIf reponse = DialogResult.Yes Then
                         cancelled = False
                     End If
                 End If
                 ' Both passes write the same file with -y, so the pass 2 result replaces the pass
                 ' 1 output. -an drops audio, and the bitrate is in kbit/s.
-                commande = "-r " & framerate & " -i " & Chr(34) & srcphoto & Chr(34) & " -pass 1" & pixels & " -vcodec libx264 -b:v " & debit & "k " & pre & filtercrop & " -an -y " & Chr(34) & des & "\" & "Timelapse_2pass.mp4" & Chr(34)
-                commande1 = "-r " & framerate & " -i " & Chr(34) & srcphoto & Chr(34) & " -pass 2" & pixels & " -vcodec libx264 -b:v " & debit & "k " & pre & filtercrop & " -an -y " & Chr(34) & des & "\" & "Timelapse_2pass.mp4" & Chr(34)
+                commande = "-r " & framerate & " -i " & Chr(34) & srcphoto & Chr(34) & " -pass 1" & pixels & " -vcodec libx264 -b:v " & debit & "k " & formatpixel & filtercrop & " -an -y " & Chr(34) & dossierdest & "\" & "Timelapse_2pass.mp4" & Chr(34)
+                commande2 = "-r " & framerate & " -i " & Chr(34) & srcphoto & Chr(34) & " -pass 2" & pixels & " -vcodec libx264 -b:v " & debit & "k " & formatpixel & filtercrop & " -an -y " & Chr(34) & dossierdest & "\" & "Timelapse_2pass.mp4" & Chr(34)
             Else
-                If File.Exists(des & "\" & "Timelapse.mp4") Then
-                    Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
-                    If msgbox = DialogResult.No Then
+                If File.Exists(dossierdest & "\" & "Timelapse.mp4") Then
+                    Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                    If reponse = DialogResult.No Then
                         cancelled = True
                         numerophoto = 0
                         Exit Sub
-                    ElseIf msgbox = DialogResult.Yes Then
+                    ElseIf reponse = DialogResult.Yes Then
                         cancelled = False
                     End If
                 End If
-                commande = "-r " & framerate & " -i " & Chr(34) & srcphoto & Chr(34) & pixels & " -vcodec libx264 -b:v " & debit & "k " & pre & filtercrop & " -an -y " & Chr(34) & des & "\" & "Timelapse.mp4" & Chr(34)
-                commande1 = Nothing
+                commande = "-r " & framerate & " -i " & Chr(34) & srcphoto & Chr(34) & pixels & " -vcodec libx264 -b:v " & debit & "k " & formatpixel & filtercrop & " -an -y " & Chr(34) & dossierdest & "\" & "Timelapse.mp4" & Chr(34)
+                commande2 = Nothing
             End If
         Else
-            If File.Exists(des & "\" & "Timelapse.avi") Then
-                Dim msgbox As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse.avi existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
-                If msgbox = DialogResult.No Then
+            If File.Exists(dossierdest & "\" & "Timelapse.avi") Then
+                Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier Timelapse.avi existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                If reponse = DialogResult.No Then
                     cancelled = True
                     numerophoto = 0
                     Exit Sub
-                ElseIf msgbox = DialogResult.Yes Then
+                ElseIf reponse = DialogResult.Yes Then
                     cancelled = False
                 End If
             End If
             ' The stream is copied unchanged, so size, crop, bitrate and pixel format do not apply
             ' to AVI output.
-            commande = "-r " & framerate & " -i " & Chr(34) & srcphoto & Chr(34) & " -vcodec copy -an -y " & Chr(34) & des & "\" & "Timelapse.avi" & Chr(34)
-            commande1 = Nothing
+            commande = "-r " & framerate & " -i " & Chr(34) & srcphoto & Chr(34) & " -vcodec copy -an -y " & Chr(34) & dossierdest & "\" & "Timelapse.avi" & Chr(34)
+            commande2 = Nothing
         End If
 
         Try
@@ -174,15 +168,15 @@ Partial Public Class Form1
                 If cancelled = True Then
                     numerophoto = 0
                     fencode.Text = 0
-                    If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
+                    If File.Exists(dossierdest & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & "Timelapse_2pass.mp4")
                     Exit Sub
                 End If
-                objProcess.StartInfo.Arguments = commande1
+                objProcess.StartInfo.Arguments = commande2
                 start()
                 If cancelled = True Then
                     numerophoto = 0
                     fencode.Text = 0
-                    If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
+                    If File.Exists(dossierdest & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & "Timelapse_2pass.mp4")
                     Exit Sub
                 End If
             Else
@@ -192,9 +186,9 @@ Partial Public Class Form1
                     numerophoto = 0
                     fencode.Text = 0
                     If Form2.compression = 1 Then
-                        If File.Exists(des & "\" & "Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.mp4")
+                        If File.Exists(dossierdest & "\" & "Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & "Timelapse.mp4")
                     Else
-                        If File.Exists(des & "\" & "Timelapse.avi") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.avi")
+                        If File.Exists(dossierdest & "\" & "Timelapse.avi") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & "Timelapse.avi")
                     End If
                     Exit Sub
                 End If
@@ -210,12 +204,12 @@ Partial Public Class Form1
         Catch ex As Exception
             If Form2.compression = 1 Then
                 If Form2.pass <> Nothing Then
-                    If File.Exists(des & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse_2pass.mp4")
+                    If File.Exists(dossierdest & "\" & "Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & "Timelapse_2pass.mp4")
                 Else
-                    If File.Exists(des & "\" & "Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.mp4")
+                    If File.Exists(dossierdest & "\" & "Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & "Timelapse.mp4")
                 End If
             Else
-                If File.Exists(des & "\" & "Timelapse.avi") Then My.Computer.FileSystem.DeleteFile(des & "\" & "Timelapse.avi")
+                If File.Exists(dossierdest & "\" & "Timelapse.avi") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & "Timelapse.avi")
             End If
             MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
@@ -241,10 +235,10 @@ Partial Public Class Form1
     Private Sub Loudness_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Loudness.DoWork
         Dim commande As String
         Dim echec As Boolean
-        For Each Str1 As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
             Control.CheckForIllegalCrossThreadCalls = False
-            Dim src As String = Path.GetDirectoryName(Str1)
-            Dim filename As String = Path.GetFileName(Str1)
+            Dim src As String = Path.GetDirectoryName(fichier)
+            Dim filename As String = Path.GetFileName(fichier)
             Dim di As New IO.DirectoryInfo(src)
             ' Each source folder gets a hidden temp folder that is deleted on every exit path,
             ' along with anything else inside it.
@@ -253,27 +247,27 @@ Partial Public Class Form1
             Dim dirtemp As String = src & "\" & nomtravail & "\"
             Dim fileatt As DirectoryInfo = New DirectoryInfo(dirtemp)
             fileatt.Attributes = FileAttributes.Hidden
-            Dim dstfile As String = dirtemp & filename & ".webm"
-            Dim fnamesrc As String = Path.GetFileNameWithoutExtension(filename)
+            Dim sortietemp As String = dirtemp & filename & ".webm"
+            Dim nomsansext As String = Path.GetFileNameWithoutExtension(filename)
             ' This path is only used for the existence check; the file is written only where the
             ' save dialog points.
-            Dim destination As String = src & "\" & fnamesrc & "_loudness.webm"
-            Dim dst As String = src & "\" & nomtravail & "\" & filename
-            Dim time As String
+            Dim destfinale As String = src & "\" & nomsansext & "_loudness.webm"
+            Dim basetemp As String = src & "\" & nomtravail & "\" & filename
+            Dim decoupe As String
             ' A duration (-t) is added only when all four start fields and all four length fields
             ' are set. Length alone is ignored, and start alone gives a seek with no duration.
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                time = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
             Else
                 If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-                    time = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+                    decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
                 Else
-                    time = Nothing
+                    decoupe = Nothing
                 End If
             End If
 
-            If File.Exists(destination) Then
-                Dim msg As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & fnamesrc & "_loudness.webm existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+            If File.Exists(destfinale) Then
+                Dim msg As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_loudness.webm existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If msg = DialogResult.No Then
                     ' Answering No ends the whole loop, so the remaining files are not analysed.
                     My.Computer.FileSystem.DeleteDirectory(dirtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -284,7 +278,7 @@ Partial Public Class Form1
                 End If
             End If
 
-            commande = " -threads 8 -i " & Chr(34) & Str1 & Chr(34) & time & " -filter_complex ebur128=video=1 -y " & Chr(34) & dst & Chr(34) & ".webm"
+            commande = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & decoupe & " -filter_complex ebur128=video=1 -y " & Chr(34) & basetemp & Chr(34) & ".webm"
 
             Try
                 point()
@@ -296,11 +290,9 @@ Partial Public Class Form1
                     Exit Sub
                 End If
 
-                ' MessageBox.Show returns a DialogResult, which is stored here as its number in
-                ' text. DialogResult.Yes is 6, so the test below converts back and means "Yes".
-                Dim msgboxloud As String = MessageBox.Show("Voulez-vous sauvegarder le résultat ?", "Analyse terminée", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                Dim msgboxloud As DialogResult = MessageBox.Show("Voulez-vous sauvegarder le résultat ?", "Analyse terminée", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
-                If msgboxloud = 6 Then
+                If msgboxloud = DialogResult.Yes Then
 
                     Dim save As New SaveFileDialog()
                     save.RestoreDirectory = True
@@ -314,10 +306,10 @@ Partial Public Class Form1
 
                         ' ".webm" is always appended, so a typed name of "out.webm" becomes
                         ' "out.webm.webm".
-                        destination = save.FileName & ".webm"
+                        destfinale = save.FileName & ".webm"
 
                         'On copie ou déplace le fichier
-                        My.Computer.FileSystem.MoveFile(dstfile, destination, True)
+                        My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
 
                         My.Computer.FileSystem.DeleteDirectory(dirtemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
