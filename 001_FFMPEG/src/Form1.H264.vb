@@ -15,9 +15,9 @@ Partial Public Class Form1
         For Each item As String In ListBox1.Items
 
             Dim fileframe As String
-            Dim outdestframe As String
-            Dim outrep As String
-            Dim mp4 As String
+            Dim nomfichier As String
+            Dim dossiertemp As String
+            Dim sortietemp As String
 
             ' Lets this worker thread read and write ListBox1, dest, boxencode and the check boxes
             ' directly. With the check left on, a debug run raises InvalidOperationException on
@@ -39,7 +39,7 @@ Partial Public Class Form1
                 Loop While framedata.IsBusy
             End If
 
-            Dim inputpath As String
+            Dim basetemp As String
 
             Dim destdirectory As String
             Dim h264dest As String
@@ -54,32 +54,32 @@ Partial Public Class Form1
                 dest.Text = destdirectory
             End If
 
-            outdestframe = Path.GetFileName(item)
+            nomfichier = Path.GetFileName(item)
 
-            Dim ApplicationPath As New DirectoryInfo(destdirectory)
+            Dim infodest As New DirectoryInfo(destdirectory)
 
             ' A new working folder is needed on every pass because each way out of the loop body
             ' deletes it; its name is one that no folder holds yet.
             Dim nomtravail As String = Explorateur.nomtemp(destdirectory)
-            ApplicationPath.CreateSubdirectory(nomtravail)
+            infodest.CreateSubdirectory(nomtravail)
 
-            outrep = destdirectory & "\" & nomtravail & "\"
+            dossiertemp = destdirectory & "\" & nomtravail & "\"
 
-            Dim tempdir = New DirectoryInfo(outrep)
+            Dim tempdir = New DirectoryInfo(dossiertemp)
 
             ' Assigning Attributes replaces all of them, leaving the folder with Hidden alone.
             tempdir.Attributes = System.IO.FileAttributes.Hidden
 
-            ' FFmpeg writes to inputpath plus ".mp4", which is this same path: D:\v\clip.avi gives
+            ' FFmpeg writes to basetemp plus ".mp4", which is this same path: D:\v\clip.avi gives
             ' D:\v\temp\clip.avi.mp4.
-            mp4 = outrep & outdestframe & ".mp4"
+            sortietemp = dossiertemp & nomfichier & ".mp4"
 
             ' Drops the extension, whatever its length: "clip.avi" and "clip.mpeg" give "clip".
-            Dim filefname As String = System.IO.Path.GetFileNameWithoutExtension(outdestframe)
+            Dim nomsansext As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
 
-            h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
+            h264dest = destdirectory & "\" & nomsansext & "_H.264.mp4"
 
-            inputpath = destdirectory & "\" & nomtravail & "\" & outdestframe
+            basetemp = destdirectory & "\" & nomtravail & "\" & nomfichier
 
             Dim pixfmt As String
             Dim yadif As String
@@ -96,11 +96,11 @@ Partial Public Class Form1
 
             'vérification de l'existence du fichier de destination
             If File.Exists(h264dest) Then
-                Dim result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & filefname & "_H.264.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                Dim result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_H.264.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If result = DialogResult.No Then
                     ' Answering No ends the whole batch, not only this file: the temp folder is
                     ' removed, cancel is clicked and the loop exits.
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
                     Exit Sub
                 ElseIf result = DialogResult.Yes Then
@@ -110,17 +110,17 @@ Partial Public Class Form1
 
             ' -y lets FFmpeg overwrite a leftover temp file without prompting. The real
             ' destination is replaced only by the move below.
-            Dim fileMP4 As String = " -threads 8 -i """ & item & """" & yadif & " -acodec mp3 -b:a 256k -vcodec libx264 -b:v 8000k " & pixfmt & " -y """ & inputpath & """" & ".mp4"
+            Dim commande As String = " -threads 8 -i """ & item & """" & yadif & " -acodec mp3 -b:a 256k -vcodec libx264 -b:v 8000k " & pixfmt & " -y """ & basetemp & """" & ".mp4"
             Try
-                boxencode.Text = "Fichier en cours : " & outdestframe
+                boxencode.Text = "Fichier en cours : " & nomfichier
 
-                objProcess.StartInfo.Arguments = fileMP4
+                objProcess.StartInfo.Arguments = commande
 
                 start()
                 ' cancelled is read only after start() returns. When it is set, the temp output is
                 ' discarded and the remaining files are skipped.
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 Else
                     If CheckBox2.Checked = True Then
@@ -133,14 +133,14 @@ Partial Public Class Form1
 
                     ' Overwrite is True because any existing destination was already confirmed
                     ' above.
-                    My.Computer.FileSystem.MoveFile(mp4, h264dest, True)
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.MoveFile(sortietemp, h264dest, True)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                 End If
 
             Catch
                 ' Any exception in the block lands here. The file is abandoned, its temp folder
                 ' removed, and the loop goes on to the next item.
-                My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                 'Ici on attrape l'erreur généré posiblement par ffmpeg
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
@@ -167,9 +167,9 @@ Partial Public Class Form1
         For Each item As String In ListBox1.Items
 
             Dim fileframe As String
-            Dim outdestframe As String
-            Dim outrep As String
-            Dim mp4 As String
+            Dim nomfichier As String
+            Dim dossiertemp As String
+            Dim sortietemp As String
 
             Form1.CheckForIllegalCrossThreadCalls = False
             fileframe = "-i """ & item & """ -show_frames"
@@ -184,7 +184,7 @@ Partial Public Class Form1
                 Loop While framedata.IsBusy
             End If
 
-            Dim inputpath As String
+            Dim basetemp As String
 
             Dim destdirectory As String
             Dim h264dest As String
@@ -197,26 +197,26 @@ Partial Public Class Form1
                 dest.Text = destdirectory
             End If
 
-            outdestframe = Path.GetFileName(item)
+            nomfichier = Path.GetFileName(item)
 
-            Dim ApplicationPath As New DirectoryInfo(destdirectory)
+            Dim infodest As New DirectoryInfo(destdirectory)
 
             Dim nomtravail As String = Explorateur.nomtemp(destdirectory)
-            ApplicationPath.CreateSubdirectory(nomtravail)
+            infodest.CreateSubdirectory(nomtravail)
 
-            outrep = destdirectory & "\" & nomtravail & "\"
+            dossiertemp = destdirectory & "\" & nomtravail & "\"
 
-            Dim tempdir = New DirectoryInfo(outrep)
+            Dim tempdir = New DirectoryInfo(dossiertemp)
 
             tempdir.Attributes = System.IO.FileAttributes.Hidden
 
-            mp4 = outrep & outdestframe & ".mp4"
+            sortietemp = dossiertemp & nomfichier & ".mp4"
 
-            Dim filefname As String = System.IO.Path.GetFileNameWithoutExtension(outdestframe)
+            Dim nomsansext As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
 
-            h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
+            h264dest = destdirectory & "\" & nomsansext & "_H.264.mp4"
 
-            inputpath = destdirectory & "\" & nomtravail & "\" & outdestframe
+            basetemp = destdirectory & "\" & nomtravail & "\" & nomfichier
 
             Dim pixfmt As String
             Dim yadif As String
@@ -229,9 +229,9 @@ Partial Public Class Form1
 
             'vérification de l'existence du fichier de destination
             If File.Exists(h264dest) Then
-                Dim result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & filefname & "_H.264.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                Dim result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_H.264.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
                     Exit Sub
                 ElseIf result = DialogResult.Yes Then
@@ -239,15 +239,15 @@ Partial Public Class Form1
                 End If
             End If
 
-            Dim fileMP4 As String = " -threads 8 -i """ & item & """" & yadif & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 20000k " & pixfmt & " -y """ & inputpath & """" & ".mp4"
+            Dim commande As String = " -threads 8 -i """ & item & """" & yadif & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 20000k " & pixfmt & " -y """ & basetemp & """" & ".mp4"
             Try
-                boxencode.Text = "Fichier en cours : " & outdestframe
+                boxencode.Text = "Fichier en cours : " & nomfichier
 
-                objProcess.StartInfo.Arguments = fileMP4
+                objProcess.StartInfo.Arguments = commande
 
                 start()
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 Else
                     If CheckBox2.Checked = True Then
@@ -256,12 +256,12 @@ Partial Public Class Form1
                         Explorateur.ouvrir(item)
                     End If
 
-                    My.Computer.FileSystem.MoveFile(mp4, h264dest, True)
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.MoveFile(sortietemp, h264dest, True)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                 End If
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                 'Ici on attrape l'erreur généré posiblement par ffmpeg
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
@@ -284,9 +284,9 @@ Partial Public Class Form1
         For Each item As String In ListBox1.Items
 
             Dim fileframe As String
-            Dim outdestframe As String
-            Dim outrep As String
-            Dim mp4 As String
+            Dim nomfichier As String
+            Dim dossiertemp As String
+            Dim sortietemp As String
 
             Form1.CheckForIllegalCrossThreadCalls = False
             fileframe = "-i """ & item & """ -show_frames"
@@ -301,7 +301,7 @@ Partial Public Class Form1
                 Loop While framedata.IsBusy
             End If
 
-            Dim inputpath As String
+            Dim basetemp As String
 
             Dim destdirectory As String
             Dim h264dest As String
@@ -314,26 +314,26 @@ Partial Public Class Form1
                 dest.Text = destdirectory
             End If
 
-            outdestframe = Path.GetFileName(item)
+            nomfichier = Path.GetFileName(item)
 
-            Dim ApplicationPath As New DirectoryInfo(destdirectory)
+            Dim infodest As New DirectoryInfo(destdirectory)
 
             Dim nomtravail As String = Explorateur.nomtemp(destdirectory)
-            ApplicationPath.CreateSubdirectory(nomtravail)
+            infodest.CreateSubdirectory(nomtravail)
 
-            outrep = destdirectory & "\" & nomtravail & "\"
+            dossiertemp = destdirectory & "\" & nomtravail & "\"
 
-            Dim tempdir = New DirectoryInfo(outrep)
+            Dim tempdir = New DirectoryInfo(dossiertemp)
 
             tempdir.Attributes = System.IO.FileAttributes.Hidden
 
-            mp4 = outrep & outdestframe & ".mp4"
+            sortietemp = dossiertemp & nomfichier & ".mp4"
 
-            Dim filefname As String = System.IO.Path.GetFileNameWithoutExtension(outdestframe)
+            Dim nomsansext As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
 
-            h264dest = destdirectory & "\" & filefname & "_H.264.mp4"
+            h264dest = destdirectory & "\" & nomsansext & "_H.264.mp4"
 
-            inputpath = destdirectory & "\" & nomtravail & "\" & outdestframe
+            basetemp = destdirectory & "\" & nomtravail & "\" & nomfichier
 
             Dim pixfmt As String
             Dim yadif As String
@@ -346,9 +346,9 @@ Partial Public Class Form1
 
             'vérification de l'existence du fichier de destination
             If File.Exists(h264dest) Then
-                Dim result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & filefname & "_H.264.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                Dim result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_H.264.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
                     Exit Sub
                 ElseIf result = DialogResult.Yes Then
@@ -356,15 +356,15 @@ Partial Public Class Form1
                 End If
             End If
 
-            Dim fileMP4 As String = " -threads 8 -i """ & item & """" & yadif & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 50000k " & pixfmt & " -y """ & inputpath & """" & ".mp4"
+            Dim commande As String = " -threads 8 -i """ & item & """" & yadif & " -acodec mp3 -b:a 320k -vcodec libx264 -b:v 50000k " & pixfmt & " -y """ & basetemp & """" & ".mp4"
             Try
-                boxencode.Text = "Fichier en cours : " & outdestframe
+                boxencode.Text = "Fichier en cours : " & nomfichier
 
-                objProcess.StartInfo.Arguments = fileMP4
+                objProcess.StartInfo.Arguments = commande
 
                 start()
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 Else
                     If CheckBox2.Checked = True Then
@@ -373,12 +373,12 @@ Partial Public Class Form1
                         Explorateur.ouvrir(item)
                     End If
 
-                    My.Computer.FileSystem.MoveFile(mp4, h264dest, True)
-                    My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.MoveFile(sortietemp, h264dest, True)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                 End If
 
             Catch
-                My.Computer.FileSystem.DeleteDirectory(outrep, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                 'Ici on attrape l'erreur généré posiblement par ffmpeg
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)

@@ -71,25 +71,25 @@ Partial Public Class Form1
             Dim nomtravail As String = Explorateur.nomtemp(dossier)
             di.CreateSubdirectory(nomtravail)
 
-            Dim Folder As String
+            Dim dossiertemp As String
 
-            Folder = dossier & "\" & nomtravail & "\"
+            dossiertemp = dossier & "\" & nomtravail & "\"
 
-            Dim MyFolderInfo As New DirectoryInfo(Folder)
+            Dim MyFolderInfo As New DirectoryInfo(dossiertemp)
 
             ' This replaces the folder's attributes with Hidden instead of adding to them.
             MyFolderInfo.Attributes = FileAttributes.Hidden
 
-            Dim minfichier As String
-            ' The encoder writes to myvideo & ".mp4", which is this same path, for example
-            ' temp\clip.avi.mp4. That file is moved to fichier once encoding finishes.
-            minfichier = Folder & fileName & ".mp4"
+            Dim sortietemp As String
+            ' The encoder writes to basetemp & ".mp4", which is this same path, for example
+            ' temp\clip.avi.mp4. That file is moved to destfinale once encoding finishes.
+            sortietemp = dossiertemp & fileName & ".mp4"
 
-            Dim videoname As String
+            Dim nomsansext As String
             ' The name without its extension: "clip.avi" gives "clip".
-            videoname = System.IO.Path.GetFileNameWithoutExtension(fileName)
+            nomsansext = System.IO.Path.GetFileNameWithoutExtension(fileName)
 
-            Dim myvideo As String = dossier & "\" & nomtravail & "\" & fileName
+            Dim basetemp As String = dossier & "\" & nomtravail & "\" & fileName
             Dim color As String
 
             If Form2.color = Nothing Then
@@ -97,15 +97,15 @@ Partial Public Class Form1
             Else
                 color = Form2.color
             End If
-            Dim dotcut As String
+            Dim decoupe As String
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                dotcut = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + " -t " + Form3.length1 + ":" + Form3.length2 + ":" + Form3.length3 + "." + Form3.length4 + ""
                 '[concat start/length]
             ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-                dotcut = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
+                decoupe = " -ss " + Form3.start1 + ":" + Form3.start2 + ":" + Form3.start3 + "." + Form3.start4 + ""
                 '[start]
             Else
-                dotcut = Nothing
+                decoupe = Nothing
             End If
 
             Dim yadif As String
@@ -120,13 +120,13 @@ Partial Public Class Form1
 
             End If
 
-            Dim source As String
+            Dim optiontaille As String
             ' Leaving out -s and the size keeps the source frame size.
             If Form2.source = 1 Then
-                source = Nothing
+                optiontaille = Nothing
                 pixels = Nothing
             Else
-                source = " -s "
+                optiontaille = " -s "
             End If
             Dim timecode1 As String = Form2.timecode1
             Dim timecode2 As String = Form2.timecode2
@@ -158,98 +158,97 @@ Partial Public Class Form1
 
             'si croped non vide et time déplacer
 
-            Dim timecodeh As String
+            Dim positiony As String
             If Form2.croped <> Nothing Then
                 ' This is the y position of the timecode. With h = 576 and lh = 20, cropped gives
                 ' 370.67 and uncropped gives 536.
-                timecodeh = "(h-lh)/1.5"
+                positiony = "(h-lh)/1.5"
                 Else
-                timecodeh = "h-(2*lh)"
+                positiony = "h-(2*lh)"
             End If
 
-            Dim vidéo As String
-            Dim vidéo2 As String
-            Dim fichier As String
+            Dim commande As String
+            Dim commande2 As String
+            Dim destfinale As String
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing And Form2.pass = Nothing Then
-                fichier = dossier & "\" & videoname & "_H.264_TC.mp4"
-                If File.Exists(fichier) Then
+                destfinale = dossier & "\" & nomsansext & "_H.264_TC.mp4"
+                If File.Exists(destfinale) Then
 
-                    Dim a As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " &
-                                                             videoname & "_H.264_TC.mp4" & " existe déjà",
+                    Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " &
+                                                             nomsansext & "_H.264_TC.mp4" & " existe déjà",
                                                              MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                     ' Return leaves the whole sub, so answering No skips this item and every item
                     ' still queued after it.
-                    If a = Windows.Forms.DialogResult.No Then
-            My.Computer.FileSystem.DeleteDirectory(Folder, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    If reponse = Windows.Forms.DialogResult.No Then
+            My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancel.PerformClick()
                         Return
-                    ElseIf a = Windows.Forms.DialogResult.Yes Then
-                        ' This converts 0 to False, clearing any earlier cancel so this item
-                        ' proceeds.
-                        cancelled = 0
+                    ElseIf reponse = Windows.Forms.DialogResult.Yes Then
+                        ' This clears any earlier cancel so this item proceeds.
+                        cancelled = False
                     End If
                 End If
 
                 ' The colons inside the timecode are escaped because drawtext uses ":" to separate
                 ' its options. r=25 counts frames at 25 per second. -y only overwrites the temp
                 ' file; the final file was confirmed above.
-                vidéo = " -threads 8 -i " & """" & item & """" & dotcut & source + pixels & " -acodec mp3 -b:a " & audio & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode=" & "'" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "'" & ": r=25: x=(w-tw)/2: y=" & timecodeh & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" + crop + yadif & """" & " -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & myvideo & """" & ".mp4"
-                vidéo2 = Nothing
+                commande = " -threads 8 -i " & """" & item & """" & decoupe & optiontaille + pixels & " -acodec mp3 -b:a " & audio & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode=" & "'" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "'" & ": r=25: x=(w-tw)/2: y=" & positiony & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" + crop + yadif & """" & " -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & basetemp & """" & ".mp4"
+                commande2 = Nothing
 
             ElseIf Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing And Form2.pass <> Nothing Then
-                fichier = dossier & "\" & videoname & "_H.264_TC_2pass.mp4"
-                If File.Exists(fichier) Then
+                destfinale = dossier & "\" & nomsansext & "_H.264_TC_2pass.mp4"
+                If File.Exists(destfinale) Then
 
-                    Dim b As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " &
-                                                             videoname & "_H.264_TC_2pass.mp4" & " existe déjà",
+                    Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " &
+                                                             nomsansext & "_H.264_TC_2pass.mp4" & " existe déjà",
                                                              MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
-                    If b = Windows.Forms.DialogResult.No Then
-            My.Computer.FileSystem.DeleteDirectory(Folder, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    If reponse = Windows.Forms.DialogResult.No Then
+            My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancel.PerformClick()
                         Return
-                    ElseIf b = Windows.Forms.DialogResult.Yes Then
-                        cancelled = 0
+                    ElseIf reponse = Windows.Forms.DialogResult.Yes Then
+                        cancelled = False
                     End If
                 End If
                 ' Both passes write the same temp file. Pass 2 overwrites the pass-1 output
                 ' through -y.
-                vidéo = " -threads 8 -i " & """" & item & """" & dotcut & source + pixels & " -pass 1" & " -acodec mp3 -b:a " & audio & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode=" & "'" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "'" & ": r=25: x=(w-tw)/2: y=" & timecodeh & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" + crop + yadif & """" & " -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & myvideo & """" & ".mp4"
-                vidéo2 = " -threads 8 -i " & """" & item & """" & dotcut & source + pixels & " -pass 2" & " -acodec mp3 -b:a " & audio & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode=" & "'" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "'" & ": r=25: x=(w-tw)/2: y=" & timecodeh & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" + crop + yadif & """" & " -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & myvideo & """" & ".mp4"
+                commande = " -threads 8 -i " & """" & item & """" & decoupe & optiontaille + pixels & " -pass 1" & " -acodec mp3 -b:a " & audio & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode=" & "'" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "'" & ": r=25: x=(w-tw)/2: y=" & positiony & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" + crop + yadif & """" & " -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & basetemp & """" & ".mp4"
+                commande2 = " -threads 8 -i " & """" & item & """" & decoupe & optiontaille + pixels & " -pass 2" & " -acodec mp3 -b:a " & audio & "k -vf " & """" & "drawtext=fontfile=arial.ttf: timecode=" & "'" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "'" & ": r=25: x=(w-tw)/2: y=" & positiony & ": fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" + crop + yadif & """" & " -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & basetemp & """" & ".mp4"
 
             ElseIf Form2.pass <> Nothing Then
-                fichier = dossier & "\" & videoname & "_H.264_2pass.mp4"
-                If File.Exists(fichier) Then
+                destfinale = dossier & "\" & nomsansext & "_H.264_2pass.mp4"
+                If File.Exists(destfinale) Then
 
-                    Dim a As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " &
-                                                             videoname & "_H.264_2pass.mp4" & " existe déjà",
+                    Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " &
+                                                             nomsansext & "_H.264_2pass.mp4" & " existe déjà",
                                                              MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
-                    If a = Windows.Forms.DialogResult.No Then
-            My.Computer.FileSystem.DeleteDirectory(Folder, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    If reponse = Windows.Forms.DialogResult.No Then
+            My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancel.PerformClick()
                         Return
-                    ElseIf a = Windows.Forms.DialogResult.Yes Then
-                        cancelled = 0
+                    ElseIf reponse = Windows.Forms.DialogResult.Yes Then
+                        cancelled = False
                     End If
                 End If
-                vidéo = " -threads 8 -i " & """" & item & """" & dotcut & " -pass 1" & source + pixels + yadif + crop & " -acodec mp3 -b:a " & audio & "k -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & myvideo & """" & ".mp4"
-                vidéo2 = " -threads 8 -i " & """" & item & """" & dotcut & " -pass 2" & source + pixels + yadif + crop & " -acodec mp3 -b:a " & audio & "k -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & myvideo & """" & ".mp4"
+                commande = " -threads 8 -i " & """" & item & """" & decoupe & " -pass 1" & optiontaille + pixels + yadif + crop & " -acodec mp3 -b:a " & audio & "k -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & basetemp & """" & ".mp4"
+                commande2 = " -threads 8 -i " & """" & item & """" & decoupe & " -pass 2" & optiontaille + pixels + yadif + crop & " -acodec mp3 -b:a " & audio & "k -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & basetemp & """" & ".mp4"
             Else
-                fichier = dossier & "\" & videoname & "_H.264.mp4"
-                If File.Exists(fichier) Then
+                destfinale = dossier & "\" & nomsansext & "_H.264.mp4"
+                If File.Exists(destfinale) Then
 
-                    Dim a As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " &
-                                                             videoname & "_H.264.mp4" & " existe déjà",
+                    Dim reponse As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " &
+                                                             nomsansext & "_H.264.mp4" & " existe déjà",
                                                              MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
-                    If a = Windows.Forms.DialogResult.No Then
-            My.Computer.FileSystem.DeleteDirectory(Folder, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    If reponse = Windows.Forms.DialogResult.No Then
+            My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancel.PerformClick()
                         Return
-                    ElseIf a = Windows.Forms.DialogResult.Yes Then
-                        cancelled = 0
+                    ElseIf reponse = Windows.Forms.DialogResult.Yes Then
+                        cancelled = False
                     End If
                 End If
-            vidéo = " -threads 8 -i " & """" & item & """" & dotcut & source + pixels + yadif + crop & " -acodec mp3 -b:a " & audio & "k -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & myvideo & """" & ".mp4"
-                vidéo2 = Nothing
+            commande = " -threads 8 -i " & """" & item & """" & decoupe & optiontaille + pixels + yadif + crop & " -acodec mp3 -b:a " & audio & "k -vcodec libx264 -b:v " & debit & "k " & color & " " & "-y " & """" & basetemp & """" & ".mp4"
+                commande2 = Nothing
             End If
 
 
@@ -257,7 +256,7 @@ Partial Public Class Form1
                 point()
                 boxencode.Text = "Fichier en cours : " + fileName
                 If Form2.pass <> Nothing Then
-                    objProcess.StartInfo.Arguments = vidéo
+                    objProcess.StartInfo.Arguments = commande
                     start()
                     ' The label text is converted to a number, decremented and stored back. This
                     ' happens only once per item, between the two passes.
@@ -266,19 +265,19 @@ Partial Public Class Form1
                     ' cancel.
                     If cancelled = True Then
 
-            My.Computer.FileSystem.DeleteDirectory(Folder, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+            My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                         Return
 
                     End If
-                    objProcess.StartInfo.Arguments = vidéo2
+                    objProcess.StartInfo.Arguments = commande2
                     start()
                 Else
-                    objProcess.StartInfo.Arguments = vidéo
+                    objProcess.StartInfo.Arguments = commande
                     start()
                 End If
                 If cancelled = True Then
 
-                    My.Computer.FileSystem.DeleteDirectory(Folder, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Return
 
                 End If
@@ -291,11 +290,11 @@ Partial Public Class Form1
                 End If
 
                 ' Overwrite is True because the user already agreed, or no file existed.
-                My.Computer.FileSystem.MoveFile(minfichier, fichier, True)
-            My.Computer.FileSystem.DeleteDirectory(Folder, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
+            My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch ex As Exception
         ' The error is reported and the loop moves on to the next item rather than stopping.
-        My.Computer.FileSystem.DeleteDirectory(Folder, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+        My.Computer.FileSystem.DeleteDirectory(dossiertemp, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
             End Try

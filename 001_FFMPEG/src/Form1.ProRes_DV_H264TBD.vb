@@ -20,40 +20,40 @@ Partial Public Class Form1
   ''' </summary>
   Private Sub proreshq_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles proreshq.DoWork
 
-    Dim data As String
+    Dim commande As String
 
-    For Each f As String In ListBox1.Items
+    For Each fichier As String In ListBox1.Items
       ' This is set before touching controls, because the loop reads ListBox1 and the check boxes
       ' and writes dest and boxencode from the worker thread.
       Control.CheckForIllegalCrossThreadCalls = False
-      Dim pp As String
+      Dim dossierdest As String
       If CheckBox3.Checked = True Then
-        pp = dest.Text
+        dossierdest = dest.Text
       Else
-        pp = System.IO.Path.GetDirectoryName(f)
+        dossierdest = System.IO.Path.GetDirectoryName(fichier)
         ' When no fixed destination is chosen, dest shows the folder of the file being processed,
         ' so after the batch it holds the last one.
-        dest.Text = pp
+        dest.Text = dossierdest
       End If
 
       ' Chemin d'accès au dossier
-      Dim dossier As String
+      Dim basetemp As String
 
       '' Nom de la vidéo source
-      Dim fichier As String
-      fichier = System.IO.Path.GetFileName(f)
+      Dim nomfichier As String
+      nomfichier = System.IO.Path.GetFileName(fichier)
 
       '' Création du dossier temporaire
-      Dim temp As System.IO.DirectoryInfo
-      temp = New System.IO.DirectoryInfo(pp)
+      Dim infodest As System.IO.DirectoryInfo
+      infodest = New System.IO.DirectoryInfo(dossierdest)
       ' The working folder takes a name that no folder holds yet, so a user's own temp folder is
       ' neither used nor deleted.
-      Dim nomtravail As String = Explorateur.nomtemp(pp)
-      temp.CreateSubdirectory(nomtravail)
+      Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+      infodest.CreateSubdirectory(nomtravail)
 
       Dim cacher As System.IO.DirectoryInfo
       Dim dossiertemp As String
-      dossiertemp = pp & "\" & nomtravail & "\"
+      dossiertemp = dossierdest & "\" & nomtravail & "\"
 
       ' Dossier temporaire caché
       cacher = New System.IO.DirectoryInfo(dossiertemp)
@@ -62,30 +62,30 @@ Partial Public Class Form1
       cacher.Attributes = vbHidden
 
       ' Chemin d'accès au fichier temp
-      Dim temps As String
-      temps = dossiertemp & fichier & ".mov"
+      Dim sortietemp As String
+      sortietemp = dossiertemp & nomfichier & ".mov"
 
       Dim fichiersansext As String
-      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
+      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(fichier)
 
       ' Chemin d'accès au fichier final
       Dim nomfin As String
-      nomfin = pp & "\" & fichiersansext & "_ProRes_422_HQ.mov"
+      nomfin = dossierdest & "\" & fichiersansext & "_ProRes_422_HQ.mov"
 
-      dossier = pp & "\" & nomtravail & "\" & fichier
+      basetemp = dossierdest & "\" & nomtravail & "\" & nomfichier
 
-      Dim encapointdsquot As String
+      Dim decoupe As String
 
       ' VB treats a String compared with Nothing as an empty string, so an empty field counts as
       ' unset. Start and length together give " -ss H:M:S.F -t H:M:S.F", a start alone gives only
       ' -ss, and otherwise nothing is added. For example, 00,01,30,5 gives " -ss 00:01:30.5".
       If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+        decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
 
       ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+        decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
       Else
-        encapointdsquot = Nothing
+        decoupe = Nothing
       End If
 
       ' Vérification de l'existance des fichiers
@@ -106,15 +106,15 @@ Partial Public Class Form1
       End If
 
 
-      ' The output path is pp\temp\<source name> plus ".mov", which matches temps. This match is
-      ' what lets MoveFile find it. For example, D:\rush\clip.avi is written to
+      ' The output path is dossierdest\temp\<source name> plus ".mov", which matches sortietemp.
+      ' This match is what lets MoveFile find it. For example, D:\rush\clip.avi is written to
       ' D:\rush\temp\clip.avi.mov and then moved to D:\rush\clip_ProRes_422_HQ.mov.
-      data = " -threads 8 -i " & Chr(34) & f & Chr(34) & encapointdsquot & " -vcodec prores -profile:v 3 -acodec pcm_s24le -y " & Chr(34) & dossier & Chr(34) & ".mov"
+      commande = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & decoupe & " -vcodec prores -profile:v 3 -acodec pcm_s24le -y " & Chr(34) & basetemp & Chr(34) & ".mov"
       Try
 
         point()
-        boxencode.Text = "Fichier en cours : " & fichier
-        objProcess.StartInfo.Arguments = data
+        boxencode.Text = "Fichier en cours : " & nomfichier
+        objProcess.StartInfo.Arguments = commande
         start()
 
 
@@ -126,19 +126,19 @@ Partial Public Class Form1
         End If
 
 
-        ' This opens the source file's folder, not pp, and it does so before the move. f is
-        ' reassigned only for the rest of this pass.
+        ' This opens the source file's folder, not dossierdest, and it does so before the move.
+        ' fichier is reassigned only for the rest of this pass.
         If CheckBox2.Checked = True Then
           Dim inputdir As System.IO.FileInfo
-          inputdir = My.Computer.FileSystem.GetFileInfo(f)
-          f = inputdir.DirectoryName
-          Explorateur.ouvrir(f)
+          inputdir = My.Computer.FileSystem.GetFileInfo(fichier)
+          fichier = inputdir.DirectoryName
+          Explorateur.ouvrir(fichier)
         End If
 
 
         ' Overwrite is True, which is the path the user approved with Yes. It also covers a file
         ' that appears during the encode.
-        My.Computer.FileSystem.MoveFile(temps, nomfin, True)
+        My.Computer.FileSystem.MoveFile(sortietemp, nomfin, True)
         My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
       Catch
@@ -168,62 +168,62 @@ Partial Public Class Form1
 
   Private Sub prores_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles prores.DoWork
 
-    Dim data As String
+    Dim commande As String
 
-    For Each f As String In ListBox1.Items
+    For Each fichier As String In ListBox1.Items
       Control.CheckForIllegalCrossThreadCalls = False
-      Dim pp As String
+      Dim dossierdest As String
       If CheckBox3.Checked = True Then
-        pp = dest.Text
+        dossierdest = dest.Text
       Else
-        pp = System.IO.Path.GetDirectoryName(f)
-        dest.Text = pp
+        dossierdest = System.IO.Path.GetDirectoryName(fichier)
+        dest.Text = dossierdest
       End If
 
 
       ' Chemin d'accès au dossier
-      Dim dossier As String
+      Dim basetemp As String
 
       '' Nom de la vidéo source
-      Dim fichier As String
-      fichier = System.IO.Path.GetFileName(f)
+      Dim nomfichier As String
+      nomfichier = System.IO.Path.GetFileName(fichier)
 
       '' Création du dossier temporaire
-      Dim temp As System.IO.DirectoryInfo
-      temp = New System.IO.DirectoryInfo(pp)
-      Dim nomtravail As String = Explorateur.nomtemp(pp)
-      temp.CreateSubdirectory(nomtravail)
+      Dim infodest As System.IO.DirectoryInfo
+      infodest = New System.IO.DirectoryInfo(dossierdest)
+      Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+      infodest.CreateSubdirectory(nomtravail)
 
       Dim cacher As System.IO.DirectoryInfo
       Dim dossiertemp As String
-      dossiertemp = pp & "\" & nomtravail & "\"
+      dossiertemp = dossierdest & "\" & nomtravail & "\"
 
       ' Dossier temporaire caché
       cacher = New System.IO.DirectoryInfo(dossiertemp)
       cacher.Attributes = vbHidden
 
       ' Chemin d'accès au fichier temp
-      Dim temps As String
-      temps = dossiertemp & fichier & ".mov"
+      Dim sortietemp As String
+      sortietemp = dossiertemp & nomfichier & ".mov"
 
       Dim fichiersansext As String
-      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
+      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(fichier)
 
       ' Chemin d'accès au fichier final
       Dim nomfin As String
-      nomfin = pp & "\" & fichiersansext & "_ProRes_422.mov"
+      nomfin = dossierdest & "\" & fichiersansext & "_ProRes_422.mov"
 
-      dossier = pp & "\" & nomtravail & "\" & fichier
+      basetemp = dossierdest & "\" & nomtravail & "\" & nomfichier
 
-      Dim encapointdsquot As String
+      Dim decoupe As String
 
       If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+        decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
 
       ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+        decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
       Else
-        encapointdsquot = Nothing
+        decoupe = Nothing
       End If
 
 
@@ -242,11 +242,11 @@ Partial Public Class Form1
 
       ' Profile 2 here pairs with the _ProRes_422 suffix, and profile 3 in proreshq_DoWork pairs
       ' with _ProRes_422_HQ.
-      data = " -threads 8 -i " & Chr(34) & f & Chr(34) & encapointdsquot & " -vcodec prores -profile:v 2 -acodec pcm_s24le -y " & Chr(34) & dossier & Chr(34) & ".mov"
+      commande = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & decoupe & " -vcodec prores -profile:v 2 -acodec pcm_s24le -y " & Chr(34) & basetemp & Chr(34) & ".mov"
       Try
         point()
-        boxencode.Text = "Fichier en cours : " & fichier
-        objProcess.StartInfo.Arguments = data
+        boxencode.Text = "Fichier en cours : " & nomfichier
+        objProcess.StartInfo.Arguments = commande
         start()
         If cancelled = True Then
           My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -254,11 +254,11 @@ Partial Public Class Form1
         End If
         If CheckBox2.Checked = True Then
           Dim inputdir As System.IO.FileInfo
-          inputdir = My.Computer.FileSystem.GetFileInfo(f)
-          f = inputdir.DirectoryName
-          Explorateur.ouvrir(f)
+          inputdir = My.Computer.FileSystem.GetFileInfo(fichier)
+          fichier = inputdir.DirectoryName
+          Explorateur.ouvrir(fichier)
         End If
-        My.Computer.FileSystem.MoveFile(temps, nomfin, True)
+        My.Computer.FileSystem.MoveFile(sortietemp, nomfin, True)
         My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
       Catch
         My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -284,54 +284,54 @@ Partial Public Class Form1
 #Region "encodage en dv"
 
   Private Sub DV_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DV.DoWork
-    Dim data As String
-    Dim dvdata As String
-    Dim encapointdsquot As String
+    Dim commande As String
+    Dim commandedata As String
+    Dim decoupe As String
 
-    For Each f As String In ListBox1.Items
+    For Each fichier As String In ListBox1.Items
       Control.CheckForIllegalCrossThreadCalls = False
 
       ' A probe of the input with only "-i" runs only when all four Form2 timecode fields are set.
       If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
-        dvdata = "-i " & Chr(34) & f & Chr(34)
-        objdata.StartInfo.Arguments = dvdata
+        commandedata = "-i " & Chr(34) & fichier & Chr(34)
+        objdata.StartInfo.Arguments = commandedata
         Me.data()
       End If
 
-      Dim pp As String
+      Dim dossierdest As String
       If CheckBox3.Checked = True Then
-        pp = dest.Text
+        dossierdest = dest.Text
       Else
-        pp = System.IO.Path.GetDirectoryName(f)
-        dest.Text = pp
+        dossierdest = System.IO.Path.GetDirectoryName(fichier)
+        dest.Text = dossierdest
       End If
 
 
       ' Chemin d'accès au dossier
-      Dim dossier As String
+      Dim basetemp As String
 
       '' Nom de la vidéo source
-      Dim fichier As String
-      fichier = System.IO.Path.GetFileName(f)
+      Dim nomfichier As String
+      nomfichier = System.IO.Path.GetFileName(fichier)
 
       '' Création du dossier temporaire
-      Dim temp As System.IO.DirectoryInfo
-      temp = New System.IO.DirectoryInfo(pp)
-      Dim nomtravail As String = Explorateur.nomtemp(pp)
-      temp.CreateSubdirectory(nomtravail)
+      Dim infodest As System.IO.DirectoryInfo
+      infodest = New System.IO.DirectoryInfo(dossierdest)
+      Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+      infodest.CreateSubdirectory(nomtravail)
       Dim cacher As System.IO.DirectoryInfo
       Dim dossiertemp As String
-      dossiertemp = pp & "\" & nomtravail & "\"
+      dossiertemp = dossierdest & "\" & nomtravail & "\"
 
       ' Dossier temporaire caché
       cacher = New System.IO.DirectoryInfo(dossiertemp)
       cacher.Attributes = vbHidden
       ' Chemin d'accès au fichier temp
-      Dim temps As String
-      temps = dossiertemp & fichier & ".mov"
+      Dim sortietemp As String
+      sortietemp = dossiertemp & nomfichier & ".mov"
       Dim fichiersansext As String
-      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
-      dossier = pp & "\" & nomtravail & "\" & fichier
+      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(fichier)
+      basetemp = dossierdest & "\" & nomtravail & "\" & nomfichier
 
       Dim timecode1 As String = Form2.timecode1
       Dim timecode2 As String = Form2.timecode2
@@ -343,20 +343,20 @@ Partial Public Class Form1
       End If
 
       If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
+        decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & ""
 
       ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-        encapointdsquot = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
+        decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & ""
 
       Else
-        encapointdsquot = Nothing
+        decoupe = Nothing
       End If
 
       Dim nomfin As String
       ' The _DV_TC suffix and the drawtext filter are used only when all four Form2 timecode
       ' fields are set.
       If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
-        nomfin = pp & "\" & fichiersansext & "_DV_TC.mov"
+        nomfin = dossierdest & "\" & fichiersansext & "_DV_TC.mov"
         ' verification de l'existance du/des fichier(s)
         If System.IO.File.Exists(nomfin) Then
           Dim getoverwrite As DialogResult
@@ -373,9 +373,9 @@ Partial Public Class Form1
         ' Colons inside the timecode are escaped as "\:" because the filter options are themselves
         ' separated by ':'. For example, 10,00,00,00 becomes '10\:00\:00\:00'. The r=25 matches -r
         ' 25, and tc is placed as the font size.
-        data = " -threads 8 -i " & Chr(34) & f & Chr(34) & encapointdsquot & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -vf " & Chr(34) & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & Chr(34) & " -y " & Chr(34) & dossier & Chr(34) & ".mov"
+        commande = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & decoupe & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -vf " & Chr(34) & "drawtext=fontfile=arial.ttf: timecode='" & timecode1 & "\:" & timecode2 & "\:" & timecode3 & "\:" & timecode4 & "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" & tc & ": box=1: boxcolor=0x00000099" & Chr(34) & " -y " & Chr(34) & basetemp & Chr(34) & ".mov"
       Else
-        nomfin = pp & "\" & fichiersansext & "_DV.mov"
+        nomfin = dossierdest & "\" & fichiersansext & "_DV.mov"
         ' verification de l'existance du/des fichier(s)
         If System.IO.File.Exists(nomfin) Then
           Dim getoverwrite As DialogResult
@@ -389,14 +389,14 @@ Partial Public Class Form1
           End If
         End If
 
-        data = " -threads 8 -i " & Chr(34) & f & Chr(34) & encapointdsquot & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -y " & Chr(34) & dossier & Chr(34) & ".mov"
+        commande = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & decoupe & " -acodec pcm_s16le -ar 48000 -ac 2 -s 720x576 -vcodec dvvideo -b:v 25000 -r 25 -y " & Chr(34) & basetemp & Chr(34) & ".mov"
       End If
 
       Try
 
         point()
-        boxencode.Text = "Fichier en cours : " & fichier
-        objProcess.StartInfo.Arguments = data
+        boxencode.Text = "Fichier en cours : " & nomfichier
+        objProcess.StartInfo.Arguments = commande
         start()
 
         If cancelled = True Then
@@ -407,13 +407,13 @@ Partial Public Class Form1
 
         If CheckBox2.Checked = True Then
           Dim inputdir As System.IO.FileInfo
-          inputdir = My.Computer.FileSystem.GetFileInfo(f)
-          f = inputdir.DirectoryName
-          Explorateur.ouvrir(f)
+          inputdir = My.Computer.FileSystem.GetFileInfo(fichier)
+          fichier = inputdir.DirectoryName
+          Explorateur.ouvrir(fichier)
         End If
 
 
-        My.Computer.FileSystem.MoveFile(temps, nomfin, True)
+        My.Computer.FileSystem.MoveFile(sortietemp, nomfin, True)
         My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
       Catch
@@ -441,15 +441,15 @@ Partial Public Class Form1
 
   Private Sub h264_TBD_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles h264_TBD.DoWork
 
-    Dim data As String
-    Dim framedata As String
+    Dim commande As String
+    Dim commandframe As String
 
-    For Each f As String In ListBox1.Items
+    For Each fichier As String In ListBox1.Items
       Control.CheckForIllegalCrossThreadCalls = False
 
       ' entrelace and tff are cleared for each file, so the wait below gets this file's values.
-      framedata = "-i " & Chr(34) & f & Chr(34) & " -show_frames"
-      Me.objframe.StartInfo.Arguments = framedata
+      commandframe = "-i " & Chr(34) & fichier & Chr(34) & " -show_frames"
+      Me.objframe.StartInfo.Arguments = commandframe
       entrelace = Nothing
       tff = Nothing
       Me.framedata.RunWorkerAsync()
@@ -462,48 +462,48 @@ Partial Public Class Form1
         Loop While Me.framedata.IsBusy
       End If
 
-      Dim pp As String
+      Dim dossierdest As String
       If CheckBox3.Checked = True Then
-        pp = dest.Text
+        dossierdest = dest.Text
       Else
-        pp = System.IO.Path.GetDirectoryName(f)
-        dest.Text = pp
+        dossierdest = System.IO.Path.GetDirectoryName(fichier)
+        dest.Text = dossierdest
       End If
 
       ' Chemin d'accès au dossier
-      Dim dossier As String
+      Dim basetemp As String
 
       '' Nom de la vidéo source
-      Dim fichier As String
-      fichier = System.IO.Path.GetFileName(f)
+      Dim nomfichier As String
+      nomfichier = System.IO.Path.GetFileName(fichier)
 
       '' Création du dossier temporaire
-      Dim temp As System.IO.DirectoryInfo
-      temp = New System.IO.DirectoryInfo(pp)
-      Dim nomtravail As String = Explorateur.nomtemp(pp)
-      temp.CreateSubdirectory(nomtravail)
+      Dim infodest As System.IO.DirectoryInfo
+      infodest = New System.IO.DirectoryInfo(dossierdest)
+      Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+      infodest.CreateSubdirectory(nomtravail)
 
       Dim cacher As System.IO.DirectoryInfo
       Dim dossiertemp As String
-      dossiertemp = pp & "\" & nomtravail & "\"
+      dossiertemp = dossierdest & "\" & nomtravail & "\"
 
       ' Dossier temporaire caché
       cacher = New System.IO.DirectoryInfo(dossiertemp)
       cacher.Attributes = vbHidden
 
       ' Chemin d'accès au fichier temp 
-      Dim temps As String
-      ' The .mp4 extension here must match the one appended to dossier in the arguments.
-      temps = dossiertemp & fichier & ".mp4"
+      Dim sortietemp As String
+      ' The .mp4 extension here must match the one appended to basetemp in the arguments.
+      sortietemp = dossiertemp & nomfichier & ".mp4"
 
       Dim fichiersansext As String
-      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(f)
+      fichiersansext = System.IO.Path.GetFileNameWithoutExtension(fichier)
 
       ' Chemin d'accès au fichier final 
       Dim nomfin As String
-      nomfin = pp & "\" & fichiersansext & "_H.264.mp4"
+      nomfin = dossierdest & "\" & fichiersansext & "_H.264.mp4"
 
-      dossier = pp & "\" & nomtravail & "\" & fichier
+      basetemp = dossierdest & "\" & nomtravail & "\" & nomfichier
 
       Dim pixformat As String
       pixformat = "-pix_fmt yuv420p"
@@ -531,11 +531,11 @@ Partial Public Class Form1
       End If
 
       ' Form3 trim values are not used in the H.264 path, and point() is not called here.
-      data = " -threads 8 -i " & Chr(34) & f & Chr(34) & interlace & " -acodec mp3 -b:a 192k -vcodec libx264 -b:v 1400k " & pixformat & " -y " & Chr(34) & dossier & Chr(34) & ".mp4"
+      commande = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & interlace & " -acodec mp3 -b:a 192k -vcodec libx264 -b:v 1400k " & pixformat & " -y " & Chr(34) & basetemp & Chr(34) & ".mp4"
       Try
 
-        boxencode.Text = "Fichier en cours : " & fichier
-        objProcess.StartInfo.Arguments = data
+        boxencode.Text = "Fichier en cours : " & nomfichier
+        objProcess.StartInfo.Arguments = commande
         start()
 
         If cancelled = True Then
@@ -546,13 +546,13 @@ Partial Public Class Form1
 
         If CheckBox2.Checked = True Then
           Dim inputdir As System.IO.FileInfo
-          inputdir = My.Computer.FileSystem.GetFileInfo(f)
-          f = inputdir.DirectoryName
-          Explorateur.ouvrir(f)
+          inputdir = My.Computer.FileSystem.GetFileInfo(fichier)
+          fichier = inputdir.DirectoryName
+          Explorateur.ouvrir(fichier)
         End If
 
 
-        My.Computer.FileSystem.MoveFile(temps, nomfin, True)
+        My.Computer.FileSystem.MoveFile(sortietemp, nomfin, True)
         My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
       Catch

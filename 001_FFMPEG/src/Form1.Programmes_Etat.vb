@@ -40,19 +40,19 @@ Partial Public Class Form1
 
         Form5.ProgressBar1.Value = 0
 
-        For Each nom As String In ListBox1.SelectedItems
+        For Each video As String In ListBox1.SelectedItems
 
             ' Maximum equals the selection count, so the bar is full after the last file.
             Form5.ProgressBar1.Maximum = ListBox1.SelectedItems.Count
 
-            Dim nom2 As String
+            Dim nomvideo As String
 
-            nom2 = System.IO.Path.GetFileName(nom)
+            nomvideo = System.IO.Path.GetFileName(video)
 
-            Dim strArguments2 As String
-            strArguments2 = "mediainfo """ & nom & """"
+            Dim commandeinfo As String
+            commandeinfo = "mediainfo """ & video & """"
 
-            objinfo.StartInfo.Arguments = strArguments2
+            objinfo.StartInfo.Arguments = commandeinfo
             objinfo.StartInfo.FileName = "mediainfo\MediaInfo.exe"
 
             objinfo.StartInfo.UseShellExecute = False
@@ -64,18 +64,15 @@ Partial Public Class Form1
             objinfo.Start()
             Dim objreader As StreamReader = objinfo.StandardOutput
 
-            Dim info As String
-            info = objreader.ReadToEnd
-
             Dim infores As String
-            infores = info
+            infores = objreader.ReadToEnd
 
             ' The text shown starts at the first occurrence of the file name; if the name is
             ' absent, IndexOf gives -1 and Substring throws.
-            infores = infores.Substring(infores.IndexOf(nom2))
+            infores = infores.Substring(infores.IndexOf(nomvideo))
 
             Dim Onglet_info As TabPage
-            Onglet_info = New TabPage(nom2)
+            Onglet_info = New TabPage(nomvideo)
 
             Form5.TabControl1.TabPages.Add(Onglet_info)
 
@@ -95,10 +92,10 @@ Partial Public Class Form1
             Onglet_info.Controls.Add(zone_info)
 
 
-            Dim strArguments3 As String
-            strArguments3 = "mediainfo """ & nom & """ --Output=HTML"
+            Dim commandehtml As String
+            commandehtml = "mediainfo """ & video & """ --Output=HTML"
 
-            objinfo2.StartInfo.Arguments = strArguments3
+            objinfo2.StartInfo.Arguments = commandehtml
             objinfo2.StartInfo.FileName = "mediainfo\MediaInfo.exe"
 
             objinfo2.StartInfo.UseShellExecute = False
@@ -110,22 +107,22 @@ Partial Public Class Form1
             objinfo2.Start()
             Dim objreader2 As StreamReader = objinfo2.StandardOutput
 
-            Dim info2 As String
-            info2 = objreader2.ReadToEnd
+            Dim sortiehtml As String
+            sortiehtml = objreader2.ReadToEnd
 
-            Dim infores2 As String
+            Dim pagehtml As String
             Dim index1 As Integer
-            index1 = info2.IndexOf("<head>")
+            index1 = sortiehtml.IndexOf("<head>")
             ' Each search starts one past the previous match, so index1 lands on the third
             ' "<head>"; a miss gives -1 and the next search restarts at 0.
-            index1 = info2.IndexOf("<head>", index1 + 1)
-            index1 = info2.IndexOf("<head>", index1 + 1)
-            infores2 = info2.Substring(info2.IndexOf("<head>") + (index1 - 10))
+            index1 = sortiehtml.IndexOf("<head>", index1 + 1)
+            index1 = sortiehtml.IndexOf("<head>", index1 + 1)
+            pagehtml = sortiehtml.Substring(sortiehtml.IndexOf("<head>") + (index1 - 10))
 
             Dim MediaInfoWebBrowser As New WebBrowser
-            MediaInfoWebBrowser.Size = New Point(404, 303)
+            MediaInfoWebBrowser.Size = New Size(404, 303)
             MediaInfoWebBrowser.Location = New Point(0, 0)
-            MediaInfoWebBrowser.DocumentText = infores2
+            MediaInfoWebBrowser.DocumentText = pagehtml
             Onglet_info.Controls.Add(MediaInfoWebBrowser)
 
             Form5.ProgressBar1.Value += 1
@@ -154,22 +151,22 @@ Partial Public Class Form1
 
         objdata.Start()
 
-        Dim objreader As String
+        Dim ligne As String
 
         Do
-            Dim objreader2 As StreamReader = objdata.StandardError
-            objreader = objreader2.ReadLine
-            ffmpeg.Text = objreader
+            Dim lecteur As StreamReader = objdata.StandardError
+            ligne = lecteur.ReadLine
+            ffmpeg.Text = ligne
             ' ReadLine returns Nothing at end of stream, which ends the function.
-            If objreader = Nothing Then
+            If ligne = Nothing Then
                 Return 0
             End If
             ' ffprobe writes the stream summary to standard error; the frame size is the third
             ' comma-separated field after "Video:".
-            If objreader.Contains("Video:") Then
+            If ligne.Contains("Video:") Then
 
                 Dim videobis As String
-                videobis = objreader
+                videobis = ligne
                 videobis = videobis.Substring(videobis.IndexOf("Video:"))
                 Dim infovd() As String
                 infovd = videobis.Split(",")
@@ -183,11 +180,11 @@ Partial Public Class Form1
                 Dim tempo() As String
                 tempo = temp.Split("[")
 
-                Dim duree_tc As String
+                Dim taillepolice As String
                 ' The string "0,075" multiplies as 0.075 only where comma is the decimal
                 ' separator; a height of 1080 gives 81, and tc keeps its integer part.
-                duree_tc = tempo(0) * "0,075"
-                tc = Int(duree_tc)
+                taillepolice = tempo(0) * "0,075"
+                tc = Int(taillepolice)
 
                 Dim temp2 As String
                 temp2 = infovd(2)
@@ -209,25 +206,25 @@ Partial Public Class Form1
 
             End If
 
-            If objreader.Contains("Duration:") Then
-                Dim durationtemp As String
+            If ligne.Contains("Duration:") Then
+                Dim textduree As String
                 ' From "Duration: 00:02:00.00, start: ..." this keeps "00:02:00.00, ...", and the
                 ' text before the comma parses to 120 s.
-                durationtemp = objreader.Substring(objreader.IndexOf(":") + 2)
+                textduree = ligne.Substring(ligne.IndexOf(":") + 2)
 
-                Dim len As String
+                Dim dureefichier As String
                 If Form2.inout <> Nothing Then
                     ' length1 to length4 are weighted as hours, minutes, seconds and milliseconds:
                     ' 0, 1, 30, 500 give 90.5 s.
-                    len = (Form3.length1 * 3600) + (Form3.length2 * 60) + Form3.length3 + (Form3.length4 / 1000)
+                    dureefichier = (Form3.length1 * 3600) + (Form3.length2 * 60) + Form3.length3 + (Form3.length4 / 1000)
                 Else
-                    len = TimeSpan.Parse(durationtemp.Remove(durationtemp.IndexOf(","))).TotalSeconds
+                    dureefichier = TimeSpan.Parse(textduree.Remove(textduree.IndexOf(","))).TotalSeconds
                 End If
 
-                duree = len
+                duree = dureefichier
             End If
 
-        Loop Until objreader = ""
+        Loop Until ligne = ""
         objdata.Close()
         Return 0
     End Function
@@ -246,28 +243,28 @@ Partial Public Class Form1
 
         objframe.Start()
 
-        Dim objreader As String
+        Dim ligne As String
 
 
         Do
-            Dim objreader2 As StreamReader = objframe.StandardOutput
-            objreader = objreader2.ReadLine
-            ffmpeg.Text = objreader
-            If objreader = Nothing Then
+            Dim lecteur As StreamReader = objframe.StandardOutput
+            ligne = lecteur.ReadLine
+            ffmpeg.Text = ligne
+            If ligne = Nothing Then
                 Exit Sub
             End If
-            If objreader.Contains("interlaced_frame") Then
-                Dim tempentrelace As String
+            If ligne.Contains("interlaced_frame") Then
+                Dim valeurentrelace As String
                 ' 17 skips the 16 letters of "interlaced_frame" plus the "=" after it.
-                tempentrelace = objreader.Substring(objreader.IndexOf("interlaced_frame") + 17)
-                entrelace = tempentrelace
+                valeurentrelace = ligne.Substring(ligne.IndexOf("interlaced_frame") + 17)
+                entrelace = valeurentrelace
             End If
 
-            If objreader.Contains("top_field_first") Then
-                Dim temptff As String
+            If ligne.Contains("top_field_first") Then
+                Dim valeurtff As String
                 ' 16 skips the 15 letters of "top_field_first" plus the "=" after it.
-                temptff = objreader.Substring(objreader.IndexOf("top_field_first") + 16)
-                tff = temptff
+                valeurtff = ligne.Substring(ligne.IndexOf("top_field_first") + 16)
+                tff = valeurtff
             End If
         Loop Until entrelace <> Nothing And tff <> Nothing
         objframe.Kill()
@@ -301,11 +298,11 @@ Partial Public Class Form1
         objProcess.Start()
 
         Dim ligne As String
-        Dim objframeread As StreamReader
+        Dim lecteur As StreamReader
 
         Do
-            objframeread = objProcess.StandardError
-            ligne = objframeread.ReadLine
+            lecteur = objProcess.StandardError
+            ligne = lecteur.ReadLine
 
             ffmpeg.Text = ligne
 
@@ -345,78 +342,78 @@ Partial Public Class Form1
             If texte.Contains("Duration:") Then
                 resduree = texte.Substring(texte.IndexOf(":") + 2)
                 If Form2.inout <> Nothing Then
-                    b = (Form3.length1 * 3600) + (Form3.length2 * 60) + Form3.length3 + (Form3.length4 / 1000)
+                    dureetotale = (Form3.length1 * 3600) + (Form3.length2 * 60) + Form3.length3 + (Form3.length4 / 1000)
                 Else
-                    b = TimeSpan.Parse(resduree.Remove(resduree.IndexOf(","))).TotalSeconds ' Durée Totale en seconde
+                    dureetotale = TimeSpan.Parse(resduree.Remove(resduree.IndexOf(","))).TotalSeconds ' Durée Totale en seconde
                 End If
             ElseIf texte.Contains("time=") Then
                 resduree2 = texte.Substring(texte.IndexOf(":") - 2)
                 ' Starts two characters before the first colon, at the hours of time=, and drops
-                ' the space before "bitrate": time=00:01:30.00 with b = 360 gives 25.
-                ProgressBar1.Value = Convert.ToInt32(TimeSpan.Parse(resduree2.Remove(resduree2.IndexOf("b") - 1)).TotalSeconds / b * 100)
+                ' the space before "bitrate": time=00:01:30.00 with dureetotale = 360 gives 25.
+                ProgressBar1.Value = Convert.ToInt32(TimeSpan.Parse(resduree2.Remove(resduree2.IndexOf("b") - 1)).TotalSeconds / dureetotale * 100)
             End If
 
             If texte.Contains("fps") Then
-                Dim frame As String
-                frame = texte.Substring(texte.IndexOf("frame") + 6)
+                Dim textframe As String
+                textframe = texte.Substring(texte.IndexOf("frame") + 6)
 
-                Dim fpssplit() As String
-                fpssplit = frame.Split("f")
+                Dim champsframe() As String
+                champsframe = textframe.Split("f")
 
-                Dim fps As String
-                fps = texte.Substring(texte.IndexOf("fps") + 4)
+                Dim textfps As String
+                textfps = texte.Substring(texte.IndexOf("fps") + 4)
 
-                Dim fpssplitbis() As String
-                fpssplitbis = fps.Split("q")
+                Dim champsfps() As String
+                champsfps = textfps.Split("q")
 
                 Dim fpsegal As String
                 ' The fps text is converted to Double under the current culture, so its dot
                 ' becomes a comma to suit a comma-decimal culture.
-                fpsegal = fpssplitbis(0).Replace(".", ",")
+                fpsegal = champsfps(0).Replace(".", ",")
 
-                Dim calc2, calc3, calc4 As String
+                Dim heures, minutes, secondes As String
 
-                Dim duree As Double
+                Dim imagestotales As Double
                 ' Total frame count assumes 25 frames per second: a 120 s clip gives 3000 frames.
-                duree = b * 25
+                imagestotales = dureetotale * 25
 
-                Dim calc As Double
+                Dim secondesrestantes As Double
                 ' Remaining seconds are the frames still to encode over the current speed: (3000 -
                 ' 1000) / 50 fps = 40 s.
-                calc = (duree - fpssplit(0)) / fpsegal
+                secondesrestantes = (imagestotales - champsframe(0)) / fpsegal
 
 
                 ' \ is integer division; 3725 s gives 1 h, 2 min and 5 s, shown as "1h 2min 5s".
-                calc2 = Int(calc \ 3600) Mod 60
-                calc3 = Int(calc \ 60) Mod 60
+                heures = Int(secondesrestantes \ 3600) Mod 60
+                minutes = Int(secondesrestantes \ 60) Mod 60
 
 
                 ' Zero hours or minutes are left out of the text.
-                If calc2 > 1 Or calc2 = 1 Then
-                    calc2 = calc2 + "h "
+                If heures > 1 Or heures = 1 Then
+                    heures = heures + "h "
                 Else
-                    calc2 = Nothing 'remove number of hour
+                    heures = Nothing 'remove number of hour
                 End If
 
-                If calc3 > 1 Or calc3 = 1 Then
-                    calc3 = calc3 + "min "
+                If minutes > 1 Or minutes = 1 Then
+                    minutes = minutes + "min "
                 Else
-                    calc3 = Nothing 'remove number of min
+                    minutes = Nothing 'remove number of min
                 End If
 
-                calc4 = Int(calc) Mod 60
+                secondes = Int(secondesrestantes) Mod 60
 
                 ' A negative value, when more frames are done than the 25 fps estimate expected,
                 ' leaves the seconds out.
-                If calc4 < 0 Then
-                    calc4 = Nothing
+                If secondes < 0 Then
+                    secondes = Nothing
                 Else
-                    calc4 = calc4 + "s"
+                    secondes = secondes + "s"
                 End If
 
 
                 tempsrestant.Visible = True
-                tempsrestant.Text = "Temps restant : " + calc2 + calc3 + calc4
+                tempsrestant.Text = "Temps restant : " + heures + minutes + secondes
 
                 Me.Text = ProgressBar1.Value & "%" & " - " & nom
 

@@ -7,7 +7,7 @@ Partial Public Class Form1
     Friend WithEvents settings As System.Windows.Forms.Button
     Friend WithEvents Timelapse As System.ComponentModel.BackgroundWorker
 
-    Private c As Integer
+    Private numerophoto As Integer
 
     Private Sub Timelapse_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Timelapse.DoWork
         ' The worker reads and writes form controls directly. This switches off the cross-thread
@@ -16,84 +16,80 @@ Partial Public Class Form1
 
         ' The first file is probed before the loop below moves every file into photos\. Once the
         ' loop has run, that path no longer holds the file.
-        Dim i As String = "-i " & Chr(34) & ListBox1.Items(0) & Chr(34)
+        Dim commandedata As String = "-i " & Chr(34) & ListBox1.Items(0) & Chr(34)
 
-        objdata.StartInfo.Arguments = i
+        objdata.StartInfo.Arguments = commandedata
         data()
 
-        For Each d2 As String In ListBox1.Items 'On parcours la liste de n à "n-1" (n étant le nombre de lignes de la liste) 
-            Dim dossier As String = Path.GetDirectoryName(d2)
+        For Each photo As String In ListBox1.Items 'On parcours la liste de n à "n-1" (n étant le nombre de lignes de la liste) 
+            Dim dossier As String = Path.GetDirectoryName(photo)
 
-            Dim ext As String = Path.GetExtension(d2)
-            Dim nom As String = (Path.GetFileName(d2))
+            Dim ext As String = Path.GetExtension(photo)
+            Dim nom As String = (Path.GetFileName(photo))
 
-            ' c carries across the whole list. It is set back to 0 at the end of the run and on
-            ' every cancel, so the next run starts again at 000001.
-            c = c + 1
+            ' numerophoto carries across the whole list. It is set back to 0 at the end of the run
+            ' and on every cancel, so the next run starts again at 000001.
+            numerophoto = numerophoto + 1
 
             ' The six-digit counter must match the %06d pattern built below. For example, the
             ' seventh file becomes 000007 plus its own extension.
-            Dim num As String = Format(c, "000000")
-            ' Replacing the whole name means only the number and the extension survive. For
-            ' example, IMG_1234.JPG becomes 000001.JPG.
-            Dim renomer As String = nom.Replace(nom, num & ext)
+            Dim num As String = Format(numerophoto, "000000")
+            ' For example, IMG_1234.JPG becomes 000001.JPG.
+            Dim renomer As String = num & ext
 
-            Dim allo As New DirectoryInfo(dossier)
-            allo.CreateSubdirectory("photos")
+            Dim infodossier As New DirectoryInfo(dossier)
+            infodossier.CreateSubdirectory("photos")
 
-            Dim dest As String = dossier & "\photos\"
+            Dim dossierphotos As String = dossier & "\photos\"
 
             Dim source As String = dossier & "\" & nom
-            Dim before As String = dest & renomer
+            Dim destphoto As String = dossierphotos & renomer
             ' Files are moved, not copied, and any file of the same number already in photos\ is
             ' overwritten.
-            My.Computer.FileSystem.MoveFile(source, before, True)
+            My.Computer.FileSystem.MoveFile(source, destphoto, True)
 
         Next
-        Dim d As String = ListBox1.Items(0)
-        Dim dest1 As String
+        Dim premier As String = ListBox1.Items(0)
+        Dim dossierdest As String
         If CheckBox3.Checked = True Then
-            dest1 = dest.Text
+            dossierdest = dest.Text
         Else
-            dest1 = (Path.GetDirectoryName(d))
-            dest.Text = dest1
+            dossierdest = (Path.GetDirectoryName(premier))
+            dest.Text = dossierdest
         End If
 
-        Dim fichier As String = (Path.GetFileName(d))
-        Dim dossiers As String = (Path.GetDirectoryName(d))
-        Dim ext1 As String = (Path.GetExtension(d))
-        Dim velo As String
-        Dim velo2 As String
+        Dim dossiers As String = (Path.GetDirectoryName(premier))
+        Dim ext1 As String = (Path.GetExtension(premier))
+        Dim commande As String
+        Dim commande2 As String
         ' Only frames moved into the first item's folder are read, and only those with the first
         ' item's extension.
         Dim photos As String = dossiers & "\photos\"
-        Dim nomcomplet As String = photos & "%06d" & ext1
+        Dim motifphotos As String = photos & "%06d" & ext1
 
         Dim vrate As String
         vrate = (Form2.framerate)
-        Dim pix As String
-        Dim pixels As String
+        Dim formatpixel As String
         If Form2.color = Nothing Then
-            pix = "-pix_fmt yuv420p"
+            formatpixel = "-pix_fmt yuv420p"
         Else
-            pix = (Form2.color)
+            formatpixel = (Form2.color)
         End If
         Dim debit As String
         debit = (Form2.debit)
 
-        Dim pixels0 As String = " -s " & Form2.pixels
+        Dim tailleimage As String = " -s " & Form2.pixels
         ' With "Source", no -s is passed and the encoder keeps the input size.
         If Form2.pixels = "Source" Then
-            pixels0 = Nothing
+            tailleimage = Nothing
         End If
         ' Auto mode overrides the chosen size, bitrate and rate with 1920x1080, 30000 kbit/s and
         ' 25 fps.
         If Form2.auto = 1 Then
-            pixels0 = " -s 1920x1080"
+            tailleimage = " -s 1920x1080"
             debit = "30000"
             vrate = "25"
         End If
-        pixels = Form2.pixels
 
         Dim crop As String
         If Form2.croped <> Nothing Then
@@ -108,31 +104,31 @@ Partial Public Class Form1
             If Form2.pass <> Nothing Then
                 ' Both passes write to the same file. Pass 2 overwrites the output of pass 1
                 ' through -y.
-                velo = "-r " & vrate & " -i " & Chr(34) & nomcomplet & Chr(34) & " -pass 1" & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse_2pass.mp4" & Chr(34)
-                velo2 = "-r " & vrate & " -i " & Chr(34) & nomcomplet & Chr(34) & " -pass 2" & pixels0 & " -vcodec libx264 -aspect 16:9 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse_2pass.mp4" & Chr(34)
+                commande = "-r " & vrate & " -i " & Chr(34) & motifphotos & Chr(34) & " -pass 1" & tailleimage & " -vcodec libx264 -b:v " & debit & "k " & formatpixel & crop & " -an -y " & Chr(34) & dossierdest & "\Timelapse_2pass.mp4" & Chr(34)
+                commande2 = "-r " & vrate & " -i " & Chr(34) & motifphotos & Chr(34) & " -pass 2" & tailleimage & " -vcodec libx264 -aspect 16:9 -b:v " & debit & "k " & formatpixel & crop & " -an -y " & Chr(34) & dossierdest & "\Timelapse_2pass.mp4" & Chr(34)
 
             Else
-                velo = "-r " & vrate & " -i " & Chr(34) & nomcomplet & Chr(34) & pixels0 & " -vcodec libx264 -b:v " & debit & "k " & pix & crop & " -an -y " & Chr(34) & dest1 & "\Timelapse.mp4" & Chr(34)
-                velo2 = Nothing
+                commande = "-r " & vrate & " -i " & Chr(34) & motifphotos & Chr(34) & tailleimage & " -vcodec libx264 -b:v " & debit & "k " & formatpixel & crop & " -an -y " & Chr(34) & dossierdest & "\Timelapse.mp4" & Chr(34)
+                commande2 = Nothing
             End If
 
         Else
             ' Without compression the stream is copied, so rate, size, pixel format and crop are
             ' not applied.
-            velo = "-i " & Chr(34) & nomcomplet & Chr(34) & " -vcodec copy -an -y " & Chr(34) & dest1 & "\Timelapse.mp4" & Chr(34)
-            velo2 = Nothing
+            commande = "-i " & Chr(34) & motifphotos & Chr(34) & " -vcodec copy -an -y " & Chr(34) & dossierdest & "\Timelapse.mp4" & Chr(34)
+            commande2 = Nothing
         End If
 
         ' The file that this run writes: the two passes write Timelapse_2pass.mp4.
         Dim sortie As String = "Timelapse.mp4"
         If Form2.compression = 1 And Form2.pass <> Nothing Then sortie = "Timelapse_2pass.mp4"
-        If IO.File.Exists(dest1 & "\" & sortie) Then
+        If IO.File.Exists(dossierdest & "\" & sortie) Then
             Dim response As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", _
             "Le fichier " & sortie & " existe déjà", _
             MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
             If response = DialogResult.No Then
 
-                c = 0
+                numerophoto = 0
                 cancel.PerformClick()
 
                 Exit Sub
@@ -143,78 +139,78 @@ Partial Public Class Form1
         End If
 
         Try
-            boxencode.Text = "Fichier en cours : " & d
+            boxencode.Text = "Fichier en cours : " & premier
             If Form2.pass <> Nothing Then
 
-                objProcess.StartInfo.Arguments = velo
+                objProcess.StartInfo.Arguments = commande
                 start()
 
                 ' fencode holds a number as text and is converted implicitly for the decrement.
                 If IsNumeric(fencode.Text) Then fencode.Text -= 1
                 If cancelled = True Then
-                    c = 0
+                    numerophoto = 0
                     fencode.Text = 0
                     If Form2.compression = 1 Then
-                        If IO.File.Exists(dest1 & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
+                        If IO.File.Exists(dossierdest & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\Timelapse_2pass.mp4")
                     Else
-                        If IO.File.Exists(dest1 & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
+                        If IO.File.Exists(dossierdest & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\Timelapse_2pass.mp4")
                     End If
                     Exit Sub
                 End If
 
-                objProcess.StartInfo.Arguments = velo2
+                objProcess.StartInfo.Arguments = commande2
                 start()
 
                 If cancelled = True Then
-                    c = 0
+                    numerophoto = 0
                     fencode.Text = 0
                     If Form2.compression = 1 Then
-                        If IO.File.Exists(dest1 & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
+                        If IO.File.Exists(dossierdest & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\Timelapse_2pass.mp4")
                     Else
-                        If IO.File.Exists(dest1 & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse_2pass.mp4")
+                        If IO.File.Exists(dossierdest & "\Timelapse_2pass.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\Timelapse_2pass.mp4")
                     End If
                     Exit Sub
                 End If
 
             Else
 
-                objProcess.StartInfo.Arguments = velo
+                objProcess.StartInfo.Arguments = commande
                 start()
 
             End If
 
             fencode.Text = ListBox1.Items.Count
             If cancelled = True Then
-                c = 0
+                numerophoto = 0
                 fencode.Text = 0
                 If Form2.compression = 1 Then
-                    If IO.File.Exists(dest1 & "\Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse.mp4")
+                    If IO.File.Exists(dossierdest & "\Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\Timelapse.mp4")
                 Else
-                    If IO.File.Exists(dest1 & "\Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(dest1 & "\Timelapse.mp4")
+                    If IO.File.Exists(dossierdest & "\Timelapse.mp4") Then My.Computer.FileSystem.DeleteFile(dossierdest & "\Timelapse.mp4")
                 End If
                 Exit Sub
             End If
 
             If CheckBox2.Checked = True Then
 
-                Dim openfolder As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(d)
-                d = openfolder.DirectoryName
-                Explorateur.ouvrir(d)
+                Dim openfolder As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(premier)
+                premier = openfolder.DirectoryName
+                Explorateur.ouvrir(premier)
 
             End If
 
         Catch
             ' Only an output that this run has begun is deleted.
             If Form2.compression = 1 Then
-                If IO.File.Exists(dest1 & "\" & sortie) Then My.Computer.FileSystem.DeleteFile(dest1 & "\" & sortie)
+                If IO.File.Exists(dossierdest & "\" & sortie) Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & sortie)
             Else
-                If IO.File.Exists(dest1 & "\" & sortie) Then My.Computer.FileSystem.DeleteFile(dest1 & "\" & sortie)
+                If IO.File.Exists(dossierdest & "\" & sortie) Then My.Computer.FileSystem.DeleteFile(dossierdest & "\" & sortie)
             End If
             MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
             My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
         End Try
 
-        c = 0
+        numerophoto = 0
 
     End Sub
 
@@ -232,48 +228,47 @@ Partial Public Class Form1
 
     Private Sub Loudness_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Loudness.DoWork
 
-        ' This c is the file path and hides the Integer counter of the class.
-        Dim c As String
-        For Each c In ListBox1.Items 'On parcours la liste de n à "n-1" (n étant le nombre de lignes de la liste) 
+        Dim fichier As String
+        For Each fichier In ListBox1.Items 'On parcours la liste de n à "n-1" (n étant le nombre de lignes de la liste) 
 
             Control.CheckForIllegalCrossThreadCalls = False
 
-            Dim dossier As String = Path.GetDirectoryName(c)
-            Dim nom As String = (Path.GetFileName(c))
-            Dim allo As New DirectoryInfo(dossier)
+            Dim dossier As String = Path.GetDirectoryName(fichier)
+            Dim nom As String = (Path.GetFileName(fichier))
+            Dim infodossier As New DirectoryInfo(dossier)
             Dim nomtravail As String = Explorateur.nomtemp(dossier)
-            allo.CreateSubdirectory(nomtravail)
-            Dim temp As String = dossier & "\" & nomtravail & "\"
+            infodossier.CreateSubdirectory(nomtravail)
+            Dim dossiertemp As String = dossier & "\" & nomtravail & "\"
 
-            Dim hidden As New DirectoryInfo(temp)
+            Dim hidden As New DirectoryInfo(dossiertemp)
             ' The assignment replaces the folder's whole attribute set with Hidden rather than
             ' adding the flag.
             hidden.Attributes = FileAttributes.Hidden
-            Dim dest As String = temp & nom & ".webm"
+            Dim sortietemp As String = dossiertemp & nom & ".webm"
             ' The name without its extension: clip.mp4 gives clip.
-            Dim namef As String = System.IO.Path.GetFileNameWithoutExtension(nom)
-            Dim final As String = dossier & "\" & namef & "_loudness.webm"
-            Dim sourcemp4 As String = dossier & "\" & nomtravail & "\" & nom
-            Dim tc As String
+            Dim nomsansext As String = System.IO.Path.GetFileNameWithoutExtension(nom)
+            Dim destfinale As String = dossier & "\" & nomsansext & "_loudness.webm"
+            Dim basetemp As String = dossier & "\" & nomtravail & "\" & nom
+            Dim decoupe As String
             ' If start and length are both set, the output is trimmed with -ss and -t. For
             ' example, 00,01,30,500 gives -ss 00:01:30.500. With a start alone only -ss is passed,
             ' and with neither the whole file is analysed.
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                tc = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & "")
+                decoupe = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & "")
             ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-                tc = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & "")
+                decoupe = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & "")
             Else
-                tc = Nothing
+                decoupe = Nothing
             End If
 
-            If IO.File.Exists(final) Then
+            If IO.File.Exists(destfinale) Then
                 Dim response As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", _
-                "Le fichier " & namef & "_loudness.webm existe déjà", _
+                "Le fichier " & nomsansext & "_loudness.webm existe déjà", _
                 MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If response = DialogResult.No Then
 
                     ' Answering No stops the whole list, not only this file.
-                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
 
                     Exit Sub
@@ -284,42 +279,42 @@ Partial Public Class Form1
 
             ' The output name is the same path as dest above, which is the file moved once the
             ' user chooses to save.
-            Dim youtube As String = " -threads 8 -i " & Chr(34) & c & Chr(34) & tc & " -filter_complex ebur128=video=1 -y " & Chr(34) & sourcemp4 & Chr(34) & ".webm"
+            Dim commande As String = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & decoupe & " -filter_complex ebur128=video=1 -y " & Chr(34) & basetemp & Chr(34) & ".webm"
 
             Try
                 point()
                 boxencode.Text = "Fichier en cours : " & nom
-                objProcess.StartInfo.Arguments = youtube
+                objProcess.StartInfo.Arguments = commande
                 start()
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
 
-                Dim rien As String
-                rien = MessageBox.Show("Voulez-vous sauvegarder le résultat ?", "Analyse terminée", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-                If rien = DialogResult.Yes Then
-                    Dim importer As New SaveFileDialog
-                    importer.RestoreDirectory = True
-                    importer.ShowHelp = True
-                    importer.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
-                    importer.Title = "Importer les éléments"
-                    importer.Filter = "Tous les fichiers|*.*"
+                Dim sauvegarde As DialogResult
+                sauvegarde = MessageBox.Show("Voulez-vous sauvegarder le résultat ?", "Analyse terminée", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                If sauvegarde = DialogResult.Yes Then
+                    Dim enregistrer As New SaveFileDialog
+                    enregistrer.RestoreDirectory = True
+                    enregistrer.ShowHelp = True
+                    enregistrer.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+                    enregistrer.Title = "Importer les éléments"
+                    enregistrer.Filter = "Tous les fichiers|*.*"
 
-                    If Me.Invoke(Function() importer.ShowDialog()) = Windows.Forms.DialogResult.OK Then
+                    If Me.Invoke(Function() enregistrer.ShowDialog()) = Windows.Forms.DialogResult.OK Then
                         ' The dialog filter adds no extension, so .webm is appended to whatever
                         ' name is chosen.
-                        final = importer.FileName & ".webm"
-                        My.Computer.FileSystem.MoveFile(dest, final, True)
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        destfinale = enregistrer.FileName & ".webm"
+                        My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Else
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     End If
                 Else
-                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 End If
             Catch
-                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
             End Try
@@ -337,49 +332,49 @@ Partial Public Class Form1
 
     Private Sub jpeg_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles jpeg.DoWork
 
-        Dim c As String
-        For Each c In ListBox1.Items 'On parcours la liste de n à "n-1" (n étant le nombre de lignes de la liste) 
+        Dim fichier As String
+        For Each fichier In ListBox1.Items 'On parcours la liste de n à "n-1" (n étant le nombre de lignes de la liste) 
 
             Control.CheckForIllegalCrossThreadCalls = False
 
-            Dim dest1 As String
+            Dim dossierdest As String
             If CheckBox3.Checked = True Then
-                dest1 = dest.Text
+                dossierdest = dest.Text
             Else
-                dest1 = (Path.GetDirectoryName(c))
-                dest.Text = dest1
+                dossierdest = (Path.GetDirectoryName(fichier))
+                dest.Text = dossierdest
             End If
 
             ' And binds tighter than Or, so the probe runs when all four timecode fields are set,
             ' or when croped is set on its own. Both operators evaluate every operand.
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Or Form2.croped <> Nothing Then
 
-                Dim i As String = "-i " & Chr(34) & c & Chr(34)
-                objdata.StartInfo.Arguments = i
+                Dim commandedata As String = "-i " & Chr(34) & fichier & Chr(34)
+                objdata.StartInfo.Arguments = commandedata
                 data()
 
             End If
 
-            Dim nom As String = (Path.GetFileName(c))
+            Dim nom As String = (Path.GetFileName(fichier))
             ' Here temp is created under the destination folder, while the loudness pass creates
             ' it under the source folder.
-            Dim allo As New DirectoryInfo(dest1)
-            Dim nomtravail As String = Explorateur.nomtemp(dest1)
-            allo.CreateSubdirectory(nomtravail)
-            Dim temp As String = dest1 & "\" & nomtravail & "\"
+            Dim infodossier As New DirectoryInfo(dossierdest)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+            infodossier.CreateSubdirectory(nomtravail)
+            Dim dossiertemp As String = dossierdest & "\" & nomtravail & "\"
 
-            Dim hidden As New DirectoryInfo(temp)
+            Dim hidden As New DirectoryInfo(dossiertemp)
             hidden.Attributes = FileAttributes.Hidden
-            Dim destfile As String = temp & nom & ".mov"
-            Dim namef As String = System.IO.Path.GetFileNameWithoutExtension(nom)
-            Dim sourcemp4 As String = dest1 & "\" & nomtravail & "\" & nom
-            Dim tc As String
+            Dim sortietemp As String = dossiertemp & nom & ".mov"
+            Dim nomsansext As String = System.IO.Path.GetFileNameWithoutExtension(nom)
+            Dim basetemp As String = dossierdest & "\" & nomtravail & "\" & nom
+            Dim decoupe As String
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
-                tc = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & "")
+                decoupe = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & "")
             ElseIf Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
-                tc = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & "")
+                decoupe = (" -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & "")
             Else
-                tc = Nothing
+                decoupe = Nothing
             End If
 
             Dim hour As String = Form2.timecode1
@@ -391,37 +386,37 @@ Partial Public Class Form1
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
                 Form3.decale(hour, min, sec, frame)
             End If
-            Dim croped As String
+            Dim entrelacement As String
             If entrelace = 1 And Form2.timecode1 = Nothing And Form2.timecode2 = Nothing And Form2.timecode3 = Nothing And Form2.timecode4 = Nothing Then
-                croped = " -vf yadif=0:" & tff & ":0"
+                entrelacement = " -vf yadif=0:" & tff & ":0"
             ElseIf entrelace = 1 And Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
                 ' With a timecode, one -vf already carries drawtext, so yadif is chained onto it
                 ' after a comma inside the quotes. This form is only reached when all four
                 ' timecode fields are set, which is also the only case that builds the drawtext
                 ' command.
-                croped = ",yadif=0:" & tff & ":0"
+                entrelacement = ",yadif=0:" & tff & ":0"
             Else
-                croped = Nothing
+                entrelacement = Nothing
             End If
-            Dim entree As String
+            Dim optiontaille As String
             Dim pixels As String = Form2.jpgpixels
             ' A value of 1 keeps the source size. Otherwise -s is followed by the chosen size.
             If Form2.jpgsource = 1 Then
-                entree = Nothing
+                optiontaille = Nothing
                 pixels = Nothing
             Else
-                entree = " -s "
+                optiontaille = " -s "
             End If
 
-            Dim mov As String
-            Dim jpeg As String
+            Dim destfinale As String
+            Dim commande As String
             If Form2.timecode1 <> Nothing And Form2.timecode2 <> Nothing And Form2.timecode3 <> Nothing And Form2.timecode4 <> Nothing Then
 
-                mov = dest1 & "\" & namef & "_QT_JPEG_TC.mov"
-                If IO.File.Exists(mov) Then
-                    Dim response As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & namef & "_H.264_TC.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                destfinale = dossierdest & "\" & nomsansext & "_QT_JPEG_TC.mov"
+                If IO.File.Exists(destfinale) Then
+                    Dim response As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_H.264_TC.mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                     If response = DialogResult.No Then
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancel.PerformClick()
                         Exit Sub
                     ElseIf response = DialogResult.Yes Then
@@ -430,42 +425,42 @@ Partial Public Class Form1
                 End If
                 ' In drawtext the colons of the timecode are escaped. The text is centred, drawn
                 ' two line heights above the bottom, and sized by the shared Form1.tc.
-                jpeg = " -threads 8 -i " & Chr(34) & c & Chr(34) & tc & entree & pixels & " -vcodec mjpeg -vf " & Chr(34) & "drawtext=fontfile=arial.ttf: timecode='" & hour & "\:" & min & "\:" & sec & "\:" & frame & "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" & Form1.tc & ": box=1: boxcolor=0x00000099" & croped & Chr(34) & " -y " & Chr(34) & sourcemp4 & Chr(34) & ".mov"
+                commande = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & decoupe & optiontaille & pixels & " -vcodec mjpeg -vf " & Chr(34) & "drawtext=fontfile=arial.ttf: timecode='" & hour & "\:" & min & "\:" & sec & "\:" & frame & "': r=25: x=(w-tw)/2: y=h-(2*lh): fontcolor=white: fontsize=" & Form1.tc & ": box=1: boxcolor=0x00000099" & entrelacement & Chr(34) & " -y " & Chr(34) & basetemp & Chr(34) & ".mov"
 
             Else
-                mov = dest1 & "\" & namef & "_QT_JPEG.mov"
-                If IO.File.Exists(mov) Then
-                    Dim response As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & namef & ".mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                destfinale = dossierdest & "\" & nomsansext & "_QT_JPEG.mov"
+                If IO.File.Exists(destfinale) Then
+                    Dim response As DialogResult = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & ".mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                     If response = DialogResult.No Then
-                        My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         cancel.PerformClick()
                         Exit Sub
                     ElseIf response = DialogResult.Yes Then
                         cancelled = False
                     End If
                 End If
-                jpeg = " -threads 8 -i " & Chr(34) & c & Chr(34) & tc & entree & pixels & croped & " -vcodec mjpeg -y " & Chr(34) & sourcemp4 & Chr(34) & ".mov"
+                commande = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & decoupe & optiontaille & pixels & entrelacement & " -vcodec mjpeg -y " & Chr(34) & basetemp & Chr(34) & ".mov"
             End If
             Try
                 point()
                 boxencode.Text = "En cours d'encodage : " & nom
-                objProcess.StartInfo.Arguments = jpeg
+                objProcess.StartInfo.Arguments = commande
                 start()
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
                 ' The source folder is opened before the encoded file has been moved out of temp.
                 If CheckBox2.Checked = True Then
-                    Dim openfolder As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(c)
-                    c = openfolder.DirectoryName
-                    Explorateur.ouvrir(c)
+                    Dim openfolder As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = openfolder.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
-                ' destfile equals the encoder output path sourcemp4 plus .mov.
-                My.Computer.FileSystem.MoveFile(destfile, mov, True)
-                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                ' sortietemp equals the encoder output path basetemp plus .mov.
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch
-                My.Computer.FileSystem.DeleteDirectory(temp, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
             End Try

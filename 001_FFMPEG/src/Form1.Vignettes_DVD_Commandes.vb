@@ -40,32 +40,32 @@ Partial Public Class Form1
             'Test de définition du dossier de destination
             Control.CheckForIllegalCrossThreadCalls = False
             Dim taille As String = Form2.taille
-            Dim appdir As String
+            Dim dossierdest As String
             ' With CheckBox3, every file goes to dest.Text. Otherwise each file goes next to its
             ' source, and dest.Text is updated to show that folder.
             If CheckBox3.Checked = True Then
-                appdir = dest.Text
+                dossierdest = dest.Text
             Else
-                appdir = Path.GetDirectoryName(fichier)
-                dest.Text = appdir
+                dossierdest = Path.GetDirectoryName(fichier)
+                dest.Text = dossierdest
             End If
             Dim nomfichier As String = Path.GetFileName(fichier)
 
             'création de dossier temporaire
-            Dim tempdir As New DirectoryInfo(appdir)
+            Dim infodest As New DirectoryInfo(dossierdest)
             ' The working folder takes a name that no folder holds yet. It is deleted after every
             ' file, so each file starts with an empty one.
-            Dim nomtravail As String = Explorateur.nomtemp(appdir)
-            tempdir.CreateSubdirectory(nomtravail)
-            Dim temppath As String = appdir & "\" & nomtravail & "\"
-            Dim tempdir2 As New DirectoryInfo(temppath)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+            infodest.CreateSubdirectory(nomtravail)
+            Dim temppath As String = dossierdest & "\" & nomtravail & "\"
+            Dim infotemp As New DirectoryInfo(temppath)
             ' This assignment replaces all attributes with Hidden alone.
-            tempdir2.Attributes = FileAttributes.Hidden
-            Dim nomtemp As String = temppath & nomfichier & ".jpg"
+            infotemp.Attributes = FileAttributes.Hidden
+            Dim sortietemp As String = temppath & nomfichier & ".jpg"
             ' Drops the extension, so "clip.avi" gives "clip".
-            Dim nom As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
-            Dim destination As String = appdir & "\" & nom & ".jpg"
-            Dim temp As String = appdir & "\" & nomtravail & "\" & nomfichier
+            Dim nomsansext As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
+            Dim destfinale As String = dossierdest & "\" & nomsansext & ".jpg"
+            Dim basetemp As String = dossierdest & "\" & nomtravail & "\" & nomfichier
 
             'Paramètres de temps
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing Then
@@ -74,8 +74,8 @@ Partial Public Class Form1
                 timing = Nothing
             End If
             'test demandant si le fichier existe
-            If System.IO.File.Exists(destination) Then
-                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom & ".jpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+            If System.IO.File.Exists(destfinale) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & ".jpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If result = System.Windows.Forms.DialogResult.No Then
                     My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
@@ -88,9 +88,9 @@ Partial Public Class Form1
             End If
 
             ' The closing quote falls before ".jpg", so the encoder receives
-            ' appdir\temp\clip.avi.jpg, which is the same path as nomtemp. Both must change
+            ' dossierdest\temp\clip.avi.jpg, which is the same path as sortietemp. Both must change
             ' together.
-            arguments = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -vcodec mjpeg -vframes 1 -an -f rawvideo -s " & taille & " -y " & Chr(34) & temp & Chr(34) & ".jpg"
+            arguments = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -vcodec mjpeg -vframes 1 -an -f rawvideo -s " & taille & " -y " & Chr(34) & basetemp & Chr(34) & ".jpg"
             Try
                 point()
                 boxencode.Text = "Fichier en cours : " & nomfichier
@@ -104,13 +104,13 @@ Partial Public Class Form1
                 End If
                 ' Opens the source file's folder. This happens before the move.
                 If CheckBox2.Checked = True Then
-                    Dim deleteted As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
-                    Dim directory As String = deleteted.DirectoryName
+                    Dim infofichier As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    Dim directory As String = infofichier.DirectoryName
                     Explorateur.ouvrir(directory)
                 End If
                 ' Overwrite is True, so an earlier Yes replaces the existing file. The file only
                 ' reaches the destination after the encoder call returned without an exception.
-                My.Computer.FileSystem.MoveFile(nomtemp, destination, True)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
                 My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch
                 My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -143,24 +143,24 @@ Partial Public Class Form1
         For Each fichier In ListBox1.Items
             'Test de définition du dossier de destination
             Control.CheckForIllegalCrossThreadCalls = False
-            Dim appdir As String
+            Dim dossierdest As String
             If CheckBox3.Checked = True Then
-                appdir = dest.Text
+                dossierdest = dest.Text
             Else
-                appdir = Path.GetDirectoryName(fichier)
-                dest.Text = appdir
+                dossierdest = Path.GetDirectoryName(fichier)
+                dest.Text = dossierdest
             End If
             Dim nomfichier As String = Path.GetFileName(fichier)
-            Dim tempdir As New DirectoryInfo(appdir)
-            Dim nomtravail As String = Explorateur.nomtemp(appdir)
-            tempdir.CreateSubdirectory(nomtravail)
-            Dim temppath As String = appdir & "\" & nomtravail & "\"
-            Dim tempdir2 As New DirectoryInfo(temppath)
-            tempdir2.Attributes = FileAttributes.Hidden
-            Dim nomtemp As String = temppath & nomfichier & ".mpg"
-            Dim nom As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
-            Dim destination As String = appdir & "\" & nom & "_DVD.mpg"
-            Dim temp As String = appdir & "\" & nomtravail & "\" & nomfichier
+            Dim infodest As New DirectoryInfo(dossierdest)
+            Dim nomtravail As String = Explorateur.nomtemp(dossierdest)
+            infodest.CreateSubdirectory(nomtravail)
+            Dim temppath As String = dossierdest & "\" & nomtravail & "\"
+            Dim infotemp As New DirectoryInfo(temppath)
+            infotemp.Attributes = FileAttributes.Hidden
+            Dim sortietemp As String = temppath & nomfichier & ".mpg"
+            Dim nomsansext As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
+            Dim destfinale As String = dossierdest & "\" & nomsansext & "_DVD.mpg"
+            Dim basetemp As String = dossierdest & "\" & nomtravail & "\" & nomfichier
 
             'Paramètres de temps
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
@@ -172,8 +172,8 @@ Partial Public Class Form1
                 timing = Nothing
             End If
             'test demandant si le fichier existe
-            If System.IO.File.Exists(destination) Then
-                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nom & "_DVD.mpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+            If System.IO.File.Exists(destfinale) Then
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & "_DVD.mpg existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If result = System.Windows.Forms.DialogResult.No Then
                     My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
@@ -186,8 +186,8 @@ Partial Public Class Form1
 
             ' Pass 1 and pass 2 differ only in -pass. Both write the same temp file with -y, so
             ' pass 2 overwrites the pass 1 output. Timing must stay identical in both passes.
-            arguments = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y " & Chr(34) & temp & Chr(34) & ".mpg"
-            arguments2 = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y " & Chr(34) & temp & Chr(34) & ".mpg"
+            arguments = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -pass 1 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y " & Chr(34) & basetemp & Chr(34) & ".mpg"
+            arguments2 = " -threads 8 -i " & Chr(34) & fichier & Chr(34) & timing & " -pass 2 -aspect 16:9 -target pal-dvd -flags +ildct -top 1 -y " & Chr(34) & basetemp & Chr(34) & ".mpg"
 
             Try
                 point()
@@ -209,11 +209,11 @@ Partial Public Class Form1
                 End If
 
                 If CheckBox2.Checked = True Then
-                    Dim deleteted As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
-                    Dim directory As String = deleteted.DirectoryName
+                    Dim infofichier As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(fichier)
+                    Dim directory As String = infofichier.DirectoryName
                     Explorateur.ouvrir(directory)
                 End If
-                My.Computer.FileSystem.MoveFile(nomtemp, destination, True)
+                My.Computer.FileSystem.MoveFile(sortietemp, destfinale, True)
                 My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch
                 My.Computer.FileSystem.DeleteDirectory(temppath, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -384,14 +384,14 @@ Partial Public Class Form1
     End Sub
 
     Private Sub ListBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles ListBox1.DragDrop
-        Dim data As String() = e.Data.GetData("FileDrop", False)
+        Dim chemins As String() = e.Data.GetData("FileDrop", False)
         Dim i As Integer
-        For i = 0 To data.Length - 1
+        For i = 0 To chemins.Length - 1
             ' A folder gives only its top-level files, with no type filter and no duplicate check.
-            If Not Directory.Exists(data(i)) Then
-                ListBox1.Items.Add(data(i))
+            If Not Directory.Exists(chemins(i)) Then
+                ListBox1.Items.Add(chemins(i))
             Else
-                Dim objDir As DirectoryInfo = New DirectoryInfo(data(i))
+                Dim objDir As DirectoryInfo = New DirectoryInfo(chemins(i))
                 Dim arrFIleInfo() As FileInfo = objDir.GetFiles()
                 Dim objFile As FileInfo
                 For Each objFile In arrFIleInfo
@@ -409,11 +409,11 @@ Partial Public Class Form1
 
     Private Sub dest_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dest.DragDrop
 
-        Dim data As String() = e.Data.GetData("FileDrop", True)
+        Dim chemins As String() = e.Data.GetData("FileDrop", True)
         Dim item As String
         ' Only the last dropped item stays as the destination. Dropping one turns on CheckBox3 and
         ' turns off CheckBox2.
-        For Each item In data
+        For Each item In chemins
             dest.Text = item
             CheckBox3.Checked = True
             CheckBox2.Checked = False

@@ -15,7 +15,7 @@ Partial Public Class Form1
     ''' Inserted unchanged as the field-order argument of yadif or -top.
     ''' </summary>
     Private tff As String
-    Private b As Double
+    Private dureetotale As Double
 
     Friend WithEvents CheckBox2 As System.Windows.Forms.CheckBox
     Friend WithEvents CheckBox3 As System.Windows.Forms.CheckBox
@@ -30,27 +30,27 @@ Partial Public Class Form1
     ''' out points of Form3 when they are set.
     ''' </summary>
     Private Sub mp3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mp3.DoWork
-        For Each line As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
             Dim dst As String
-            Dim chemin As String
+            Dim dossiertemp As String
             Dim decoupe As String
             Dim result As DialogResult
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
             If CheckBox3.Checked = True Then
                 dst = dest.Text
             Else
-                dst = System.IO.Path.GetDirectoryName(line)
+                dst = System.IO.Path.GetDirectoryName(fichier)
                 dest.Text = dst
             End If
-            Dim destination As String = System.IO.Path.GetFileName(line)
-            Dim temp As New System.IO.DirectoryInfo(dst)
+            Dim nomfichier As String = System.IO.Path.GetFileName(fichier)
+            Dim infodest As New System.IO.DirectoryInfo(dst)
             Dim nomtravail As String = Explorateur.nomtemp(dst)
-            temp.CreateSubdirectory(nomtravail)
-            chemin = dst + "\" + nomtravail + "\"
-            Dim tempD As New System.IO.DirectoryInfo(chemin)
-            tempD.Attributes = IO.FileAttributes.Hidden
-            Dim nx As String = System.IO.Path.GetFileNameWithoutExtension(destination)
-            Dim finaldst As String = dst + "\" + nx + ".mp3"
+            infodest.CreateSubdirectory(nomtravail)
+            dossiertemp = dst + "\" + nomtravail + "\"
+            Dim infotemp As New System.IO.DirectoryInfo(dossiertemp)
+            infotemp.Attributes = IO.FileAttributes.Hidden
+            Dim nomsansext As String = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
+            Dim finaldst As String = dst + "\" + nomsansext + ".mp3"
 
             If Form3.start1 <> Nothing And Form3.start2 <> Nothing And Form3.start3 <> Nothing And Form3.start4 <> Nothing And Form3.length1 <> Nothing And Form3.length2 <> Nothing And Form3.length3 <> Nothing And Form3.length4 <> Nothing Then
                 decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4
@@ -61,9 +61,9 @@ Partial Public Class Form1
             End If
 
             If System.IO.File.Exists(finaldst) Then
-                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nx & ".mp3 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & nomsansext & ".mp3 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
                     Exit Sub
                 ElseIf result = DialogResult.Yes Then
@@ -73,22 +73,22 @@ Partial Public Class Form1
 
             Try
                 point()
-                boxencode.Text = "En cours d'encodage : " + destination
-                objProcess.StartInfo.Arguments = " -threads 8 -i """ & line & """" & decoupe & " -vn -acodec mp3 -b:a 320k -y """ & chemin & destination & """.mp3"
+                boxencode.Text = "En cours d'encodage : " + nomfichier
+                objProcess.StartInfo.Arguments = " -threads 8 -i """ & fichier & """" & decoupe & " -vn -acodec mp3 -b:a 320k -y """ & dossiertemp & nomfichier & """.mp3"
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
                 If CheckBox2.Checked = True Then
-                    Explorateur.ouvrir(System.IO.Path.GetDirectoryName(line))
+                    Explorateur.ouvrir(System.IO.Path.GetDirectoryName(fichier))
                 End If
 
-                My.Computer.FileSystem.MoveFile(chemin + destination + ".mp3", finaldst, True)
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(dossiertemp + nomfichier + ".mp3", finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
             End Try
@@ -110,18 +110,16 @@ Partial Public Class Form1
     ''' probe, trimming, rate forcing or interlace handling.
     ''' </summary>
     Sub AC3_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles AC3.DoWork
-        For Each line As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
             Dim dst As String
-            Dim destination As String
-            Dim relatif As String
-            Dim convert As String
-            Dim output As String
-            Dim fichier As String
+            Dim nomfichier As String
+            Dim commande As String
+            Dim basetemp As String
             Dim finaldst As String
-            Dim temp As System.IO.DirectoryInfo
-            Dim chemin As String
-            Dim avi As String
-            Dim tempD As System.IO.DirectoryInfo
+            Dim infodest As System.IO.DirectoryInfo
+            Dim dossiertemp As String
+            Dim sortietemp As String
+            Dim infotemp As System.IO.DirectoryInfo
             Dim pasExt As String
             Dim result As DialogResult
             Dim f As System.IO.FileInfo
@@ -129,28 +127,28 @@ Partial Public Class Form1
             If CheckBox3.Checked = True Then
                 dst = dest.Text
             Else
-                dst = System.IO.Path.GetDirectoryName(line)
+                dst = System.IO.Path.GetDirectoryName(fichier)
                 dest.Text = dst
             End If
-            destination = System.IO.Path.GetFileName(line)
-            temp = New System.IO.DirectoryInfo(dst)
+            nomfichier = System.IO.Path.GetFileName(fichier)
+            infodest = New System.IO.DirectoryInfo(dst)
             Dim nomtravail As String = Explorateur.nomtemp(dst)
-            temp.CreateSubdirectory(nomtravail)
-            chemin = dst + "\" + nomtravail + "\"
-            tempD = New System.IO.DirectoryInfo(chemin)
-            tempD.Attributes = IO.FileAttributes.Hidden
+            infodest.CreateSubdirectory(nomtravail)
+            dossiertemp = dst + "\" + nomtravail + "\"
+            infotemp = New System.IO.DirectoryInfo(dossiertemp)
+            infotemp.Attributes = IO.FileAttributes.Hidden
             ' Temp output is the full source name plus ".mp4" ("clip.avi" becomes
             ' "temp\clip.avi.mp4"), which matches what the -y argument writes.
-            avi = chemin + destination + ".mp4"
-            pasExt = System.IO.Path.GetFileNameWithoutExtension(destination)
+            sortietemp = dossiertemp + nomfichier + ".mp4"
+            pasExt = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
             ' Without its extension, "clip.avi" gives "clip.mp4" in dst.
             finaldst = dst + "\" + pasExt + ".mp4"
-            fichier = dst & "\" & nomtravail & "\" & destination
+            basetemp = dst & "\" & nomtravail & "\" & nomfichier
 
             If System.IO.File.Exists(finaldst) Then
                 result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & pasExt & ".mp4 existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
                     Exit Sub
                 ElseIf result = DialogResult.Yes Then
@@ -159,29 +157,28 @@ Partial Public Class Form1
             End If
             ' Audio is re-encoded to AAC while the video is copied without re-encoding. -strict -2
             ' lets FFmpeg's native AAC encoder run where it is flagged experimental.
-            output = " -threads 8 -i """ & line & """ -acodec aac -strict -2 -vcodec copy -y """ & fichier & """.mp4"
-            convert = output
+            commande = " -threads 8 -i """ & fichier & """ -acodec aac -strict -2 -vcodec copy -y """ & basetemp & """.mp4"
 
             Try
 
-                boxencode.Text = "En cours d'encodage : " + destination
-                objProcess.StartInfo.Arguments = convert
+                boxencode.Text = "En cours d'encodage : " + nomfichier
+                objProcess.StartInfo.Arguments = commande
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
                 If CheckBox2.Checked = True Then
-                    f = My.Computer.FileSystem.GetFileInfo(line)
-                    line = f.DirectoryName
-                    Explorateur.ouvrir(line)
+                    f = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = f.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
 
-                My.Computer.FileSystem.MoveFile(avi, finaldst, True)
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
             End Try
@@ -202,29 +199,27 @@ Partial Public Class Form1
     ''' handle interlacing depends on entrelace and tff, which this method only reads.
     ''' </summary>
     Private Sub DNxHD36_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD36.DoWork
-        For Each line As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
             Dim dst As String
-            Dim destination As String
-            Dim relatif As String
-            Dim convert As String
-            Dim output As String
-            Dim fichier As String
+            Dim nomfichier As String
+            Dim commandframe As String
+            Dim commande As String
+            Dim basetemp As String
             Dim finaldst As String
-            Dim temp As System.IO.DirectoryInfo
-            Dim chemin As String
-            Dim avi As String
-            Dim tempD As System.IO.DirectoryInfo
+            Dim infodest As System.IO.DirectoryInfo
+            Dim dossiertemp As String
+            Dim sortietemp As String
+            Dim infotemp As System.IO.DirectoryInfo
             Dim pasExt As String
             Dim result As DialogResult
             Dim f As System.IO.FileInfo
-            Dim trimstart As String
-            Dim trimlength As String
+            Dim decoupe As String
             Dim Arate As String
-            Dim Yadif As String
+            Dim entrelacement As String
 
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
-            relatif = "-i """ & line & """ -show_frames"
-            objframe.StartInfo.Arguments = relatif
+            commandframe = "-i """ & fichier & """ -show_frames"
+            objframe.StartInfo.Arguments = commandframe
             entrelace = Nothing
             tff = Nothing
             framedata.RunWorkerAsync()
@@ -240,25 +235,25 @@ Partial Public Class Form1
             If CheckBox3.Checked = True Then
                 dst = dest.Text
             Else
-                dst = System.IO.Path.GetDirectoryName(line)
+                dst = System.IO.Path.GetDirectoryName(fichier)
                 dest.Text = dst
             End If
-            destination = System.IO.Path.GetFileName(line)
-            temp = New System.IO.DirectoryInfo(dst)
+            nomfichier = System.IO.Path.GetFileName(fichier)
+            infodest = New System.IO.DirectoryInfo(dst)
             ' The temp subfolder is created inside the output folder, so the final move stays on
             ' the same volume.
             Dim nomtravail As String = Explorateur.nomtemp(dst)
-            temp.CreateSubdirectory(nomtravail)
-            chemin = dst + "\" + nomtravail + "\"
-            tempD = New System.IO.DirectoryInfo(chemin)
+            infodest.CreateSubdirectory(nomtravail)
+            dossiertemp = dst + "\" + nomtravail + "\"
+            infotemp = New System.IO.DirectoryInfo(dossiertemp)
             ' Assigning Attributes replaces every existing attribute with Hidden alone; it does
             ' not add Hidden to them.
-            tempD.Attributes = IO.FileAttributes.Hidden
-            avi = chemin + destination + ".mov"
+            infotemp.Attributes = IO.FileAttributes.Hidden
+            sortietemp = dossiertemp + nomfichier + ".mov"
             ' Drops the extension: "clip.avi" gives "clip" and the final name "clip_DNxHD_36.mov".
-            pasExt = System.IO.Path.GetFileNameWithoutExtension(destination)
+            pasExt = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
             finaldst = dst + "\" + pasExt + "_DNxHD_36.mov"
-            fichier = dst & "\" & nomtravail & "\" & destination
+            basetemp = dst & "\" & nomtravail & "\" & nomfichier
             ' si écart défini
             If Form3.start1 <> Nothing _
             And Form3.start2 <> Nothing _
@@ -272,7 +267,7 @@ Partial Public Class Form1
                 ' start 00, 01, 30, 5 and length 00, 00, 10, 0 this gives " -ss 00:01:30.5 -t
                 ' 00:00:10.0 ". Because -ss follows -i, FFmpeg decodes and discards the input up
                 ' to that point.
-                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
 
             ElseIf Form3.start1 <> Nothing _
             And Form3.start2 <> Nothing _
@@ -280,9 +275,9 @@ Partial Public Class Form1
             And Form3.start4 <> Nothing Then
                 ' Any start field left empty disables trimming entirely, even if a length was
                 ' entered; a length with no start is ignored.
-                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
             Else
-                trimstart = " "
+                decoupe = " "
             End If
             ' Any non-Nothing value of Form2.rate forces 25 fps output; the value itself is not
             ' used.
@@ -294,9 +289,9 @@ Partial Public Class Form1
             ' Deinterlaces with yadif mode 0 (one output frame per input frame), tff as the field
             ' parity and 0 to process every frame.
             If entrelace = 1 Then
-                Yadif = " -filter:v yadif=0:" & tff & ":0 "
+                entrelacement = " -filter:v yadif=0:" & tff & ":0 "
             Else
-                Yadif = Nothing
+                entrelacement = Nothing
             End If
 
             If System.IO.File.Exists(finaldst) Then
@@ -305,45 +300,44 @@ Partial Public Class Form1
                 ' is removed, cancel is clicked and the worker exits, so later files in the list
                 ' are skipped.
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
                     Exit Sub
                 ElseIf result = DialogResult.Yes Then
                     cancelled = False
                 End If
             End If
-            ' The temp output is fichier & ".mov", which is the same path as avi
+            ' The temp output is basetemp & ".mov", which is the same path as sortietemp
             ' ("D:\v\temp\clip.avi.mov"), so changing either name alone makes the MoveFile below
             ' fail.
-            output = " -threads 8 -i """ & line & """" & trimstart & Yadif & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 36M -y """ & fichier & """.mov"
-            convert = output
+            commande = " -threads 8 -i """ & fichier & """" & decoupe & entrelacement & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 36M -y """ & basetemp & """.mov"
 
             Try
                 point()
-                boxencode.Text = "Fichier en cours : " & destination
-                objProcess.StartInfo.Arguments = convert
+                boxencode.Text = "Fichier en cours : " & nomfichier
+                objProcess.StartInfo.Arguments = commande
                 start()
 
                 ' A cancel during the encode leaves a partial file in temp; deleting the folder
                 ' discards it, and Exit Sub ends the batch.
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
                 ' Opens the source file's folder, which is the output folder only when CheckBox3
                 ' is unchecked. It runs before the move, so the new file may not be there yet.
                 If CheckBox2.Checked = True Then
-                    f = My.Computer.FileSystem.GetFileInfo(line)
-                    line = f.DirectoryName
-                    Explorateur.ouvrir(line)
+                    f = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = f.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
                 ' The encode writes into a hidden temp folder and only a finished file is moved to
                 ' its final name, so an interrupted run never leaves a partial file under that
                 ' name.
-                My.Computer.FileSystem.MoveFile(avi, finaldst, True)
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
             End Try
@@ -362,28 +356,26 @@ Partial Public Class Form1
     ''' instead of being deinterlaced.
     ''' </summary>
     Private Sub DNxHD120_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD120.DoWork
-        For Each line As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
             Dim dst As String
-            Dim destination As String
-            Dim relatif As String
-            Dim convert As String
-            Dim output As String
-            Dim fichier As String
+            Dim nomfichier As String
+            Dim commandframe As String
+            Dim commande As String
+            Dim basetemp As String
             Dim finaldst As String
-            Dim temp As System.IO.DirectoryInfo
-            Dim chemin As String
-            Dim avi As String
-            Dim tempD As System.IO.DirectoryInfo
+            Dim infodest As System.IO.DirectoryInfo
+            Dim dossiertemp As String
+            Dim sortietemp As String
+            Dim infotemp As System.IO.DirectoryInfo
             Dim pasExt As String
             Dim result As DialogResult
             Dim f As System.IO.FileInfo
-            Dim trimstart As String
-            Dim trimlength As String
+            Dim decoupe As String
             Dim Arate As String
-            Dim Yadif As String
+            Dim entrelacement As String
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
-            relatif = "-i """ & line & """ -show_frames"
-            objframe.StartInfo.Arguments = relatif
+            commandframe = "-i """ & fichier & """ -show_frames"
+            objframe.StartInfo.Arguments = commandframe
             entrelace = Nothing
             tff = Nothing
             framedata.RunWorkerAsync()
@@ -395,20 +387,20 @@ Partial Public Class Form1
             If CheckBox3.Checked = True Then
                 dst = dest.Text
             Else
-                dst = System.IO.Path.GetDirectoryName(line)
+                dst = System.IO.Path.GetDirectoryName(fichier)
                 dest.Text = dst
             End If
-            destination = System.IO.Path.GetFileName(line)
-            temp = New System.IO.DirectoryInfo(dst)
+            nomfichier = System.IO.Path.GetFileName(fichier)
+            infodest = New System.IO.DirectoryInfo(dst)
             Dim nomtravail As String = Explorateur.nomtemp(dst)
-            temp.CreateSubdirectory(nomtravail)
-            chemin = dst + "\" + nomtravail + "\"
-            tempD = New System.IO.DirectoryInfo(chemin)
-            tempD.Attributes = IO.FileAttributes.Hidden
-            avi = chemin + destination + ".mov"
-            pasExt = System.IO.Path.GetFileNameWithoutExtension(destination)
+            infodest.CreateSubdirectory(nomtravail)
+            dossiertemp = dst + "\" + nomtravail + "\"
+            infotemp = New System.IO.DirectoryInfo(dossiertemp)
+            infotemp.Attributes = IO.FileAttributes.Hidden
+            sortietemp = dossiertemp + nomfichier + ".mov"
+            pasExt = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
             finaldst = dst + "\" + pasExt + "_DNxHD_120.mov"
-            fichier = dst & "\" & nomtravail & "\" & destination
+            basetemp = dst & "\" & nomtravail & "\" & nomfichier
 
             ' si écart défini
             If Form3.start1 <> Nothing _
@@ -419,15 +411,15 @@ Partial Public Class Form1
             And Form3.length2 <> Nothing _
             And Form3.length3 <> Nothing _
             And Form3.length4 <> Nothing Then
-                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
 
             ElseIf Form3.start1 <> Nothing _
             And Form3.start2 <> Nothing _
             And Form3.start3 <> Nothing _
             And Form3.start4 <> Nothing Then
-                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
             Else
-                trimstart = " "
+                decoupe = " "
             End If
             If Form2.rate <> Nothing Then
                 Arate = "-r 25 "
@@ -437,43 +429,43 @@ Partial Public Class Form1
             If entrelace = 1 Then
                 ' Keeps the video interlaced rather than deinterlacing it: interlaced DCT, with
                 ' tff as the field order written into the stream.
-                Yadif = "-flags +ildct -top " & tff & ""
+                entrelacement = "-flags +ildct -top " & tff & ""
             Else
-                Yadif = Nothing
+                entrelacement = Nothing
             End If
             If System.IO.File.Exists(finaldst) Then
                 result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & pasExt & "_DNxHD_120.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
                     Exit Sub
                 ElseIf result = DialogResult.Yes Then
                     cancelled = False
                 End If
             End If
-            ' Yadif here carries the interlace flags, placed after the bitrate and before -y.
-            output = " -threads 8 -i """ & line & """" & trimstart & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 120M " & Yadif & " -y """ & fichier & """.mov"
-            convert = output
+            ' entrelacement here carries the interlace flags, placed after the bitrate and before
+            ' -y.
+            commande = " -threads 8 -i """ & fichier & """" & decoupe & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 120M " & entrelacement & " -y """ & basetemp & """.mov"
 
             Try
                 point()
-                boxencode.Text = "Fichier en cours : " & destination
-                objProcess.StartInfo.Arguments = convert
+                boxencode.Text = "Fichier en cours : " & nomfichier
+                objProcess.StartInfo.Arguments = commande
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
                 If CheckBox2.Checked = True Then
-                    f = My.Computer.FileSystem.GetFileInfo(line)
-                    line = f.DirectoryName
-                    Explorateur.ouvrir(line)
+                    f = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = f.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
-                My.Computer.FileSystem.MoveFile(avi, finaldst, True)
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
             End Try
@@ -492,28 +484,26 @@ Partial Public Class Form1
     ''' overwrite prompt, not inside the Try.
     ''' </summary>
     Private Sub DNxHD185X_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles DNxHD185X.DoWork
-        For Each line As String In ListBox1.Items
+        For Each fichier As String In ListBox1.Items
             Dim dst As String
-            Dim destination As String
-            Dim relatif As String
-            Dim convert As String
-            Dim output As String
-            Dim fichier As String
+            Dim nomfichier As String
+            Dim commandframe As String
+            Dim commande As String
+            Dim basetemp As String
             Dim finaldst As String
-            Dim temp As System.IO.DirectoryInfo
-            Dim chemin As String
-            Dim avi As String
-            Dim tempD As System.IO.DirectoryInfo
+            Dim infodest As System.IO.DirectoryInfo
+            Dim dossiertemp As String
+            Dim sortietemp As String
+            Dim infotemp As System.IO.DirectoryInfo
             Dim pasExt As String
             Dim result As DialogResult
             Dim f As System.IO.FileInfo
-            Dim trimstart As String
-            Dim trimlength As String
+            Dim decoupe As String
             Dim Arate As String
-            Dim Yadif As String
+            Dim entrelacement As String
             System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
-            relatif = "-i """ & line & """ -show_frames"
-            objframe.StartInfo.Arguments = relatif
+            commandframe = "-i """ & fichier & """ -show_frames"
+            objframe.StartInfo.Arguments = commandframe
             entrelace = Nothing
             tff = Nothing
             framedata.RunWorkerAsync()
@@ -525,20 +515,20 @@ Partial Public Class Form1
             If CheckBox3.Checked = True Then
                 dst = dest.Text
             Else
-                dst = System.IO.Path.GetDirectoryName(line)
+                dst = System.IO.Path.GetDirectoryName(fichier)
                 dest.Text = dst
             End If
-            destination = System.IO.Path.GetFileName(line)
-            temp = New System.IO.DirectoryInfo(dst)
+            nomfichier = System.IO.Path.GetFileName(fichier)
+            infodest = New System.IO.DirectoryInfo(dst)
             Dim nomtravail As String = Explorateur.nomtemp(dst)
-            temp.CreateSubdirectory(nomtravail)
-            chemin = dst + "\" + nomtravail + "\"
-            tempD = New System.IO.DirectoryInfo(chemin)
-            tempD.Attributes = IO.FileAttributes.Hidden
-            avi = chemin + destination + ".mov"
-            pasExt = System.IO.Path.GetFileNameWithoutExtension(destination)
+            infodest.CreateSubdirectory(nomtravail)
+            dossiertemp = dst + "\" + nomtravail + "\"
+            infotemp = New System.IO.DirectoryInfo(dossiertemp)
+            infotemp.Attributes = IO.FileAttributes.Hidden
+            sortietemp = dossiertemp + nomfichier + ".mov"
+            pasExt = System.IO.Path.GetFileNameWithoutExtension(nomfichier)
             finaldst = dst + "\" + pasExt + "_DNxHD_185_X.mov"
-            fichier = dst & "\" & nomtravail & "\" & destination
+            basetemp = dst & "\" & nomtravail & "\" & nomfichier
 
             ' si écart défini
             If Form3.start1 <> Nothing _
@@ -549,15 +539,15 @@ Partial Public Class Form1
             And Form3.length2 <> Nothing _
             And Form3.length3 <> Nothing _
             And Form3.length4 <> Nothing Then
-                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " -t " & Form3.length1 & ":" & Form3.length2 & ":" & Form3.length3 & "." & Form3.length4 & " "
 
             ElseIf Form3.start1 <> Nothing _
             And Form3.start2 <> Nothing _
             And Form3.start3 <> Nothing _
             And Form3.start4 <> Nothing Then
-                trimstart = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
+                decoupe = " -ss " & Form3.start1 & ":" & Form3.start2 & ":" & Form3.start3 & "." & Form3.start4 & " "
             Else
-                trimstart = " "
+                decoupe = " "
             End If
             If Form2.rate <> Nothing Then
                 Arate = "-r 25 "
@@ -565,15 +555,15 @@ Partial Public Class Form1
                 Arate = Nothing
             End If
             If entrelace = 1 Then
-                Yadif = "-flags +ildct -top " & tff & ""
+                entrelacement = "-flags +ildct -top " & tff & ""
             Else
-                Yadif = Nothing
+                entrelacement = Nothing
             End If
             point()
             If System.IO.File.Exists(finaldst) Then
                 result = MessageBox.Show("Voulez-vous écraser le fichier ?", "Le fichier " & pasExt & "_DNxHD_185_X.mov existe déjà", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 If result = DialogResult.No Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     cancel.PerformClick()
                     Exit Sub
                 ElseIf result = DialogResult.Yes Then
@@ -581,27 +571,26 @@ Partial Public Class Form1
                 End If
             End If
             ' yuv422p10 makes the encode 10-bit, which the X variant of DNxHD 185 requires.
-            output = " -threads 8 -i """ & line & """" & trimstart & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 185M " & Yadif & " -pix_fmt yuv422p10 -y """ & fichier & """.mov"
-            convert = output
+            commande = " -threads 8 -i """ & fichier & """" & decoupe & Arate & "-acodec pcm_s16le -vcodec dnxhd -b:v 185M " & entrelacement & " -pix_fmt yuv422p10 -y """ & basetemp & """.mov"
 
             Try
-                boxencode.Text = "Fichier en cours : " & destination
-                objProcess.StartInfo.Arguments = convert
+                boxencode.Text = "Fichier en cours : " & nomfichier
+                objProcess.StartInfo.Arguments = commande
                 start()
 
                 If cancelled = True Then
-                    My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                    My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Exit Sub
                 End If
                 If CheckBox2.Checked = True Then
-                    f = My.Computer.FileSystem.GetFileInfo(line)
-                    line = f.DirectoryName
-                    Explorateur.ouvrir(line)
+                    f = My.Computer.FileSystem.GetFileInfo(fichier)
+                    fichier = f.DirectoryName
+                    Explorateur.ouvrir(fichier)
                 End If
-                My.Computer.FileSystem.MoveFile(avi, finaldst, True)
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.MoveFile(sortietemp, finaldst, True)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch
-                My.Computer.FileSystem.DeleteDirectory(chemin, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.DeleteDirectory(dossiertemp, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 MessageBox.Show("Problème d'encodage", "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 My.Computer.Audio.Play(My.Resources._error, AudioPlayMode.Background)
             End Try
