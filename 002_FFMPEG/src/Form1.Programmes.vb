@@ -332,7 +332,7 @@ Partial Public Class Form1
                     tempsrestant.Visible = True
                     tempsrestant.Text = ("Temps restant : " & Hour2 & Minute2 & Second2)
                 End If
-                Me.Text = CStr(Me.ProgressBar1.Value) & "% - " & nom
+                Me.Text = Me.ProgressBar1.Value & "% - " & nom
             End If
         Catch
         End Try
@@ -433,7 +433,7 @@ Partial Public Class Form1
             ' HandBrake to exit.
             If ligne.Contains("Muxing: this may take awhile...") Then
                 Me.ProgressBar1.Value = 100
-                Me.Text = CStr(Me.ProgressBar1.Value) & "% - " & nom
+                Me.Text = Me.ProgressBar1.Value & "% - " & nom
                 Return 0
             End If
 
@@ -446,7 +446,7 @@ Partial Public Class Form1
                     Dim percent2() As String = Percent1.Split(".")
                     If IsNumeric(percent2(0)) Then
                         Me.ProgressBar1.Value = percent2(0)
-                        Me.Text = CStr(Me.ProgressBar1.Value) & "% - " & nom
+                        Me.Text = Me.ProgressBar1.Value & "% - " & nom
                     End If
                 End If
                 If ligne.Contains("ETA") Then
@@ -504,7 +504,7 @@ Partial Public Class Form1
                 ' The text before "%" must be a whole number, so " 45%" sets 45.
                 Dim champspourcent() As String = ligne.Split("%")
                 Me.ProgressBar1.Value = champspourcent(0)
-                Me.Text = CStr(Me.ProgressBar1.Value) & "% - " & nom
+                Me.Text = Me.ProgressBar1.Value & "% - " & nom
             End If
 
         Loop Until objripcd.HasExited = True

@@ -338,7 +338,7 @@ Partial Public Class Form1
         End If
     End Sub
     Private Sub dest_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dest.DragDrop
-        Dim chemins As String() = DirectCast(e.Data.GetData("FileDrop", True), String())
+        Dim chemins As String() = e.Data.GetData("FileDrop", True)
         ' Only the last dropped path stays in dest.
         For Each chemin As String In chemins
             dest.Text = chemin
