@@ -174,34 +174,34 @@ Partial Public Class Form1
                 ' bt470bg/unknown/unknown)" holds commas too.
                 infovd(2) = Array.Find(infovd, Function(field) System.Text.RegularExpressions.Regex.IsMatch(field, "^ \d+x\d+"))
 
-                Dim temp As String
-                temp = infovd(2).Substring(infovd(2).IndexOf("x") + 1)
+                Dim texthauteur As String
+                texthauteur = infovd(2).Substring(infovd(2).IndexOf("x") + 1)
 
-                Dim tempo() As String
-                tempo = temp.Split("[")
+                Dim champshauteur() As String
+                champshauteur = texthauteur.Split("[")
 
                 Dim taillepolice As String
                 ' The string "0,075" multiplies as 0.075 only where comma is the decimal
                 ' separator; a height of 1080 gives 81, and tc keeps its integer part.
-                taillepolice = tempo(0) * "0,075"
+                taillepolice = champshauteur(0) * "0,075"
                 tc = Int(taillepolice)
 
-                Dim temp2 As String
-                temp2 = infovd(2)
+                Dim texttaille As String
+                texttaille = infovd(2)
 
-                Dim tempobis() As String
-                tempobis = temp2.Split("x")
+                Dim champstaille() As String
+                champstaille = texttaille.Split("x")
                 Dim width As Integer
-                ' tempobis(0) is the part of the size field before "x": for " 1920x1080 [SAR 1:1
-                ' DAR 16:9]" width is 1920 / 2.39 = 803 after rounding, cropheight is "1920" and
-                ' croppixels is 1080 - 803 = 277.
-                width = tempobis(0) / 2.39
+                ' champstaille(0) is the part of the size field before "x": for " 1920x1080 [SAR
+                ' 1:1 DAR 16:9]" width is 1920 / 2.39 = 803 after rounding, cropheight is "1920"
+                ' and croppixels is 1080 - 803 = 277.
+                width = champstaille(0) / 2.39
 
                 cropwidth = width
-                cropheight = tempobis(0).Replace(" ", "")
+                cropheight = champstaille(0).Replace(" ", "")
 
                 Dim pixels As String
-                pixels = tempo(0) - width
+                pixels = champshauteur(0) - width
                 croppixels = pixels
 
             End If
