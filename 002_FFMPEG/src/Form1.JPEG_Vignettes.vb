@@ -72,8 +72,8 @@ Partial Public Class Form1
             ' Assigning Attributes replaces every attribute of the folder with Hidden alone.
             infotemp.Attributes = System.IO.FileAttributes.Hidden
 
-            ' This path must match where the command writes (tp + ".mov"). For example, "clip.avi"
-            ' is written as "temp\clip.avi.mov" and later moved to "clip_QT_JPEG.mov".
+            ' This path must match where the command writes (basetemp + ".mov"). For example,
+            ' "clip.avi" is written as "temp\clip.avi.mov" and later moved to "clip_QT_JPEG.mov".
             sortietemp = temPath + nomfichier + ".mov"
 
             '------ [NETTOYAGE NOM] ------'
